@@ -1,0 +1,15 @@
+using System.Drawing;
+namespace DevExpress.XtraTreeList {
+	/// <summary>
+	/// Keeps a rectangle together with the brush used for it.
+	/// </summary>
+	internal class LineInfo {
+		public Rectangle Rect;
+		public Brush Brush;
+		public LineInfo(Rectangle r, Brush brush) {
+			Rect = r;
+			Brush = brush;
+		}
+	}
+
+}

@@ -1,0 +1,13 @@
+using Quaratia.Ubiquity;
+using Quaratia.Ubiquity.DocumentModel;
+using Quaratia.Ubiquity.DocumentModel.Edit;
+using Quaratia.Ubiquity.FormLibrary;
+using Quaratia.Ubiquity.Helpers;
+
+namespace Quaratia.Ubiquity.DocumentModel
+{
+	/// <summary>
+	/// Handler signature for events that carry an AnnotationEventArgs.
+	/// </summary>
+	public delegate void AnnotationEventHandler(object sender, AnnotationEventArgs e);
+}

@@ -1,0 +1,223 @@
+using System;
+using System.Windows.Forms;
+using System.Drawing;
+using System.Drawing.Drawing2D;
+using System.Drawing.Imaging;
+using Quaratia.Ubiquity.Drawing;
+using Quaratia.Ubiquity.DocumentModel.DiagramEditor;
+using Quaratia.Ubiquity.DocumentModel.Edit;
+using Quaratia.Ubiquity.DocumentModel.Objects.Management;
+using Quaratia.Ubiquity.DocumentModel.Saving;
+using System.Collections;
+using System.Net;
+using System.Text;
+
+namespace Quaratia.Ubiquity.DocumentModel.Objects
+{
+	/// <summary>
+	/// DiagramObject taking the form of a ListBox control
+	/// </summary>
+	public class ListBox : ListObject
+	{
+		/// <summary>
+		/// Shared by every list box and never disposed; hatched at 50% to look like an empty
+		/// scrollbar track.
+		/// </summary>
+		static Brush _ScrollbarBrush = new System.Drawing.Drawing2D.HatchBrush(System.Drawing.Drawing2D.HatchStyle.Percent50, SystemColors.ScrollBar, Color.White);
+
+		/// <summary>
+		/// Constructor
+		/// </summary>
+		/// <param name="doc">the document containing this diagram object</param>
+		public ListBox(PersistableDocument doc) 
+			: base(doc)
+		{
+		}
+
+		/// <summary>
+		/// Constructor
+		/// </summary>
+		/// <param name="doc">the document containing this diagram object</param>
+		/// <param name="id">the id to associate with this diagram object</param>
+		public ListBox(PersistableDocument doc, Guid id)
+			: base(doc, id)
+		{
+		}
+
+		public override bool AllowMultiple
+		{
+			get
+			{
+				return true;
+			}
+		}
+
+		#region Rendering
+
+		public override void Render(DiagramRenderingContext ctx)
+		{
+			if(ctx.Type == DiagramRenderType.Editor)
+				Render((Graphics)ctx.Context);
+			else if(ctx.Type == DiagramRenderType.Html)
+				Render((HtmlRenderingContext)ctx.Context);
+
+			base.Render(ctx);
+		}
+
+		void Render(HtmlRenderingContext hrc)
+		{
+			StringBuilder rb = hrc.Html;
+			string tmp = "\r\n<SELECT id={0} size=2 {2} style=\"{1}; {3}\">";
+
+			object[] args = new object[]
+				{
+					hrc.CurrentScriptObjectId,
+					GetBaseStyles(hrc.Parent),
+					(this.Multiple ? "multiple" : ""),
+					GetFontStyles(),
+				};
+			// The text has already been formatted once, so any brace in the option text or styles
+			// is read again as a format item by AppendFormat and can throw.
+			rb.AppendFormat(string.Format(tmp, args));
+			foreach (SelectObject item in Options)
+			{
+				// Option text is HTML-encoded, but the result still goes through AppendFormat, so
+				// a literal brace in the text can break the second formatting pass.
+				hrc.Html.AppendFormat(string.Format("\r\n<OPTION {1}>{0}</OPTION>", WebUtility.HtmlEncode(item.TextValue), item.Selected ? "selected" : ""));
+			}
+			hrc.Html.Append("\r\n</SELECT>\r\n");
+
+		}
+
+		public override void RenderMove(DiagramRenderingContext ctx)
+		{
+			if(ctx.Type == DiagramRenderType.Editor)
+				RenderMove((Graphics)ctx.Context);
+		}
+
+		void Render(Graphics gfx)
+		{
+			Render(gfx, this.Rectangle);
+		}
+
+		void RenderMove(Graphics gfx)
+		{
+			Render(gfx, this.MovedRectangle);
+		}
+
+		void Render(Graphics gfx, RectangleF rect)
+		{
+			Brush textBrush = new SolidBrush(this.ForeColor);
+
+			gfx.FillRectangle(Brushes.White, rect);
+
+			// Converts the page-space rectangle into device pixels, so the sunken border and
+			// scrollbar can be drawn with the transform reset.
+			DualRectangle rectmuot = DrawingFunctions.TransformRectangle(CoordinateSpace.Device, CoordinateSpace.World, rect, gfx);
+
+			Rectangle editrect = rectmuot;
+			// Widening by one pixel makes the 3D border cover the right and bottom edge that
+			// FillRectangle also reaches.
+			editrect.Width++;
+			editrect.Height++;
+
+			GraphicsState oldState = gfx.Save();
+			gfx.PageUnit = GraphicsUnit.Pixel;
+			gfx.ResetTransform();
+
+			// This fill runs after ResetTransform, so the page-space rect is read as pixels here,
+			// unlike the white fill above.
+			gfx.FillRectangle(this.FillBrush, rect);
+
+			ControlPaint.DrawBorder3D(gfx, editrect, Border3DStyle.Sunken);
+
+			// draw scrollbar
+			DualSize dob3ds = SystemInformation.Border3DSize;
+			int scrollbarWidth = SystemInformation.VerticalScrollBarWidth;
+			// Scrollbar sits inside the right border. Example: a 100x60 box with a 2x2 border and
+			// a 17-pixel bar gives X=81, Y=2, height 56.
+			DualRectangle drs = new DualRectangle(
+				editrect.X+editrect.Width-dob3ds.Width-scrollbarWidth,
+				editrect.Y+dob3ds.Height,
+				scrollbarWidth, 
+				editrect.Height-2*dob3ds.Height
+				);
+
+			gfx.FillRectangle(ListBox._ScrollbarBrush, drs);
+
+			// Scroll buttons are square, each as tall as the bar is wide, at the top and bottom of
+			// the track.
+			DualRectangle ub = new DualRectangle(drs.X, drs.Y, drs.Width, drs.Width);
+			ControlPaint.DrawScrollButton(gfx, ub, ScrollButton.Up, ButtonState.Normal);
+
+			DualRectangle db = new DualRectangle(drs.X, drs.Bottom-drs.Width, drs.Width, drs.Width);
+			ControlPaint.DrawScrollButton(gfx, db, ScrollButton.Down, ButtonState.Normal);
+
+
+			// Restore before drawing text so the text is placed in page units, like rect.
+			gfx.Restore(oldState);
+
+			StringFormat format = new StringFormat();
+			format.Trimming = StringTrimming.Character;
+			
+
+			DualSize charHeight = gfx.MeasureString("a", Font, 1);
+
+			DualSize editdob3ds = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, 
+				SystemInformation.Border3DSize, gfx
+				);
+			
+			DualRectangle textPosition = DrawingFunctions.TransformRectangle(CoordinateSpace.World, CoordinateSpace.Device,
+				drs, gfx);
+
+			// Each row is one line high and as wide as the box less both borders and the
+			// scrollbar, with all three converted back to page units.
+			RectangleF recttext = new RectangleF(
+				rect.X + editdob3ds.Width,
+				rect.Y + editdob3ds.Height,
+				rect.Width - 2f*editdob3ds.Width - textPosition.Width,
+				charHeight.Height
+				);
+
+
+			IEnumerator iter = Options.GetEnumerator();
+			// Stops at the first row that would pass the bottom edge, so options that do not fit
+			// are simply not drawn.
+			while(recttext.Bottom <= rect.Bottom && iter.MoveNext())
+			{
+				SelectObject so = (SelectObject) iter.Current;
+
+				if(so.Selected)
+				{
+					Brush selectColor = SystemBrushes.Highlight;
+					Brush textColor = SystemBrushes.HighlightText;
+
+					gfx.FillRectangle(selectColor, recttext);
+					gfx.DrawString(so.TextValue, this.Font, textColor, recttext);
+
+				}
+				else
+					gfx.DrawString(so.TextValue, this.Font, textBrush, recttext);
+
+				recttext.Y += charHeight.Height;
+			}
+
+			textBrush.Dispose();
+
+		}
+
+		#endregion
+
+		#region Overrides
+
+		public override string TypeName
+		{
+			get
+			{
+				return "Quaratia:DiagramObject:ListBox";
+			}
+		}
+
+		#endregion
+	}
+}

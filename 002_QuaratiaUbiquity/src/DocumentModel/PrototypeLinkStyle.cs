@@ -1,0 +1,19 @@
+using Win32Wrapper;
+
+using Quaratia.Ubiquity;
+using Quaratia.Ubiquity.Collections;
+using Quaratia.Ubiquity.Helpers;
+using Quaratia.Ubiquity.Validation;
+
+namespace Quaratia.Ubiquity.DocumentModel
+{
+	/// <summary>
+	/// Controls when link targets are shown on a prototype shape.
+	/// </summary>
+	public enum PrototypeLinkStyle
+	{
+		AlwaysDisplayTargets,
+		DisplayMultipleTargetsOnly,
+		NeverDisplayTargets
+	}
+}

@@ -1,0 +1,17 @@
+using System.Windows.Forms;
+using Quaratia.Ubiquity.DocumentModel;
+using DevExpress.XtraTreeList.Nodes;
+using Quaratia.Ubiquity.Client.Common.HelperFunctions;
+
+namespace Quaratia.Ubiquity.Client.Common
+{
+	/// <summary>
+	/// Plain form with no controls or behaviour of its own.
+	/// </summary>
+	public class LinkingElementHyperlinkDialog : Form
+	{
+        public LinkingElementHyperlinkDialog()
+		{
+		}
+    }
+}

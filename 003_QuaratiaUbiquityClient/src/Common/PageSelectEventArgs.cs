@@ -1,0 +1,27 @@
+using System.Windows.Forms;
+using Quaratia.Ubiquity.DocumentModel;
+using Quaratia.Ubiquity.Global.GlobalFunctions;
+using Quaratia.Ubiquity.Global.GlobalStrings;
+using Quaratia.Ubiquity.Client.Common.HelperFunctions;
+using DevExpress.XtraTreeList.Nodes;
+
+namespace Quaratia.Ubiquity.Client.Common
+{
+	/// <summary>
+	/// Carries the chosen page to handlers; the page is fixed at construction and cannot be changed
+	/// afterwards.
+	/// </summary>
+	public class PageSelectEventArgs
+	{
+		private Quaratia.Ubiquity.DocumentModel.Page _SelectedPage;
+		public PageSelectEventArgs(Quaratia.Ubiquity.DocumentModel.Page w)
+		{
+			_SelectedPage = w;
+		}
+
+		public Quaratia.Ubiquity.DocumentModel.Page SelectedPage
+		{
+			get{return _SelectedPage;}
+		}
+	}	
+}
