@@ -39,7 +39,7 @@ namespace Quaratia.Ubiquity
 			Marshal.StructureToPtr(p, lparam, false);
 			// The message is handled before SendMessage returns, so the point's memory can be
 			// freed right after it.
-			User32.SendMessage(this.Handle, (int)EditMessages.EM_SETSCROLLPOS, 0, (uint)lparam.ToInt32());
+			User32.SendMessage(this.Handle, (int)EditMessages.EM_SETSCROLLPOS, 0, lparam);
 			Marshal.FreeCoTaskMem(lparam);
 		}
 
@@ -93,7 +93,7 @@ namespace Quaratia.Ubiquity
 			cf.cbSize = (short)Marshal.SizeOf(typeof(CHARFORMAT2));
 			IntPtr cfPtr = Marshal.AllocCoTaskMem(cf.cbSize);
 			Marshal.StructureToPtr(cf, cfPtr, false);
-			uint retVal = User32.SendMessage(Handle, ((int)EditMessages.EM_GETCHARFORMAT), 1, (uint)cfPtr.ToInt32());
+			uint retVal = User32.SendMessage(Handle, ((int)EditMessages.EM_GETCHARFORMAT), 1, cfPtr);
 			cf = (CHARFORMAT2)Marshal.PtrToStructure(cfPtr, typeof(CHARFORMAT2));
 			
 			// Frees the face-name string that was marshalled into the unmanaged copy.
@@ -111,7 +111,7 @@ namespace Quaratia.Ubiquity
 			cfm.cbSize = (short)cfmSize;
 			IntPtr cfptr = Marshal.AllocCoTaskMem(cfmSize);
 			Marshal.StructureToPtr(cfm, cfptr, false);
-			uint retVal = User32.SendMessage(Handle, ((int)EditMessages.EM_SETCHARFORMAT), 1, (uint)cfptr.ToInt32());
+			uint retVal = User32.SendMessage(Handle, ((int)EditMessages.EM_SETCHARFORMAT), 1, cfptr);
 			Marshal.DestroyStructure(cfptr, typeof(CHARFORMAT2));
 			Marshal.FreeCoTaskMem(cfptr);
 		}
