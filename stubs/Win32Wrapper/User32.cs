@@ -194,7 +194,9 @@ namespace Quaratia.Win32Wrapper
 				box.Select(i, 1);
 				fonts[i] = box.SelectionFont != null ? box.SelectionFont : box.Font;
 				colors[i] = box.SelectionColor;
-				aligns[i] = box.SelectionAlignment;
+				// Mono reads the alignment only at a paragraph's start, not on its wrapped lines.
+				if (i == 0 || text[i - 1] == '\n')
+					aligns[i] = box.SelectionAlignment;
 			}
 			box.Select(selStart, selLength);
 
@@ -207,10 +209,13 @@ namespace Quaratia.Win32Wrapper
 
 			float y = rc.Top;
 			int pos = first;
+			HorizontalAlignment align = HorizontalAlignment.Left;
 			while (pos < end)
 			{
 				// One line: whole words (with the spaces after them) while they fit its width.
 				int lineStart = pos;
+				if (pos == 0 || text[pos - 1] == '\n')
+					align = aligns[pos];
 				ArrayList pieces = new ArrayList();
 				float x = 0;
 				float height = fonts[pos].GetHeight(gfx);
@@ -254,9 +259,9 @@ namespace Quaratia.Win32Wrapper
 				if (draw)
 				{
 					float offset = 0;
-					if (aligns[lineStart] == HorizontalAlignment.Center)
+					if (align == HorizontalAlignment.Center)
 						offset = (rc.Width - x) / 2;
-					else if (aligns[lineStart] == HorizontalAlignment.Right)
+					else if (align == HorizontalAlignment.Right)
 						offset = rc.Width - x;
 					foreach (object[] piece in pieces)
 					{
