@@ -20,9 +20,15 @@ namespace Quaratia.Win32Wrapper
 		const uint SPI_SETFONTSMOOTHING = 0x004B;
 		const uint SPI_GETFONTSMOOTHINGTYPE = 0x200A;
 
-		static bool _FontSmoothing = true;
-		static int _FontSmoothingType = 2; // FE_FONTSMOOTHINGCLEARTYPE
-		static Hashtable _WindowLongs = new Hashtable();
+		static bool _FONT_SMOOTHING = true;
+		static int _FONT_SMOOTHING_TYPE = 2; // FE_FONTSMOOTHINGCLEARTYPE
+		static Hashtable _WINDOW_LONGS = new Hashtable();
+
+		/// <summary>
+		/// The formatting of each character is read from a copy, through the copy's selection, so
+		/// the box's own selection and its selection events are left alone.
+		/// </summary>
+		static RichTextBox _RUNS_BOX = new RichTextBox();
 
 		public static uint SendMessage(IntPtr hWnd, int msg, int wParam, IntPtr lParam)
 		{
@@ -70,14 +76,14 @@ namespace Quaratia.Win32Wrapper
 
 		public static int GetWindowLong(IntPtr hWnd, int nIndex)
 		{
-			object value = _WindowLongs[hWnd.ToString() + "/" + nIndex];
+			object value = _WINDOW_LONGS[hWnd.ToString() + "/" + nIndex];
 			return value == null ? 0 : (int)value;
 		}
 
 		public static int SetWindowLong(IntPtr hWnd, int nIndex, int dwNewLong)
 		{
 			int old = GetWindowLong(hWnd, nIndex);
-			_WindowLongs[hWnd.ToString() + "/" + nIndex] = dwNewLong;
+			_WINDOW_LONGS[hWnd.ToString() + "/" + nIndex] = dwNewLong;
 			return old;
 		}
 
@@ -86,10 +92,10 @@ namespace Quaratia.Win32Wrapper
 			switch (uiAction)
 			{
 				case SPI_GETFONTSMOOTHINGTYPE:
-					pvParam = _FontSmoothingType;
+					pvParam = _FONT_SMOOTHING_TYPE;
 					return true;
 				case SPI_SETFONTSMOOTHING:
-					_FontSmoothing = uiParam != 0;
+					_FONT_SMOOTHING = uiParam != 0;
 					return true;
 			}
 			return false;
@@ -134,11 +140,12 @@ namespace Quaratia.Win32Wrapper
 				box.SelectionFont = ApplyCharFormat(box.SelectionFont != null ? box.SelectionFont : box.Font, cf);
 				return;
 			}
+			_RUNS_BOX.Rtf = box.Rtf;
 			Font[] fonts = new Font[length];
 			for (int i = 0; i < length; i++)
 			{
-				box.Select(start + i, 1);
-				fonts[i] = box.SelectionFont;
+				_RUNS_BOX.Select(start + i, 1);
+				fonts[i] = _RUNS_BOX.SelectionFont;
 			}
 			int runStart = 0;
 			for (int i = 1; i <= length; i++)
@@ -179,33 +186,40 @@ namespace Quaratia.Win32Wrapper
 		static uint FormatRange(RichTextBox box, bool draw, IntPtr lParam)
 		{
 			FORMATRANGE fr = (FORMATRANGE)Marshal.PtrToStructure(lParam, typeof(FORMATRANGE));
+			_RUNS_BOX.Rtf = box.Rtf;
 			string text = box.Text;
 			int first = fr.chrg.cpMin;
 			int end = fr.chrg.cpMax < 0 || fr.chrg.cpMax > text.Length ? text.Length : fr.chrg.cpMax;
 
-			// The formatting runs, read a character at a time through the selection.
-			int selStart = box.SelectionStart;
-			int selLength = box.SelectionLength;
 			Font[] fonts = new Font[end];
 			Color[] colors = new Color[end];
 			HorizontalAlignment[] aligns = new HorizontalAlignment[end];
 			for (int i = first; i < end; i++)
 			{
-				box.Select(i, 1);
-				fonts[i] = box.SelectionFont != null ? box.SelectionFont : box.Font;
-				colors[i] = box.SelectionColor;
-				// Mono reads the alignment only at a paragraph's start, not on its wrapped lines.
+				_RUNS_BOX.Select(i, 1);
+				fonts[i] = _RUNS_BOX.SelectionFont;
+				colors[i] = _RUNS_BOX.SelectionColor;
+			}
+			// Mono's Rtf leaves out the alignment, so it is read from the box itself, at each
+			// paragraph's start (Mono fails to read it on a wrapped line).
+			int selStart = box.SelectionStart;
+			int selLength = box.SelectionLength;
+			for (int i = first; i < end; i++)
+			{
 				if (i == 0 || text[i - 1] == '\n')
+				{
+					box.Select(i, 0);
 					aligns[i] = box.SelectionAlignment;
+				}
 			}
 			box.Select(selStart, selLength);
 
 			Graphics gfx = Graphics.FromHdc(fr.hdc);
 			StringFormat format = (StringFormat)StringFormat.GenericTypographic.Clone();
 			format.FormatFlags |= StringFormatFlags.MeasureTrailingSpaces;
-			float dpiX = gfx.DpiX / 1440f;
-			float dpiY = gfx.DpiY / 1440f;
-			RectangleF rc = RectangleF.FromLTRB(fr.rc.left * dpiX, fr.rc.top * dpiY, fr.rc.right * dpiX, fr.rc.bottom * dpiY);
+			float pixelsPerTwipX = gfx.DpiX / 1440f;
+			float pixelsPerTwipY = gfx.DpiY / 1440f;
+			RectangleF rc = RectangleF.FromLTRB(fr.rc.left * pixelsPerTwipX, fr.rc.top * pixelsPerTwipY, fr.rc.right * pixelsPerTwipX, fr.rc.bottom * pixelsPerTwipY);
 
 			float y = rc.Top;
 			int pos = first;
@@ -218,6 +232,7 @@ namespace Quaratia.Win32Wrapper
 					align = aligns[pos];
 				ArrayList pieces = new ArrayList();
 				float x = 0;
+				float lineInk = 0;
 				float height = fonts[pos].GetHeight(gfx);
 				while (pos < end && text[pos] != '\n')
 				{
@@ -248,6 +263,7 @@ namespace Quaratia.Win32Wrapper
 					foreach (object[] piece in word)
 						height = Math.Max(height, fonts[(int)piece[1]].GetHeight(gfx));
 					pieces.AddRange(word);
+					lineInk = x + inkWidth;
 					x = wordX;
 					pos = wordEnd;
 				}
@@ -260,9 +276,9 @@ namespace Quaratia.Win32Wrapper
 				{
 					float offset = 0;
 					if (align == HorizontalAlignment.Center)
-						offset = (rc.Width - x) / 2;
+						offset = (rc.Width - lineInk) / 2;
 					else if (align == HorizontalAlignment.Right)
-						offset = rc.Width - x;
+						offset = rc.Width - lineInk;
 					foreach (object[] piece in pieces)
 					{
 						int index = (int)piece[1];
@@ -274,9 +290,10 @@ namespace Quaratia.Win32Wrapper
 				if (pos < end && text[pos] == '\n')
 					pos++;
 			}
+			format.Dispose();
 			gfx.Dispose();
 
-			fr.rc.bottom = fr.rc.top + (int)Math.Ceiling((y - rc.Top) / dpiY);
+			fr.rc.bottom = fr.rc.top + (int)Math.Ceiling((y - rc.Top) / pixelsPerTwipY);
 			Marshal.StructureToPtr(fr, lParam, false);
 			return (uint)pos;
 		}
