@@ -133,7 +133,7 @@ namespace Quaratia.Ubiquity
 			IntPtr lParam = Marshal.AllocCoTaskMem( Marshal.SizeOf(fRange));
 			Marshal.StructureToPtr(fRange, lParam, false);
 			
-			uint result = User32.SendMessage ( _RichTextBox.Handle, User32.User32Messages.EM_FORMATRANGE, (uint)wParam, (uint)lParam);
+			uint result = User32.SendMessage ( _RichTextBox.Handle, User32.User32Messages.EM_FORMATRANGE, (uint)wParam, lParam);
 			
 			fRange = (FORMATRANGE)Marshal.PtrToStructure( lParam, typeof(FORMATRANGE) );
 			Marshal.FreeCoTaskMem(lParam);
@@ -190,7 +190,7 @@ namespace Quaratia.Ubiquity
 			IntPtr lParam = Marshal.AllocCoTaskMem( Marshal.SizeOf(fRange));
 			Marshal.StructureToPtr(fRange, lParam, false);
                                              
-			uint result = User32.SendMessage ( _RichTextBox.Handle, User32.User32Messages.EM_FORMATRANGE, (uint)wParam, (uint)lParam);
+			uint result = User32.SendMessage ( _RichTextBox.Handle, User32.User32Messages.EM_FORMATRANGE, (uint)wParam, lParam);
 			Marshal.FreeCoTaskMem(lParam);
 			gfx.ReleaseHdc( hdc );
 			

@@ -68,10 +68,16 @@ namespace Quaratia.Win32Wrapper
 
 		public static uint SendMessage(IntPtr hWnd, User32Messages msg, uint wParam, uint lParam)
 		{
+			// Only the clean-up call (a null range) comes this way: nothing to free.
+			return 0;
+		}
+
+		public static uint SendMessage(IntPtr hWnd, User32Messages msg, uint wParam, IntPtr lParam)
+		{
 			RichTextBox box = (RichTextBox)Control.FromHandle(hWnd);
-			if (msg != User32Messages.EM_FORMATRANGE || lParam == 0)
+			if (msg != User32Messages.EM_FORMATRANGE || lParam == IntPtr.Zero)
 				return 0;
-			return FormatRange(box, wParam != 0, FromLowHalf(lParam));
+			return FormatRange(box, wParam != 0, lParam);
 		}
 
 		public static int GetWindowLong(IntPtr hWnd, int nIndex)
@@ -105,20 +111,6 @@ namespace Quaratia.Win32Wrapper
 		{
 			Control.FromHandle(hWnd).Invalidate(Rectangle.FromLTRB(lpRect.left, lpRect.top, lpRect.right, lpRect.bottom));
 			return true;
-		}
-
-		/// <summary>
-		/// The caller casts the FORMATRANGE pointer to uint, which keeps only its low half in a
-		/// 64-bit process; a block taken from the same heap just now has the same high half.
-		/// </summary>
-		static IntPtr FromLowHalf(uint lParam)
-		{
-			if (IntPtr.Size == 4)
-				return new IntPtr(unchecked((int)lParam));
-			IntPtr near = Marshal.AllocCoTaskMem(Marshal.SizeOf(typeof(FORMATRANGE)));
-			long high = near.ToInt64() & ~0xFFFFFFFFL;
-			Marshal.FreeCoTaskMem(near);
-			return new IntPtr(high | lParam);
 		}
 
 		static void SetScrollBar(RichTextBox box, string name, int value)
