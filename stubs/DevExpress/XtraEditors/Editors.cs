@@ -190,13 +190,9 @@ namespace DevExpress.XtraEditors {
 	public class ButtonEdit : TextEdit {
 		protected internal ButtonEdit(RepositoryItemButtonEdit properties) : base(properties) {
 			foreach(EditorButton eb in properties.Buttons) {
-				Button b = new Button();
-				b.Text = eb.Glyph;
-				b.Tag = eb;
+				ButtonControl b = new ButtonControl(eb);
 				b.Width = 17;
 				b.Dock = DockStyle.Right;
-				b.TabStop = false;
-				b.FlatStyle = properties.ButtonsStyle == BorderStyles.HotFlat || properties.ButtonsStyle == BorderStyles.Flat ? FlatStyle.Flat : FlatStyle.Standard;
 				b.MouseDown += new MouseEventHandler(OnButtonMouseDown);
 				b.Click += new EventHandler(OnButtonClick);
 				Controls.Add(b);
@@ -219,6 +215,39 @@ namespace DevExpress.XtraEditors {
 			OnClickButton(eb);
 		}
 		protected virtual void OnClickButton(EditorButton button) { }
+
+		/// <summary>
+		/// One editor button: a push button with the combo arrow or three dots.
+		/// </summary>
+		class ButtonControl : Control {
+			bool pressed;
+			public ButtonControl(EditorButton button) {
+				Tag = button;
+				SetStyle(ControlStyles.Selectable, false);
+				SetStyle(ControlStyles.UserPaint | ControlStyles.AllPaintingInWmPaint | ControlStyles.ResizeRedraw, true);
+			}
+			protected override void OnMouseDown(MouseEventArgs e) {
+				pressed = e.Button == MouseButtons.Left;
+				Invalidate();
+				base.OnMouseDown(e);
+			}
+			protected override void OnMouseUp(MouseEventArgs e) {
+				pressed = false;
+				Invalidate();
+				base.OnMouseUp(e);
+			}
+			protected override void OnPaint(PaintEventArgs e) {
+				Rectangle r = ClientRectangle;
+				ButtonState state = pressed ? ButtonState.Pushed : ButtonState.Normal;
+				if(((EditorButton)Tag).Kind == ButtonPredefines.Combo) {
+					ControlPaint.DrawComboButton(e.Graphics, r, state);
+					return;
+				}
+				ControlPaint.DrawButton(e.Graphics, r, state);
+				int y = r.Height / 2, x = r.Width / 2 - 4;
+				for(int i = 0; i < 3; i++) e.Graphics.FillRectangle(SystemBrushes.ControlText, x + i * 3, y, 2, 2);
+			}
+		}
 	}
 
 	/// <summary>
