@@ -339,12 +339,13 @@ namespace DevExpress.XtraNavBar {
 			Invalidate();
 		}
 		/// <summary>
-		/// The pressed link is noted before the MouseDown handlers run, since a handler may start a
-		/// drag that swallows the button release.
+		/// The pressed link is noted before the MouseDown handlers run. A handler may start a drag
+		/// that swallows the button release: when the button is already up afterwards, the release
+		/// is handled here.
 		/// </summary>
 		protected override void OnMouseDown(MouseEventArgs e) {
 			NavBarHitInfo hi = CalcHitInfo(new Point(e.X, e.Y));
-			if(e.Button == MouseButtons.Left && hi.Link != null && hi.HitTest != NavBarHitTest.None) {
+			if(e.Button == MouseButtons.Left && hi.Link != null) {
 				pressedLink = hi.Link;
 				Invalidate();
 			}
@@ -352,14 +353,22 @@ namespace DevExpress.XtraNavBar {
 				ActiveGroup = hi.Group;
 			}
 			base.OnMouseDown(e);
+			if(pressedLink != null && (Control.MouseButtons & MouseButtons.Left) == 0)
+				OnLinkReleased(PointToClient(Control.MousePosition));
 		}
 		protected override void OnMouseUp(MouseEventArgs e) {
+			base.OnMouseUp(e);
+			if(e.Button == MouseButtons.Left) OnLinkReleased(new Point(e.X, e.Y));
+		}
+		/// <summary>
+		/// Releasing the button over the link it was pressed on is a click: the link is selected
+		/// (with AllowSelectedLink) and LinkClicked is raised.
+		/// </summary>
+		void OnLinkReleased(Point p) {
 			NavBarItemLink pressed = pressedLink;
 			pressedLink = null;
 			Invalidate();
-			base.OnMouseUp(e);
-			if(e.Button != MouseButtons.Left || pressed == null) return;
-			if(CalcHitInfo(new Point(e.X, e.Y)).Link != pressed) return;
+			if(pressed == null || CalcHitInfo(p).Link != pressed) return;
 			if(allowSelectedLink) SelectedLink = pressed;
 			if(LinkClicked != null) LinkClicked(this, new NavBarLinkEventArgs(pressed));
 		}
