@@ -3,6 +3,7 @@ using System.Drawing;
 using System.Reflection;
 using System.Windows.Forms;
 using DevExpress.XtraNavBar;
+using Quaratia.Ubiquity;
 using Quaratia.Ubiquity.Client;
 using Quaratia.Ubiquity.Client.Common;
 using Quaratia.Ubiquity.Client.Common.ColorSelector;
@@ -16,6 +17,11 @@ namespace Ubiquity.Tests
 	/// </summary>
 	public class GalleryTests
 	{
+		public GalleryTests()
+		{
+			ApplicationFiles.Initialize();
+		}
+
 		static C Get<C>(Control parent, string name) where C : Control
 		{
 			return (C)parent.Controls.Find(name, true)[0];
