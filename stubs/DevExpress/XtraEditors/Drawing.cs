@@ -28,18 +28,17 @@ namespace DevExpress.XtraEditors.Drawing {
 	}
 
 	/// <summary>
-	/// Draws an editor's background, border and display text from its BaseEditViewInfo.
+	/// Draws an editor in a cell, its background and display text, from its BaseEditViewInfo.
 	/// </summary>
 	public class BaseEditPainter : BaseControlPainter {
 		public override void Draw(ControlGraphicsInfoArgs info) {
 			BaseEditViewInfo vi = (BaseEditViewInfo)info.ViewInfo;
 			Graphics g = info.Graphics;
 			XPaint.Graphics.FillRectangle(g, vi.Style.BackBrush, vi.Bounds);
-			if(vi.BorderWidth > 0) XPaint.Graphics.DrawRectangle(g, SystemPens.ControlDark, vi.Bounds);
 			DrawContent(info, vi);
 		}
 		protected virtual void DrawContent(ControlGraphicsInfoArgs info, BaseEditViewInfo vi) {
-			XPaint.Graphics.DrawString(info.Graphics, vi.DisplayText, vi.Style.Font, vi.Style.ForeBrush, vi.ContentRect, vi.Style.StrFormat);
+			XPaint.Graphics.DrawString(info.Graphics, vi.DisplayText, vi.Style.Font, vi.Style.ForeBrush, vi.ContentRect, vi.TextFormat);
 		}
 	}
 

@@ -357,16 +357,12 @@ namespace DevExpress.XtraEditors {
 			SetValueFromInner(spin.Value);
 		}
 		/// <summary>
-		/// With UseCtrlIncrement, Ctrl+Up and Ctrl+Down step the value and plain arrows are left
-		/// to the container.
+		/// With UseCtrlIncrement the arrows step the value only with Ctrl held; plain arrows are
+		/// left to the container.
 		/// </summary>
 		void OnSpinKeyDown(object sender, KeyEventArgs e) {
-			if(!Properties.UseCtrlIncrement || (e.KeyCode != Keys.Up && e.KeyCode != Keys.Down)) return;
-			if(e.Control) {
-				if(e.KeyCode == Keys.Up) spin.UpButton();
-				else spin.DownButton();
-			}
-			e.Handled = true;
+			if(Properties.UseCtrlIncrement && !e.Control && (e.KeyCode == Keys.Up || e.KeyCode == Keys.Down))
+				e.Handled = true;
 		}
 		protected override void OnPropertiesChanged(object sender, EventArgs e) {
 			spin.ReadOnly = base.Properties.ReadOnly;

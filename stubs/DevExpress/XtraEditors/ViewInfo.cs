@@ -52,12 +52,18 @@ namespace DevExpress.XtraEditors.ViewInfo {
 		public Rectangle ContentRect { get { return contentRect; } protected set { contentRect = value; } }
 		public Point MousePosition { get { return mousePosition; } }
 		public virtual string DisplayText { get { return item.GetDisplayText(editValue); } }
-		public int BorderWidth { get { return item.BorderStyle == BorderStyles.NoBorder ? 0 : 1; } }
+		/// <summary>
+		/// How the text is laid out: by the style, on one line.
+		/// </summary>
+		public virtual StringFormat TextFormat { get { return style.StrFormat; } }
 
+		/// <summary>
+		/// A cell editor is drawn without its border, so the text takes the whole bounds.
+		/// </summary>
 		public virtual void CalcViewInfo(Graphics g, MouseButtons buttons, Point mousePosition, Rectangle bounds) {
 			this.bounds = bounds;
 			this.mousePosition = mousePosition;
-			contentRect = Rectangle.Inflate(bounds, -BorderWidth, -BorderWidth);
+			contentRect = bounds;
 		}
 		public virtual EditHitInfo CalcHitInfo(Point p) {
 			if(contentRect.Contains(p)) return new EditHitInfo(EditHitTest.Text, null);
@@ -99,17 +105,24 @@ namespace DevExpress.XtraEditors.ViewInfo {
 	}
 
 	/// <summary>
-	/// A memo's height is that of its wrapped text plus the border and a small margin.
+	/// A memo's text wraps from the top; its height is that of the wrapped text plus a small
+	/// margin.
 	/// </summary>
 	public class MemoEditViewInfo : BaseEditViewInfo, IHeightAdaptable {
 		public MemoEditViewInfo(RepositoryItemMemoEdit item) : base(item) { }
+		public override StringFormat TextFormat {
+			get {
+				StringFormat sf = base.TextFormat;
+				sf.FormatFlags &= ~StringFormatFlags.NoWrap;
+				sf.LineAlignment = StringAlignment.Near;
+				return sf;
+			}
+		}
 		public int CalcHeight(GraphicsCache cache, int width) {
 			string text = DisplayText;
 			if(text.Length == 0) text = "Wg";
-			StringFormat sf = Style.StrFormat;
-			sf.FormatFlags &= ~StringFormatFlags.NoWrap;
-			SizeF size = cache.Graphics.MeasureString(text, Style.Font, Math.Max(1, width - 2 * BorderWidth), sf);
-			return (int)Math.Ceiling(size.Height) + 2 * BorderWidth + 2;
+			SizeF size = cache.Graphics.MeasureString(text, Style.Font, Math.Max(1, width), TextFormat);
+			return (int)Math.Ceiling(size.Height) + 2;
 		}
 	}
 
