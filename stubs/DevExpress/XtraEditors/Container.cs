@@ -147,15 +147,17 @@ namespace DevExpress.XtraEditors.Container {
 			BaseEdit editor = item.CreateEditor();
 			editor.Bounds = args.Bounds;
 			editor.ApplyStyle(args.Style);
-			editor.EditValue = args.EditValue;
-			editor.IsModified = false;
-			editor.EditValueChanged += new EventHandler(OnEditorValueChanged);
-			editor.GotFocus += new EventHandler(OnEditorGotFocus);
-			editor.LostFocus += new EventHandler(OnEditorLostFocus);
 			activeEditor = editor;
 			BeginLockFocus();
 			try {
+				// The value is set once the inner control exists, so that making its window does
+				// not count as an edit.
 				owner.Controls.Add(editor);
+				editor.EditValue = args.EditValue;
+				editor.IsModified = false;
+				editor.EditValueChanged += new EventHandler(OnEditorValueChanged);
+				editor.GotFocus += new EventHandler(OnEditorGotFocus);
+				editor.LostFocus += new EventHandler(OnEditorLostFocus);
 				editor.Focus();
 			}
 			finally {
