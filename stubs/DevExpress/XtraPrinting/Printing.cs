@@ -95,11 +95,8 @@ namespace DevExpress.XtraPrinting {
 		public int BrickCount { get { return graph == null ? 0 : graph.bricks.Count; } }
 
 		public void CreateDocument(IBasePrintable printable) {
-			Rectangle m = printDocument.DefaultPageSettings.Bounds;
-			Margins margins = printDocument.DefaultPageSettings.Margins;
-			float width = GraphicsUnitConverter.Convert(m.Width - margins.Left - margins.Right, GraphicsUnit.Display, GraphicsUnit.Document);
-			float height = GraphicsUnitConverter.Convert(m.Height - margins.Top - margins.Bottom, GraphicsUnit.Display, GraphicsUnit.Document);
-			graph = new BrickGraphics(new SizeF(width, height));
+			// A Letter page less half-inch margins, in document units.
+			graph = new BrickGraphics(new SizeF(7.5f * 300, 10f * 300));
 			printable.Initialize(this, this);
 			foreach(string area in areas) {
 				graph.offsetY = graph.areaBottom;
