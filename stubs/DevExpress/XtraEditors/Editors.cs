@@ -407,6 +407,17 @@ namespace DevExpress.XtraEditors {
 		void OnComboTextChanged(object sender, EventArgs e) {
 			SetValueFromInner(combo.Text);
 		}
+		/// <summary>
+		/// While the list is open, the arrows, Enter and Escape work the list and are not shown
+		/// to the container.
+		/// </summary>
+		protected override bool ProcessKeyPreview(ref Message m) {
+			if(combo.DroppedDown && m.Msg == 0x100) {
+				Keys key = (Keys)(int)m.WParam & Keys.KeyCode;
+				if(key == Keys.Up || key == Keys.Down || key == Keys.Enter || key == Keys.Escape) return false;
+			}
+			return base.ProcessKeyPreview(ref m);
+		}
 		void OnComboDropDown(object sender, EventArgs e) {
 			Properties.RaiseButtonPressed(this, new ButtonPressedEventArgs(new EditorButton(ButtonPredefines.Combo)));
 			if(!Properties.RaiseQueryPopUp(this)) combo.DroppedDown = false;
