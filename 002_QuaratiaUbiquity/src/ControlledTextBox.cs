@@ -33,15 +33,15 @@ namespace Quaratia.Ubiquity
 		{
 		}
 
-		private static HorizontalAlignment GetStringAlignment( StringAlignment s ){
+		private static System.Windows.Forms.HorizontalAlignment GetStringAlignment( StringAlignment s ){
 			switch( s ){
 			
 				case StringAlignment.Near:
-					return HorizontalAlignment.Left;
+					return System.Windows.Forms.HorizontalAlignment.Left;
 				case StringAlignment.Center:
-					return HorizontalAlignment.Center;
+					return System.Windows.Forms.HorizontalAlignment.Center;
 				case StringAlignment.Far:
-					return HorizontalAlignment.Right;
+					return System.Windows.Forms.HorizontalAlignment.Right;
 				default:
 					throw new InvalidOperationException("never will get here");
 			}

@@ -32,6 +32,7 @@ namespace Quaratia.Ubiquity
 		AllVerticalAlign		= VerticalAlignTop | VerticalAlignMiddle | VerticalAlignBottom,
 		BorderColor				= 32768,
 		BorderWidth				= 65536,
+		Editable				= 131072,
 		/// <summary>
 		/// This mask covers bits 0 to 19, which is more than the named bits use, so All may contain
 		/// bits with no name.

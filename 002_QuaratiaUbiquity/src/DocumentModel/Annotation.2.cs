@@ -1,8 +1,6 @@
 using Quaratia.Ubiquity;
 using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.DocumentModel.Edit;
-using Quaratia.Ubiquity.FormLibrary;
-using Quaratia.Ubiquity.Helpers;
 
 namespace Quaratia.Ubiquity.DocumentModel
 {

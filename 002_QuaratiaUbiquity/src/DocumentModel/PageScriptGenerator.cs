@@ -1,9 +1,7 @@
 using System;
 using System.Collections;
 using System.Xml;
-using Annotations=Quaratia.Ubiquity.DocumentModel.Annotations;
 using System.Reflection;
-using Utilities;
 using Quaratia.Ubiquity.DocumentModel.DiagramEditor;
 
 namespace Quaratia.Ubiquity.DocumentModel {

@@ -1,9 +1,6 @@
-using Win32Wrapper;
 
 using Quaratia.Ubiquity;
 using Quaratia.Ubiquity.Collections;
-using Quaratia.Ubiquity.Helpers;
-using Quaratia.Ubiquity.Validation;
 
 namespace Quaratia.Ubiquity.DocumentModel
 {

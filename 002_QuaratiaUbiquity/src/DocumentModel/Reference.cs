@@ -1,6 +1,5 @@
 using System;
 using Quaratia.Ubiquity.DocumentModel.Saving;
-using Tasks=Quaratia.Ubiquity.DocumentModel.Tasks;
 
 namespace Quaratia.Ubiquity.DocumentModel
 {

@@ -2,7 +2,6 @@ using System;
 
 
 using Quaratia.Ubiquity.DocumentModel.Edit;
-using Quaratia.Ubiquity.DocumentModel.Tracker;
 
 namespace Quaratia.Ubiquity.DocumentModel
 {

@@ -3,7 +3,6 @@ using System.Drawing;
 using System.Windows.Forms;
 using Quaratia.Ubiquity.Collections;
 using Quaratia.Ubiquity.Drawing;
-using Quaratia.Ubiquity.Math;
 using Quaratia.Ubiquity.DocumentModel.Saving;
 
 namespace Quaratia.Ubiquity.DocumentModel
@@ -182,9 +181,9 @@ namespace Quaratia.Ubiquity.DocumentModel
 			SizeF ret = SizeF.Empty;
 			// The single-axis flags are tested first; any diagonal flag set later replaces that
 			// result.
-			if((freedom & ResizeBoxMovementFreedom.Left) > 0)
+			if((freedom & ResizeBoxMovementFreedom.LeftRight) > 0)
 				ret.Width = offset.Width;
-			if((freedom & ResizeBoxMovementFreedom.Up) > 0)
+			if((freedom & ResizeBoxMovementFreedom.UpDown) > 0)
 				ret.Height = offset.Height;
 			if((freedom & ResizeBoxMovementFreedom.UpLeft) > 0)
 				ret = GetDiagonalOffset(offset, _Collection[ResizeBoxPosition.TopLeft], _Collection[ResizeBoxPosition.BottomRight], true);

@@ -1,6 +1,4 @@
 using System;
-using Quaratia.Ubiquity.Expressions;
-using Quaratia.Ubiquity.Event;
 
 namespace Quaratia.Ubiquity.DocumentModel {
 	public sealed class Tree : Node {

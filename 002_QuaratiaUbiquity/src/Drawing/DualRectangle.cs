@@ -143,7 +143,7 @@ namespace Quaratia.Ubiquity.Drawing
 		/// Converts a DualRectangle into a Rectangle in a lossy fashion.
 		/// </summary>
 		/// <param name="r">The DualRectangle to convert.</param>
-		public static explicit operator Rectangle(DualRectangle r) {
+		public static implicit operator Rectangle(DualRectangle r) {
 			// convert the dual to a regular rectangle; do this lossely
 			Point p = new Point((int)Math.Floor(r.X),(int)Math.Floor(r.Y));
 			// ceiling width and height...

@@ -1,8 +1,8 @@
 using System;
 using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.DocumentModel.Saving;
-using Quaratia.Ubiquity.DocumentModel.Saving.DocumentSavingContext;
-using Quaratia.Ubiquity.DocumentModel.Saving.DocumentLoadingContext;
+using static Quaratia.Ubiquity.DocumentModel.Saving.DocumentSavingContext;
+using static Quaratia.Ubiquity.DocumentModel.Saving.DocumentLoadingContext;
 
 namespace Quaratia.Ubiquity.Libraries {
 	/// <summary>

@@ -3,8 +3,8 @@ using System.Drawing;
 using System.Windows.Forms;
 using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.DocumentModel.Saving;
-using Quaratia.Ubiquity.DocumentModel.Saving.DocumentSavingContext;
-using Quaratia.Ubiquity.DocumentModel.Saving.DocumentLoadingContext;
+using static Quaratia.Ubiquity.DocumentModel.Saving.DocumentSavingContext;
+using static Quaratia.Ubiquity.DocumentModel.Saving.DocumentLoadingContext;
 
 namespace Quaratia.Ubiquity.Libraries
 {

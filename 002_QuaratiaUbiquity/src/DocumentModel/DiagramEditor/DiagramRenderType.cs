@@ -6,6 +6,8 @@ namespace Quaratia.Ubiquity.DocumentModel.DiagramEditor
 	public enum DiagramRenderType
 	{
 		Graphics,
-		Html
+		Html,
+		Gdi = Graphics,
+		Editor = Graphics
 	}
 }

@@ -1,5 +1,4 @@
 using System;
-using Quaratia.Ubiquity.DocumentModel.GraphicsProviders;
 using Quaratia.Ubiquity.DocumentModel.Objects;
 using Quaratia.Ubiquity.Drawing;
 

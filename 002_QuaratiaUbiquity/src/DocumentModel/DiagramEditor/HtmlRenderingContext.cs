@@ -1,7 +1,6 @@
 using System;
 using System.Collections;
 using System.Text;
-using Quaratia.Ubiquity.DocumentModel.GraphicsProviders;
 using Quaratia.Ubiquity.DocumentModel.Objects;
 using Quaratia.Ubiquity.Drawing;
 

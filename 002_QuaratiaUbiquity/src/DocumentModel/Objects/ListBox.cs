@@ -6,7 +6,6 @@ using System.Drawing.Imaging;
 using Quaratia.Ubiquity.Drawing;
 using Quaratia.Ubiquity.DocumentModel.DiagramEditor;
 using Quaratia.Ubiquity.DocumentModel.Edit;
-using Quaratia.Ubiquity.DocumentModel.Objects.Management;
 using Quaratia.Ubiquity.DocumentModel.Saving;
 using System.Collections;
 using System.Net;

@@ -3,8 +3,6 @@ using System.Drawing;
 using System.Drawing.Text;
 using Quaratia.Ubiquity.Drawing;
 using Quaratia.Ubiquity.DocumentModel.DiagramEditor;
-using Quaratia.Ubiquity.DocumentModel.Objects.Management;
-using Quaratia.Ubiquity.DocumentModel.Objects.HtmlBuilding;
 
 namespace Quaratia.Ubiquity.DocumentModel.Objects
 {

@@ -7,8 +7,6 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using Quaratia.Ubiquity.Libraries;
 using Quaratia.Ubiquity.DocumentModel.DiagramEditor;
-using Quaratia.Ubiquity.DocumentModel.Objects.Management;
-using Quaratia.Ubiquity.DocumentModel.Objects.HtmlBuilding;
 
 using Quaratia.Ubiquity.DocumentModel.Objects;
 

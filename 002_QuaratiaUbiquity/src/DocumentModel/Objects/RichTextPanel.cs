@@ -7,7 +7,6 @@ using System.Windows.Forms;
 using Quaratia.Ubiquity.DocumentModel.Saving;
 using Quaratia.Ubiquity.DocumentModel.Edit;
 using Quaratia.Ubiquity.DocumentModel.DiagramEditor;
-using Quaratia.Ubiquity.DocumentModel.Misc;
 using Quaratia.Ubiquity.Drawing;
 using Quaratia.Ubiquity.RichText;
 

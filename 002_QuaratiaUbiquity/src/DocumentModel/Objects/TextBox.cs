@@ -5,7 +5,6 @@ using System.Text   ;
 using System.Windows.Forms;
 using Quaratia.Ubiquity.DocumentModel.Saving;
 using Quaratia.Ubiquity.DocumentModel.Edit;
-using Quaratia.Ubiquity.DocumentModel.Visitor;
 using Quaratia.Ubiquity.DocumentModel.DiagramEditor;
 using Quaratia.Ubiquity.Drawing;
 

@@ -2,7 +2,6 @@ namespace Quaratia.Ubiquity.DocumentModel.Saving
 {
 	using System;
 	using System.Collections;
-	using Quaratia.Ubiquity.DocumentModel.Files;
 
 	/// <summary>
 	/// This abstract class represents a <see cref="DocumentPersistenceContext"/> in which data is being
@@ -72,7 +71,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Saving
 
 			// The type name, not the position, marks the document, so the document may appear
 			// anywhere in the object list.
-			if (typeName.Equals(DesignDocument.TypeName))
+			if (typeName.Equals("Quaratia:DesignDocument"))
 			{
 				if (_DocumentObjectLoadingContext != null)
 					throw new System.InvalidOperationException("There can only be one design document in a document file.");
@@ -120,113 +119,116 @@ namespace Quaratia.Ubiquity.DocumentModel.Saving
 			{
 				PersistableObject rval;
 			
-				// The stored type name must match one of these TypeName constants exactly. A new
+				// The stored type name must match exactly one of these strings, each the TypeName of its class. A new
 				// persistable type needs a case here, or any file containing it fails to load.
 				switch (_TypeName)
 				{
-					case DesignDocument.TypeName:
+					case "Quaratia:DesignDocument":
 						// Only the document is built without a document argument; doc is null on
 						// this call.
 						rval = new DesignDocument(_UniqueIdentifier);
 						break;
-					case Sitemap.TypeName:
+					case "Quaratia:Sitemap":
 						rval = new Sitemap(doc, _UniqueIdentifier);
 						break;
-					case Page.TypeName:
+					case "Quaratia:Page":
 						rval = new Page(doc, _UniqueIdentifier);
 						break;
-					case Diagram.TypeName:
+					case "Quaratia:Diagram":
 						rval = new Diagram(doc, _UniqueIdentifier);
 						break;
-					case Node.TypeName:
+					case "Quaratia:Node":
 						rval = new Node(doc, _UniqueIdentifier);
 						break;
-					case Tree.TypeName:
+					case "Quaratia:Tree":
 						rval = new Tree(doc, _UniqueIdentifier);
 						break;
-					case ResizeBox.TypeName:
+					case "Quaratia:ResizeBox":
 						rval = new ResizeBox(doc, _UniqueIdentifier);
 						break;
-					case Annotation.TypeName:
+					case "Quaratia:Annotation":
 						rval = new Annotation(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.DocumentModel.Objects.Checkbox.TypeName:
+					case "Quaratia:DiagramObject:Checkbox":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.Checkbox(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.DocumentModel.Objects.TextBox.TypeName:
+					case "Quaratia:DiagramObject:TextBox":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.TextBox(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.DocumentModel.Objects.Button.TypeName:
+					case "Quaratia:DiagramObject:Button":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.Button(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.DocumentModel.Objects.ListBox.TypeName:
+					case "Quaratia:DiagramObject:ListBox":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.ListBox(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.DocumentModel.Objects.ComboBox.TypeName:
+					case "Quaratia:DiagramObject:ComboBox":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.ComboBox(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.DocumentModel.Objects.ImageBox.TypeName:
+					case "Quaratia:DiagramObject:ImageBox":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.ImageBox(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.DocumentModel.Objects.RadioButton.TypeName:
+					case "Quaratia:DiagramObject:RadioButton":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.RadioButton(doc, _UniqueIdentifier);
 						break;			
-					case Quaratia.Ubiquity.DocumentModel.Objects.RichTextPanel.TypeName:
+					case "Quaratia:DiagramObject:RichTextPanel":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.RichTextPanel(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.DocumentModel.Objects.Hyperlink.TypeName:
+					case "Quaratia:DiagramObject:Hyperlink":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.Hyperlink(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.DocumentModel.Objects.TextArea.TypeName:
+					case "Quaratia:DiagramObject:TextArea":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.TextArea(doc, _UniqueIdentifier);
 						break;			
-					case Quaratia.Ubiquity.DocumentModel.Objects.RectangleObject.TypeName:
+					case "Quaratia:DiagramObject:Rectangle":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.RectangleObject(doc, _UniqueIdentifier);
 						break;
-					case PropertyName.TypeName:
+					case "Quaratia:PropertyName":
 						rval = new PropertyName(doc, _UniqueIdentifier);
 						break;
-					case DocumentPropertyKeyItem.TypeName:
+					case "Quaratia:PropertyKeyItem":
 						rval = new DocumentPropertyKeyItem(doc, _UniqueIdentifier);
 						break;
-					case DocumentPropertyKey.TypeName:
+					case "Quaratia:PropertyKey":
 						rval = new DocumentPropertyKey(doc, _UniqueIdentifier);
 						break;			
-					case Link.TypeName:
+					case "Quaratia:Link":
 						rval = new Link(doc, _UniqueIdentifier);
 						break;
-					case Target.TypeName:
+					case "Quaratia:Target":
 						rval = new Target(doc, _UniqueIdentifier);
 						break;
-					case Prototype.TypeName:
+					case "Quaratia:Prototype":
 						rval = new Prototype(doc, _UniqueIdentifier);
 						break;
-					case Report.TypeName:
+					case "Quaratia:Report":
 						rval = new Report(doc, _UniqueIdentifier);
 						break;
-					case SelectObject.TypeName:
+					case "Quaratia:SelectObject":
 						rval = new SelectObject(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.Libraries.Library.TypeName:
+					case "Quaratia:Library":
 						rval = new Quaratia.Ubiquity.Libraries.Library(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.Libraries.ReferenceLibraryElement.TypeName:
+					case "Quaratia:ReferenceLibraryElement":
 						rval = new Quaratia.Ubiquity.Libraries.ReferenceLibraryElement(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.Libraries.TemplateLibraryElement.TypeName:
+					case "Quaratia:TemplateLibraryElement":
 						rval = new Quaratia.Ubiquity.Libraries.TemplateLibraryElement(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.Libraries.DiagramLibraryElement.TypeName:
+					case "Quaratia:DiagramLibraryElement":
 						rval = new Quaratia.Ubiquity.Libraries.DiagramLibraryElement(doc, _UniqueIdentifier);
 						break;		
-					case Reference.TypeName:
+					case "Quaratia:Reference":
 						rval = new Reference(doc, _UniqueIdentifier);
 						break;
-					case Template.TypeName:
+					case "Quaratia:Template":
 						rval = new Template(doc, _UniqueIdentifier);
 						break;
-					case Quaratia.Ubiquity.DocumentModel.Objects.ReferenceDiagramObject.TypeName:
+					case "Quaratia:DiagramObject:Reference":
 						rval = new Quaratia.Ubiquity.DocumentModel.Objects.ReferenceDiagramObject(doc, _UniqueIdentifier);
+						break;
+					case "Quaratia:DiagramObject:Template":
+						rval = new Quaratia.Ubiquity.DocumentModel.Objects.TemplateDiagramObject(null, doc, _UniqueIdentifier);
 						break;
 					default:
 						throw new InvalidOperationException("Unrecognized Type");

@@ -2,7 +2,6 @@ namespace Quaratia.Ubiquity.DocumentModel.Saving
 {
 	using System;
 	using System.Collections;
-	using Quaratia.Ubiquity.DocumentModel.Files;
 
 	/// <summary>
 	/// This abstract class represents a <see cref="DocumentPersistenceContext"/> in which data is being saved.

@@ -4,20 +4,11 @@ using System.Net.Mime;
 
 using Quaratia.Ubiquity;
 using Quaratia.Ubiquity.Collections;
-using Quaratia.Ubiquity.Configuration;
 using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.DocumentModel.DiagramEditor;
 using Quaratia.Ubiquity.DocumentModel.Edit;
-using Quaratia.Ubiquity.ErrorSystem;
-using Quaratia.Ubiquity.FormLibrary;
-using Quaratia.Ubiquity.Helpers;
-using Quaratia.Ubiquity.Input;
 using Quaratia.Ubiquity.Libraries;
-using Quaratia.Ubiquity.Xml;
-using Quaratia.Ubiquity.Options;
-using Quaratia.Ubiquity.DiagramEditor;
 
-using Win32Wrapper;
 
 using MouseButtons = System.Windows.Forms.MouseButtons;
 using Cursor = System.Windows.Forms.Cursor;

@@ -2,7 +2,6 @@ namespace Quaratia.Ubiquity.DocumentModel.Saving
 {
 	using System;
 	using System.Xml;
-	using Quaratia.Ubiquity.DocumentModel.Files;
 
 	/// <summary>
 	/// A <see cref="DocumentSavingContext"/> which uses and <see cref="XmlDocument"/> as the outlet
