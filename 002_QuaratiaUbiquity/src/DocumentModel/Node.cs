@@ -330,9 +330,13 @@ namespace Quaratia.Ubiquity.DocumentModel
 			}
 		}
 			
+		/// <summary>
+		/// The copy is detached but belongs to this node's tree, so it can be inserted there.
+		/// </summary>
 		public virtual Node DeepCopy()
 		{
-			Node newNode = new Node(ContainingDocument);
+			Node newNode = new Node(ContainingDocument, Guid.NewGuid());
+			newNode._Tree = _Tree;
 
 			DeepCopyNodeHelper(this, newNode);
 			return newNode;

@@ -12,7 +12,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 		}
 		/// <summary>
 		/// A new reference gets a fresh identifier. The id-taking constructor leaves it empty until
-		/// it is set elsewhere.
+		/// Load reads it.
 		/// </summary>
 		public Reference(PersistableDocument doc) : base(false, doc)
 		{
@@ -48,6 +48,12 @@ namespace Quaratia.Ubiquity.DocumentModel
 			base.Save(ctx);
 			// Saved as a string, in Guid.ToString's default hyphenated format.
 			ctx.SaveEntry("reference-identifier", new Scalar(_ReferenceIdentifier.ToString(), ctx.DocumentContext));
+		}
+
+		public override void Load(DocumentLoadingContext.ObjectLoadingContext ctx)
+		{
+			base.Load(ctx);
+			_ReferenceIdentifier = new Guid((string) ((Scalar) ctx.GetEntry("reference-identifier")).Value);
 		}
 	}
 }

@@ -443,7 +443,6 @@ namespace Quaratia.Ubiquity.DocumentModel.Edit
 			Hashtable rollbackInfo = (Hashtable) _RollbackInfo;
 			Diagram.ObjectsToGroupId = (Hashtable) rollbackInfo["ObjectsToGroupId"];
 			Diagram.GroupIdToObjects = (Hashtable) rollbackInfo["GroupIdToObjects"];
-			Console.Write("here");
 		}
 
 		private void CommitUngroup()

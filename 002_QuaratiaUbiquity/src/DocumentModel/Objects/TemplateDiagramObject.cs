@@ -28,7 +28,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 			set { _ContainedReference = value; }
 		}
 
-		public override string TypeName	{ get { return "Quaratia:DiagramObject:Reference"; } }
+		public override string TypeName	{ get { return "Quaratia:DiagramObject:Template"; } }
 
 
 		public override void Save( DocumentSavingContext.ObjectSavingContext ctx )
