@@ -9,8 +9,10 @@ namespace Word
 	[ProgId("Word.Application")]
 	public class Application
 	{
-		// Text of the last Copy, kept here and not on the system clipboard.
+		// Text of the last Copy, and the styles of its paragraphs, kept here and not on the system
+		// clipboard.
 		internal string Clipboard = "";
+		internal List<string> ClipboardStyles = new List<string>();
 
 		public Application()
 		{

@@ -48,13 +48,17 @@ namespace Word
 			return start;
 		}
 
-		internal void Insert(int position, string text)
+		// Nothing goes after the final paragraph mark: text for there goes before it. Returns where
+		// the text went.
+		internal int Insert(int position, string text)
 		{
+			position = Math.Min(position, Text.Length - 1);
 			int p = Count('\r', 0, position);
 			foreach (char c in text)
 				if (c == '\r')
 					Paragraphs.Insert(p, Paragraphs[p].Clone());
 			Text.Insert(position, text);
+			return position;
 		}
 
 		internal void InsertObject(int position, object o)
@@ -118,8 +122,7 @@ namespace Word
 		{
 			if (string.IsNullOrEmpty(Text))
 				return;
-			Story.Insert(End, Text);
-			End += Text.Length;
+			End = Story.Insert(End, Text) + Text.Length;
 		}
 
 		public void InsertBefore(string Text)
@@ -152,17 +155,30 @@ namespace Word
 			End = Start + 1;
 		}
 
+		// The text and the styles of its paragraphs.
 		public void Copy()
 		{
-			Story.Document.Application.Clipboard = Story.Text.ToString(Start, End - Start).Replace(Story.ObjectMark.ToString(), "");
+			Application application = Story.Document.Application;
+			application.Clipboard = Story.Text.ToString(Start, End - Start).Replace(Story.ObjectMark.ToString(), "");
+			application.ClipboardStyles.Clear();
+			int first = Story.Paragraphs.IndexOf(Story.ParagraphAt(Start));
+			for (int i = 0; i < Story.Count('\r', Start, End); i++)
+				application.ClipboardStyles.Add(Story.Paragraphs[first + i].StyleName);
 		}
 
+		// Each pasted paragraph keeps the style it was copied with.
 		public void Paste()
 		{
+			Application application = Story.Document.Application;
 			Story.Delete(Start, End);
-			string text = Story.Document.Application.Clipboard;
-			Story.Insert(Start, text);
-			End = Start + text.Length;
+			Start = Story.Insert(Start, application.Clipboard);
+			End = Start + application.Clipboard.Length;
+			int first = Story.Paragraphs.IndexOf(Story.ParagraphAt(Start));
+			for (int i = 0; i < application.ClipboardStyles.Count; i++)
+			{
+				Story.Paragraphs[first + i].StyleName = application.ClipboardStyles[i];
+				Story.Paragraphs[first + i].List = null;
+			}
 		}
 
 		// Only wdCell is moved by: to the start of the next cell, row by row. Returns the cells moved.
