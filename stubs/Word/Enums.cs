@@ -35,7 +35,6 @@ namespace Word
 
 	public enum WdParagraphAlignment
 	{
-		wdAlignParagraphLeft = 0,
 		wdAlignParagraphCenter = 1
 	}
 
