@@ -130,11 +130,9 @@ namespace Word
 				int depth = 0;
 				if (paragraph.List != null)
 				{
-					depth = content.Replace("\f", "").Length - content.Replace("\f", "").TrimStart('\t').Length + 1;
-					content = content.Replace("\t", "");
+					depth = content.Length - content.TrimStart('\t').Length + 1;
+					content = content.TrimStart('\t');
 				}
-				if (content.Contains("\f"))
-					depth = 0;
 				for (; lists > depth; lists--)
 					_Html.Append("</ol>\n");
 				for (int i = content.Length - content.Replace("\f", "").Length; i > 0; i--)
