@@ -120,7 +120,7 @@ namespace Quaratia.Ubiquity.Drawing
 			// Under rotation or shear the other corners are ignored, and a mirrored transform
 			// yields a negative width or height. For example, scale 2 then offset (10,0) maps
 			// (1,1,3,4) to corners (12,2) and (18,10), giving (12,2,6,8).
-			gfx.TransformPoints(dest,src,points);
+			TransformPoints(dest,src,points,gfx);
 			// now return a new rectangle with the transformed corners
 			return new DualRectangle(points[0],new SizeF(points[1].X - points[0].X, points[1].Y - points[0].Y));
 		}
@@ -142,7 +142,7 @@ namespace Quaratia.Ubiquity.Drawing
 			// Subtracting the mapped origin cancels the translation and leaves only the scale.
 			// With scale 2 and offset (10,20), (0,0) maps to (10,20) and (3,4) maps to (16,28), so
 			// the size becomes (6,8).
-			gfx.TransformPoints(dest,src,points);
+			TransformPoints(dest,src,points,gfx);
 			// now return a new size with the transformed poitns
 			return new DualSize(points[1].X - points[0].X, points[1].Y - points[0].Y);
 		}
@@ -160,9 +160,39 @@ namespace Quaratia.Ubiquity.Drawing
 			PointF[] points = new PointF[] {
 											point
 										   };
-			gfx.TransformPoints(dest,src,points);
+			TransformPoints(dest,src,points,gfx);
 			// The PointF converts implicitly to a DualPoint.
 			return points[0];
+		}
+
+		/// <summary>
+		/// Transforms points from src to dest space, as Graphics.TransformPoints does; libgdiplus under
+		/// Mono leaves the points unchanged, so the mapping is built from the world transform and the page
+		/// unit and scale.
+		/// </summary>
+		public static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
+			Matrix m = ToDevice(src, gfx);
+			Matrix back = ToDevice(dest, gfx);
+			back.Invert();
+			m.Multiply(back, MatrixOrder.Append);
+			m.TransformPoints(points);
+		}
+
+		static Matrix ToDevice(CoordinateSpace space, Graphics gfx) {
+			Matrix m = space == CoordinateSpace.World ? gfx.Transform : new Matrix();
+			if (space == CoordinateSpace.Device)
+				return m;
+			float perInch;
+			switch (gfx.PageUnit) {
+				case GraphicsUnit.Inch: perInch = 1; break;
+				case GraphicsUnit.Point: perInch = 72; break;
+				case GraphicsUnit.Document: perInch = 300; break;
+				case GraphicsUnit.Millimeter: perInch = 25.4f; break;
+				default: perInch = 0; break;
+			}
+			float sx = perInch == 0 ? 1 : gfx.DpiX / perInch, sy = perInch == 0 ? 1 : gfx.DpiY / perInch;
+			m.Scale(sx * gfx.PageScale, sy * gfx.PageScale, MatrixOrder.Append);
+			return m;
 		}
 
 		/// <summary>
