@@ -328,7 +328,8 @@ namespace Quaratia.Ubiquity.DocumentModel
 
 		/// <summary>
 		/// Renders the template's objects, masked as fixed when the context asks for it, then the
-		/// diagram's own objects, then the footnote numbers when ShowFootnotes is set.
+		/// diagram's own objects, then the footnote numbers when ShowFootnotes is set. For HTML,
+		/// each object is made the context's current object before it renders.
 		/// </summary>
 		public void Render(DiagramRenderingContext ctx)
 		{
@@ -337,15 +338,22 @@ namespace Quaratia.Ubiquity.DocumentModel
 				bool templateMode = ctx.TemplateMode;
 				ctx.TemplateMode = true;
 				foreach (DiagramObject obj in _ActiveTemplate.Diagram.DiagramObjects)
-					obj.Render(ctx);
+					RenderObject(obj, ctx);
 				ctx.TemplateMode = templateMode;
 			}
 
 			foreach (DiagramObject obj in _DiagramObjects)
-				obj.Render(ctx);
+				RenderObject(obj, ctx);
 
 			if (_ShowFootnotes && ctx.Type == DiagramRenderType.Graphics)
 				RenderFootnotes((Graphics) ctx.Context);
+		}
+
+		private static void RenderObject(DiagramObject obj, DiagramRenderingContext ctx)
+		{
+			if (ctx.Type == DiagramRenderType.Html)
+				((HtmlRenderingContext) ctx.Context).CurrentObject = obj;
+			obj.Render(ctx);
 		}
 
 		/// <summary>
@@ -394,7 +402,6 @@ namespace Quaratia.Ubiquity.DocumentModel
 			using (Graphics gfx = Graphics.FromImage(bitmap))
 			{
 				gfx.Clear(Color.White);
-				gfx.SmoothingMode = SmoothingMode.AntiAlias;
 				gfx.PageUnit = GraphicsUnit.Inch;
 				gfx.TranslateTransform(-area.X, -area.Y);
 				if (!includeTemplate)

@@ -402,9 +402,10 @@ namespace Quaratia.Ubiquity.DocumentModel
 			string[] files = Directory.GetFiles(_ResourcesFolder);
 			foreach(string fileName in files)
 			{
-				// Keeps the leading backslash, so "...\Resources\plus.gif" gives "\plus.gif" and
-				// can be appended to resFolder without a separator.
-				string shortFileName = fileName.Substring(fileName.LastIndexOf("\\"), fileName.Length - fileName.LastIndexOf("\\"));
+				// A leading backslash goes before the name, so "...\Resources\plus.gif" gives
+				// "\plus.gif" and can be appended to resFolder. The name is cut by GetFileName,
+				// since the listed paths use the platform's separator.
+				string shortFileName = "\\" + Path.GetFileName(fileName);
 				File.Copy(fileName, resFolder + shortFileName, true);
 				// Clears the attributes so a read-only source file does not leave a read-only
 				// copy, which would make the overwrite on the next render throw.

@@ -120,9 +120,43 @@ namespace Quaratia.Ubiquity.Drawing
 			// Under rotation or shear the other corners are ignored, and a mirrored transform
 			// yields a negative width or height. For example, scale 2 then offset (10,0) maps
 			// (1,1,3,4) to corners (12,2) and (18,10), giving (12,2,6,8).
-			gfx.TransformPoints(dest,src,points);
+			TransformPoints(dest,src,points,gfx);
 			// now return a new rectangle with the transformed corners
 			return new DualRectangle(points[0],new SizeF(points[1].X - points[0].X, points[1].Y - points[0].Y));
+		}
+
+		/// <summary>
+		/// Maps points between the coordinate spaces of gfx, as Graphics.TransformPoints does:
+		/// world to page through gfx.Transform, page to device through PageUnit, PageScale and the
+		/// resolution. libgdiplus, which draws for Mono, does not implement TransformPoints.
+		/// </summary>
+		private static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
+			if (dest == src)
+				return;
+			// build the matrix from the lower space up to the higher one, and invert it to go down
+			CoordinateSpace low = (CoordinateSpace)Math.Min((int)dest, (int)src);
+			CoordinateSpace high = (CoordinateSpace)Math.Max((int)dest, (int)src);
+			Matrix m = new Matrix();
+			if (low == CoordinateSpace.World)
+				m.Multiply(gfx.Transform, MatrixOrder.Append);
+			if (high == CoordinateSpace.Device)
+				m.Scale(gfx.PageScale * UnitsToPixels(gfx.PageUnit, gfx.DpiX), gfx.PageScale * UnitsToPixels(gfx.PageUnit, gfx.DpiY), MatrixOrder.Append);
+			if (src == high)
+				m.Invert();
+			m.TransformPoints(points);
+			m.Dispose();
+		}
+		/// <summary>
+		/// The device pixels in one page unit; Display and Pixel units are pixels on screens and bitmaps.
+		/// </summary>
+		private static float UnitsToPixels(GraphicsUnit unit, float dpi) {
+			switch (unit) {
+				case GraphicsUnit.Point: return dpi / 72f;
+				case GraphicsUnit.Inch: return dpi;
+				case GraphicsUnit.Document: return dpi / 300f;
+				case GraphicsUnit.Millimeter: return dpi / 25.4f;
+				default: return 1f;
+			}
 		}
 
 		/// <summary>
@@ -142,7 +176,7 @@ namespace Quaratia.Ubiquity.Drawing
 			// Subtracting the mapped origin cancels the translation and leaves only the scale.
 			// With scale 2 and offset (10,20), (0,0) maps to (10,20) and (3,4) maps to (16,28), so
 			// the size becomes (6,8).
-			gfx.TransformPoints(dest,src,points);
+			TransformPoints(dest,src,points,gfx);
 			// now return a new size with the transformed poitns
 			return new DualSize(points[1].X - points[0].X, points[1].Y - points[0].Y);
 		}
@@ -160,7 +194,7 @@ namespace Quaratia.Ubiquity.Drawing
 			PointF[] points = new PointF[] {
 											point
 										   };
-			gfx.TransformPoints(dest,src,points);
+			TransformPoints(dest,src,points,gfx);
 			// The PointF converts implicitly to a DualPoint.
 			return points[0];
 		}
