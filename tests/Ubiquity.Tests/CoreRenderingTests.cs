@@ -34,6 +34,12 @@ namespace Ubiquity.Tests
 			Assert.Equal(2 * 96 + 1, page.Height);
 			Assert.Equal(Color.Red.ToArgb(), page.GetPixel(24, 96 + 48).ToArgb());
 			Assert.Equal(Color.White.ToArgb(), page.GetPixel(10, 10).ToArgb());
+			using (Graphics gfx = Graphics.FromImage(page))
+			{
+				gfx.PageUnit = GraphicsUnit.Inch;
+				frame.DrawSelectionBorder(gfx);
+			}
+			Assert.Equal(Color.Black.ToArgb(), page.GetPixel(20, 92).ToArgb());
 
 			home.Diagram.ShowFootnotes = true;
 			Bitmap cropped = (Bitmap) home.Diagram.RenderBitmap(true, false);
