@@ -71,6 +71,7 @@ namespace Ubiquity.Tests
 			add.Commit();
 			Assert.Same(add.NewNode, page1.Children[0]);
 			Assert.NotNull(doc.Sitemap.GetPage(add.NewNode));
+			Assert.Equal(1, page1.DeepCopy().NumberChildren);
 
 			TreeEdit move = new TreeEdit(TreeEditType.MoveNode, page3);
 			move.TargetNode = page1;
@@ -132,6 +133,16 @@ namespace Ubiquity.Tests
 			Assert.NotNull(d.ObjectsToGroupId[b]);
 			group.RollBack();
 			Assert.Empty(d.ObjectsToGroupId);
+
+			Hashtable values = new Hashtable();
+			values["Bold"] = true;
+			values["FillColor"] = Color.Red;
+			DiagramObjectEdit format = new DiagramObjectEdit(b, values);
+			format.Commit();
+			Assert.True(b.Bold);
+			Assert.Equal(Color.Red, b.FillColor);
+			format.RollBack();
+			Assert.False(b.Bold);
 
 			DiagramEdit delete = new DiagramEdit(DiagramEditAction.Delete, d, new DiagramObjectCollection(b));
 			delete.Commit();
