@@ -126,6 +126,40 @@ namespace Quaratia.Ubiquity.Drawing
 		}
 
 		/// <summary>
+		/// Maps points between the coordinate spaces of gfx, as Graphics.TransformPoints does:
+		/// world to page through gfx.Transform, page to device through PageUnit, PageScale and the
+		/// resolution. libgdiplus, which draws for Mono, does not implement TransformPoints.
+		/// </summary>
+		public static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
+			if (dest == src)
+				return;
+			// build the matrix from the lower space up to the higher one, and invert it to go down
+			CoordinateSpace low = (CoordinateSpace)Math.Min((int)dest, (int)src);
+			CoordinateSpace high = (CoordinateSpace)Math.Max((int)dest, (int)src);
+			Matrix m = new Matrix();
+			if (low == CoordinateSpace.World)
+				m.Multiply(gfx.Transform, MatrixOrder.Append);
+			if (high == CoordinateSpace.Device)
+				m.Scale(gfx.PageScale * UnitsToPixels(gfx.PageUnit, gfx.DpiX), gfx.PageScale * UnitsToPixels(gfx.PageUnit, gfx.DpiY), MatrixOrder.Append);
+			if (src == high)
+				m.Invert();
+			m.TransformPoints(points);
+			m.Dispose();
+		}
+		/// <summary>
+		/// The device pixels in one page unit; Display and Pixel units are pixels on screens and bitmaps.
+		/// </summary>
+		private static float UnitsToPixels(GraphicsUnit unit, float dpi) {
+			switch (unit) {
+				case GraphicsUnit.Point: return dpi / 72f;
+				case GraphicsUnit.Inch: return dpi;
+				case GraphicsUnit.Document: return dpi / 300f;
+				case GraphicsUnit.Millimeter: return dpi / 25.4f;
+				default: return 1f;
+			}
+		}
+
+		/// <summary>
 		/// Transforms a size from src to dest space.
 		/// </summary>
 		/// <param name="dest">The destination space.</param>
@@ -163,36 +197,6 @@ namespace Quaratia.Ubiquity.Drawing
 			TransformPoints(dest,src,points,gfx);
 			// The PointF converts implicitly to a DualPoint.
 			return points[0];
-		}
-
-		/// <summary>
-		/// Transforms points from src to dest space, as Graphics.TransformPoints does; libgdiplus under
-		/// Mono leaves the points unchanged, so the mapping is built from the world transform and the page
-		/// unit and scale.
-		/// </summary>
-		public static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
-			Matrix m = ToDevice(src, gfx);
-			Matrix back = ToDevice(dest, gfx);
-			back.Invert();
-			m.Multiply(back, MatrixOrder.Append);
-			m.TransformPoints(points);
-		}
-
-		static Matrix ToDevice(CoordinateSpace space, Graphics gfx) {
-			Matrix m = space == CoordinateSpace.World ? gfx.Transform : new Matrix();
-			if (space == CoordinateSpace.Device)
-				return m;
-			float perInch;
-			switch (gfx.PageUnit) {
-				case GraphicsUnit.Inch: perInch = 1; break;
-				case GraphicsUnit.Point: perInch = 72; break;
-				case GraphicsUnit.Document: perInch = 300; break;
-				case GraphicsUnit.Millimeter: perInch = 25.4f; break;
-				default: perInch = 0; break;
-			}
-			float sx = perInch == 0 ? 1 : gfx.DpiX / perInch, sy = perInch == 0 ? 1 : gfx.DpiY / perInch;
-			m.Scale(sx * gfx.PageScale, sy * gfx.PageScale, MatrixOrder.Append);
-			return m;
 		}
 
 		/// <summary>
