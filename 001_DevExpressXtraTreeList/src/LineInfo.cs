@@ -10,6 +10,7 @@ namespace DevExpress.XtraTreeList {
 			Rect = r;
 			Brush = brush;
 		}
+		public LineInfo(int x, int y, int width, int height, Brush brush) : this(new Rectangle(x, y, width, height), brush) {}
 	}
 
 }

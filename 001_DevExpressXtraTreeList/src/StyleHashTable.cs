@@ -1,5 +1,6 @@
 using System;
 using System.Collections;
+using System.ComponentModel.Design.Serialization;
 namespace DevExpress.XtraTreeList {
 	[DesignerSerializer("DevExpress.XtraTreeList.Design.Serializers.ViewStylesCodeDomSerializer, DevExpress.XtraTreeList.Design",
 		 "System.ComponentModel.Design.Serialization.CodeDomSerializer, System.Design")]

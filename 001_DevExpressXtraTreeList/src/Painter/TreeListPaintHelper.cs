@@ -69,7 +69,7 @@ namespace DevExpress.XtraTreeList.Painter {
 		public virtual void DrawFooterCell(CustomDrawFooterCellEventArgs e) {
 			// Cells whose item type is None are left unpainted. Text sits one pixel inside the
 			// painted cell's client area.
-			if(e.ItemType != CellButtonType.None) { 
+			if(e.ItemType != SummaryItemType.None) { 
 				e.Painter.DrawObject(e.ObjectArgs);
 				XPaint.Graphics.DrawString(e.Graphics, e.Text, e.Style.Font, e.Style.ForeBrush, Rectangle.Inflate(e.Painter.GetObjectClientRectangle(e.ObjectArgs), -1, -1), e.Style.StrFormat);
 			}
