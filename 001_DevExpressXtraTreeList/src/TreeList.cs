@@ -191,7 +191,7 @@ namespace DevExpress.XtraTreeList {
             SystemColors.Control, SystemColors.Control, 
             Color.Blue, SystemColors.ControlLightLight, SystemColors.HighlightText,
             SystemColors.WindowText, SystemColors.ControlDark, SystemColors.ControlDark,
-            SystemColors.ControlText, SystemColors.Window, SystemColors.HighlightText,
+            SystemColors.ControlText, SystemColors.WindowText, SystemColors.HighlightText,
             SystemColors.InactiveCaptionText };
         internal static Color DefaultStyleForeColor(string style) {
             return defaultForeColors[CalcDefaultStyleIndex(style)];
@@ -551,12 +551,13 @@ namespace DevExpress.XtraTreeList {
         #endregion
         /// <summary>
         /// Starts from the column's editor, or the default repository editor for the column type,
-        /// and lets the event handler replace it per node.
+        /// and lets the event handler replace it per node; a handler's null keeps the column's.
         /// </summary>
         internal XtraEditors.Repository.RepositoryItem InternalGetCustomNodeCellEdit(Columns.TreeListColumn column, Nodes.TreeListNode node) {
             XtraEditors.Repository.RepositoryItem ri = GetColumnEdit(column);
             XtraTreeList.GetCustomNodeCellEditEventArgs cellEditEvent = new GetCustomNodeCellEditEventArgs(column, node, ri);
             RaiseGetCustomNodeCellEdit(cellEditEvent, ref ri); 
+            if(ri == null) ri = GetColumnEdit(column);
             return ri;
         }
         protected virtual XtraEditors.Repository.RepositoryItem GetColumnEdit(Columns.TreeListColumn column) {

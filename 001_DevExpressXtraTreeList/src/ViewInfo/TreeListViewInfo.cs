@@ -335,9 +335,9 @@ namespace DevExpress.XtraTreeList.ViewInfo {
 				cell.ViewInfo.CalcViewInfo(Graphics, MouseButtons.None, new Point(-1, -1),
 					Rectangle.Inflate(bounds, -CellInfo.CellTextIndent, -CellInfo.CellTextIndent));
 				ri.Cells.Add(cell);
-				if(RC.vlw > 0) ri.AddLineInfo(ci.Bounds.Right - RC.vlw, y, RC.vlw, h + RC.hlw, RC.VertLineStyle.BackBrush);
+				if(RC.vlw > 0) ri.AddLineInfo(ci.Bounds.Right - RC.vlw, y, RC.vlw, h + RC.hlw, RC.VertLineStyle.ForeBrush);
 			}
-			if(RC.hlw > 0) ri.AddLineInfo(left + ri.Indent, y + h, ri.DataRect.Width - ri.Indent, RC.hlw, RC.HorzLineStyle.BackBrush);
+			if(RC.hlw > 0) ri.AddLineInfo(left + ri.Indent, y + h, ri.DataRect.Width - ri.Indent, RC.hlw, RC.HorzLineStyle.ForeBrush);
 			AddTreeLines(ri, left, y, h);
 			if(preview) {
 				ri.PreviewRect = new Rectangle(left + ri.PreviewIndent, y + h + RC.hlw, ri.DataRect.Width - ri.PreviewIndent, RC.previewRowHeight);
