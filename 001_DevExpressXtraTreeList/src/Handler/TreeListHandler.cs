@@ -217,7 +217,12 @@ namespace DevExpress.XtraTreeList.Handler {
 				if(ht.HitInfoType == HitInfoType.Cell && ht.IsEqual(data.downHitTest)) treeList.ShowEditor();
 			}
 		}
+		/// <summary>
+		/// An open editor is posted first: moving the focus lays the rows out again, which would
+		/// close it without its value.
+		/// </summary>
 		void FocusNode(TreeListNode node) {
+			if(treeList.ActiveEditor != null && node != treeList.FocusedNode) treeList.CloseEditor();
 			if(treeList.ActiveEditor == null && !treeList.Focused) treeList.Focus();
 			treeList.FocusedNode = node;
 		}
