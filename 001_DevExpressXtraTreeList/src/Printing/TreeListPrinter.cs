@@ -99,7 +99,7 @@ namespace DevExpress.XtraTreeList.Printing {
 			ArrayList nodes = new ArrayList();
 			CollectNodes(treeList.Nodes, nodes);
 			ViewStyle rowStyle = GetStyle("Row");
-			Pen linePen = new Pen(GetStyle("HorzLine").BackColor);
+			Pen linePen = new Pen(GetStyle("HorzLine").ForeColor);
 			float y = 0, h = ToDocument(printInfo.RowHeight);
 			foreach(TreeListNode node in nodes) {
 				RowInfo ri = new RowInfo();
