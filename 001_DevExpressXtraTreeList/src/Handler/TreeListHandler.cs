@@ -54,6 +54,11 @@ namespace DevExpress.XtraTreeList.Handler {
 			ht.MousePoint = pt;
 			TreeListViewInfo vi = treeList.ViewInfo;
 			ViewRects vr = vi.ViewRects;
+			Form form = treeList.CustomizationForm;
+			if(form != null && form.Visible && form.Bounds.Contains(treeList.PointToScreen(pt))) {
+				ht.HitInfoType = HitInfoType.CustomizationForm;
+				return ht;
+			}
 			if(!vr.Client.Contains(pt)) return ht;
 			if(vr.ColumnPanel.Contains(pt)) {
 				foreach(ColumnInfo ci in vi.ColumnsInfo.Columns) {
@@ -132,6 +137,11 @@ namespace DevExpress.XtraTreeList.Handler {
 			data.downHitTest = ht;
 			data.lastDownPoint = pt;
 			switch(ht.HitInfoType) {
+				case HitInfoType.CustomizationForm:
+					if(treeList.CustomizationForm.PressedColumn == null) break;
+					pressedColumn = treeList.CustomizationForm.PressedColumn;
+					state = TreeListState.ColumnDragging;
+					break;
 				case HitInfoType.ColumnEdge:
 					if(e.Button != MouseButtons.Left) break;
 					treeList.CloseEditor();
@@ -191,6 +201,12 @@ namespace DevExpress.XtraTreeList.Handler {
 				data.sizingLineX = e.X;
 				return;
 			}
+			if(state == TreeListState.ColumnPressed && Math.Abs(e.X - data.lastDownPoint.X) > 4 && pressedColumn.IsOption(ColumnOptions.CanMoved))
+				state = TreeListState.ColumnDragging;
+			if(state == TreeListState.ColumnDragging) {
+				treeList.Cursor = Cursors.Hand;
+				return;
+			}
 			TreeListHitTest ht = GetHitTest(new Point(e.X, e.Y));
 			treeList.Cursor = ht.HitInfoType == HitInfoType.ColumnEdge ? Cursors.VSplit : Cursors.Default;
 			data.mouseHover.CheckMouseHotTrack(ht);
@@ -200,6 +216,16 @@ namespace DevExpress.XtraTreeList.Handler {
 			if(state != TreeListState.Editing) state = TreeListState.Regular;
 			if(old == TreeListState.ColumnSizing) {
 				data.sizingLineX = -1;
+				return;
+			}
+			if(old == TreeListState.ColumnDragging) {
+				TreeListColumn column = pressedColumn;
+				pressedColumn = null;
+				treeList.Cursor = Cursors.Default;
+				// The drag may have started on the customization form, whose list box forwards the
+				// release; the cursor's own position is taken rather than the forwarded one.
+				DropColumn(column, treeList.PointToClient(Control.MousePosition));
+				treeList.RefreshColumnsInfo();
 				return;
 			}
 			if(old == TreeListState.ColumnPressed) {
@@ -216,6 +242,21 @@ namespace DevExpress.XtraTreeList.Handler {
 				TreeListHitTest ht = GetHitTest(new Point(e.X, e.Y));
 				if(ht.HitInfoType == HitInfoType.Cell && ht.IsEqual(data.downHitTest)) treeList.ShowEditor();
 			}
+		}
+		/// <summary>
+		/// Dropped on the header panel the column goes between the headers left and right of the
+		/// point; dropped on the customization form it is hidden, if its options allow.
+		/// </summary>
+		void DropColumn(TreeListColumn column, Point pt) {
+			TreeListHitTest ht = GetHitTest(pt);
+			if(treeList.ViewInfo.ViewRects.ColumnPanel.Contains(pt)) {
+				int index = 0;
+				foreach(ColumnInfo ci in treeList.ViewInfo.ColumnsInfo.Columns)
+					if(ci.Type == ColumnInfo.ColumnInfoType.Column && ci.Column != column && ci.Bounds.Left + ci.Bounds.Width / 2 < pt.X) index++;
+				column.VisibleIndex = index;
+			}
+			else if(ht.HitInfoType == HitInfoType.CustomizationForm && column.IsOption(ColumnOptions.CanMovedToCustomizationForm))
+				column.VisibleIndex = -1;
 		}
 		/// <summary>
 		/// An open editor is posted first: moving the focus lays the rows out again, which would
