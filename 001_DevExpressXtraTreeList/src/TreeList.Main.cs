@@ -377,14 +377,16 @@ namespace DevExpress.XtraTreeList {
 				InternalSetFocusedRowIndex(value);
 			}
 		}
+		/// <summary>
+		/// Setting an index ends editing and moves to the nearest column that can be focused,
+		/// so setting the current index again leaves a column that lost CanFocused.
+		/// </summary>
 		[Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
 		public int FocusedCellIndex {
 			get { return focusedCellIndex; }
 			set {
 				if(VisibleColumns.Count == 0) return;
-				value = Math.Max(0, Math.Min(VisibleColumns.Count - 1, value));
-				if(value == focusedCellIndex) return;
-				InternalSetFocusedCellIndex(value);
+				InternalSetFocusedCellIndex(Math.Max(0, Math.Min(VisibleColumns.Count - 1, value)));
 			}
 		}
 		[Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
