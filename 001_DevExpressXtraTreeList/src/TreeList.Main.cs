@@ -422,6 +422,18 @@ namespace DevExpress.XtraTreeList {
 			base.OnMouseUp(e);
 			handler.OnMouseUp(e);
 		}
+		protected override void OnDragOver(DragEventArgs e) {
+			base.OnDragOver(e);
+			handler.OnDragOver(e);
+		}
+		protected override void OnDragLeave(EventArgs e) {
+			base.OnDragLeave(e);
+			handler.OnDragLeave();
+		}
+		protected override void OnDragDrop(DragEventArgs e) {
+			base.OnDragDrop(e);
+			handler.OnDragDrop(e);
+		}
 		protected override void OnMouseWheel(MouseEventArgs e) {
 			base.OnMouseWheel(e);
 			TopVisibleNodeIndex -= e.Delta / 120 * SystemInformation.MouseWheelScrollLines;

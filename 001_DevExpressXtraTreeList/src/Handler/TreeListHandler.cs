@@ -18,6 +18,7 @@ namespace DevExpress.XtraTreeList.Handler {
 		StateData data;
 		TreeListState state;
 		TreeListColumn pressedColumn;
+		TreeListNode pressedNode;
 		int sizingIndex;
 
 		public TreeListHandler(TreeList treeList) {
@@ -180,6 +181,7 @@ namespace DevExpress.XtraTreeList.Handler {
 				case HitInfoType.Row:
 				case HitInfoType.RowPreview:
 					SelectNode(ht.RowInfo.Node);
+					PressNode(e, ht.RowInfo.Node);
 					break;
 				case HitInfoType.Cell:
 					SelectNode(ht.RowInfo.Node);
@@ -188,6 +190,7 @@ namespace DevExpress.XtraTreeList.Handler {
 					if(e.Button == MouseButtons.Left && treeList.FocusedColumn == ht.ColumnInfo.Column &&
 						!treeList.IsSetOption(BehaviorOptionsFlags.MouseUpEditorActivation))
 						treeList.ShowEditor();
+					if(treeList.ActiveEditor == null) PressNode(e, ht.RowInfo.Node);
 					break;
 			}
 		}
@@ -199,6 +202,11 @@ namespace DevExpress.XtraTreeList.Handler {
 				for(int i = 0; i < sizingIndex; i++) left += treeList.VisibleColumns[i].VisibleWidth;
 				treeList.ResizeThe(sizingIndex, delta, treeList.ClientWidth - treeList.ViewInfo.ViewRects.IndicatorWidth - left);
 				data.sizingLineX = e.X;
+				return;
+			}
+			if(state == TreeListState.NodePressed) {
+				Size drag = SystemInformation.DragSize;
+				if(Math.Abs(e.X - data.lastDownPoint.X) > drag.Width / 2 || Math.Abs(e.Y - data.lastDownPoint.Y) > drag.Height / 2) DragNode();
 				return;
 			}
 			if(state == TreeListState.ColumnPressed && Math.Abs(e.X - data.lastDownPoint.X) > 4 && pressedColumn.IsOption(ColumnOptions.CanMoved))
@@ -214,6 +222,7 @@ namespace DevExpress.XtraTreeList.Handler {
 		public void OnMouseUp(MouseEventArgs e) {
 			TreeListState old = state;
 			if(state != TreeListState.Editing) state = TreeListState.Regular;
+			pressedNode = null;
 			if(old == TreeListState.ColumnSizing) {
 				data.sizingLineX = -1;
 				return;
@@ -302,6 +311,112 @@ namespace DevExpress.XtraTreeList.Handler {
 			if(data.footerMenu == null) data.footerMenu = new TreeListFooterMenu();
 			data.footerMenu.InitMenu(column, true);
 			treeList.DoShowTreeListMenu(data.footerMenu, pt);
+		}
+		#endregion
+
+		#region node dragging
+		/// <summary>
+		/// A left press on the focused node may start dragging it, when nodes can be dragged.
+		/// </summary>
+		void PressNode(MouseEventArgs e, TreeListNode node) {
+			if(e.Button != MouseButtons.Left || !treeList.IsSetOption(BehaviorOptionsFlags.DragNodes) || treeList.FocusedNode != node) return;
+			pressedNode = node;
+			state = TreeListState.NodePressed;
+		}
+		/// <summary>
+		/// Drags the pressed node, unless a BeforeDragNode handler refuses; a drag dropped
+		/// nowhere is reported as cancelled.
+		/// </summary>
+		void DragNode() {
+			TreeListNode node = pressedNode;
+			pressedNode = null;
+			if(!treeList.InternalGetCanDragNode(node)) {
+				state = TreeListState.Regular;
+				return;
+			}
+			state = TreeListState.NodeDragging;
+			data.dragInfo.Reset();
+			DragDropEffects effect = DragDropEffects.None;
+			try {
+				effect = treeList.DoDragDrop(node, DragDropEffects.Move | DragDropEffects.Copy);
+			}
+			finally {
+				state = TreeListState.Regular;
+				SetDragTarget(null, Point.Empty);
+				data.dragInfo.Reset();
+			}
+			if(effect == DragDropEffects.None) treeList.InternalDragCancelNode();
+		}
+		/// <summary>
+		/// The node dragged over the row under the point, or null when it may not be dropped
+		/// there: on itself, on a node inside it, or from another tree list.
+		/// </summary>
+		RowInfo GetDropRow(DragEventArgs e, out TreeListNode node) {
+			node = e.Data.GetData(typeof(TreeListNode)) as TreeListNode;
+			if(node == null || node.TreeList != treeList) return null;
+			RowInfo ri = GetHitTest(treeList.PointToClient(new Point(e.X, e.Y))).RowInfo;
+			if(ri == null || ri.Node == node || ri.Node.HasAsParent(node)) return null;
+			return ri;
+		}
+		void SetDragTarget(RowInfo ri, Point screenPoint) {
+			if(ri == null) {
+				if(data.dragInfo.RowInfo == null) return;
+				data.dragInfo.RowInfo = null;
+				treeList.InvalidateDragArrow();
+			}
+			else {
+				Point pt = treeList.PointToClient(screenPoint);
+				data.RefreshDragArrow(ri, screenPoint);
+				data.RefreshDragArrow(pt.Y < ri.Bounds.Top + ri.Bounds.Height / 4, screenPoint);
+			}
+			treeList.Painter.dragInfo = data.dragInfo;
+		}
+		/// <summary>
+		/// Ctrl copies when the options allow cloning; the view scrolls near its top and bottom
+		/// edges, and a collapsed target opens with ExpandNodeOnDrag.
+		/// </summary>
+		public void OnDragOver(DragEventArgs e) {
+			TreeListNode node;
+			RowInfo ri = GetDropRow(e, out node);
+			Point pt = treeList.PointToClient(new Point(e.X, e.Y));
+			ViewRects vr = treeList.ViewInfo.ViewRects;
+			if(pt.Y < vr.Rows.Top + 8) treeList.TopVisibleNodeIndex--;
+			else if(pt.Y > vr.Rows.Bottom - 8) treeList.TopVisibleNodeIndex++;
+			if(ri == null) {
+				e.Effect = DragDropEffects.None;
+				SetDragTarget(null, Point.Empty);
+				return;
+			}
+			bool copy = (e.KeyState & 8) != 0 && treeList.IsSetOption(BehaviorOptionsFlags.CanCloneNodesOnDrop);
+			e.Effect = copy ? DragDropEffects.Copy : DragDropEffects.Move;
+			data.dragInfo.LastEffect = e.Effect;
+			if(treeList.IsSetOption(BehaviorOptionsFlags.ExpandNodeOnDrag) && ri.Node.HasChildren && !ri.Node.Expanded) {
+				ri.Node.Expanded = true;
+				ri = treeList.ViewInfo.RowsInfo[ri.Node];
+			}
+			SetDragTarget(ri, new Point(e.X, e.Y));
+		}
+		public void OnDragLeave() {
+			SetDragTarget(null, Point.Empty);
+		}
+		/// <summary>
+		/// Dropped on the upper quarter of a row the node goes before it, among its siblings;
+		/// lower down it becomes the row's last child, and its new parents are expanded.
+		/// </summary>
+		public void OnDragDrop(DragEventArgs e) {
+			TreeListNode node;
+			RowInfo ri = GetDropRow(e, out node);
+			bool before = data.dragInfo.insertBefore;
+			SetDragTarget(null, Point.Empty);
+			if(ri == null) return;
+			TreeListNode target = ri.Node, parent = before ? target.ParentNode : target;
+			bool modify = treeList.IsSetOption(BehaviorOptionsFlags.AutoChangeParent);
+			if(e.Effect == DragDropEffects.Copy) node = treeList.CopyNode(node, parent, true, modify);
+			else if(node.ParentNode != parent) treeList.MoveNode(node, parent, modify);
+			if(node == null) return;
+			if(before) treeList.SetNodeIndex(node, treeList.GetNodeIndex(target) - (node.owner.IndexOf(node) < node.owner.IndexOf(target) ? 1 : 0));
+			treeList.MakeNodeVisible(node);
+			treeList.InternalAfterDragNode(node);
 		}
 		#endregion
 

@@ -16,14 +16,14 @@ namespace DevExpress.XtraTreeList.Painter {
 	public class TreeListPainter {
 		internal EventHelper EventHelper;
 		internal CellInfo drawnCell;
+		internal DragScrollInfo dragInfo;
 		PaintElementFactory elementFactory;
 		TreeListPaintHelper paintHelper;
 		ImageList indicatorImages, nodeDragImages;
 
 		public TreeListPainter() {
 			indicatorImages = CreateIndicatorImages();
-			nodeDragImages = new ImageList();
-			nodeDragImages.ImageSize = new Size(16, 16);
+			nodeDragImages = CreateNodeDragImages();
 			paintHelper = new TreeListPaintHelper(indicatorImages);
 		}
 		public static TreeListPainter NewInstance { get { return new TreeListPainter(); } }
@@ -46,6 +46,23 @@ namespace DevExpress.XtraTreeList.Painter {
 						g.FillPolygon(Brushes.Black, new Point[] { new Point(2, 0), new Point(7, 4), new Point(2, 8) });
 						if(i == 1) g.FillRectangle(Brushes.White, 3, 3, 2, 3);
 					}
+				}
+				il.Images.Add(b);
+			}
+			return il;
+		}
+		/// <summary>
+		/// Drop arrows: 0 into the row, 1 before it.
+		/// </summary>
+		static ImageList CreateNodeDragImages() {
+			ImageList il = new ImageList();
+			il.ImageSize = new Size(12, 12);
+			for(int i = 0; i < 2; i++) {
+				Bitmap b = new Bitmap(12, 12);
+				using(Graphics g = Graphics.FromImage(b)) {
+					int y = i == 0 ? 6 : 1;
+					g.FillPolygon(Brushes.Black, new Point[] { new Point(0, y - 4), new Point(6, y), new Point(0, y + 4) });
+					g.FillRectangle(Brushes.Black, 6, y - 1, 6, 3);
 				}
 				il.Images.Add(b);
 			}
@@ -82,6 +99,7 @@ namespace DevExpress.XtraTreeList.Painter {
 					if(ri.Bounds.IntersectsWith(e.ClipRectangle)) DrawRow(cache, vi, ri);
 				}
 				if(vr.Footer.Height > 0) DrawFooter(cache, vi);
+				if(dragInfo != null && dragInfo.RowInfo != null) DrawDragArrow(e.Graphics, vi, dragInfo);
 				if(!vr.BeyondScrollSquare.IsEmpty) e.Graphics.FillRectangle(SystemBrushes.Control, vr.BeyondScrollSquare);
 			}
 			finally {
@@ -155,6 +173,16 @@ namespace DevExpress.XtraTreeList.Painter {
 				EventHelper.DrawFooterCell(ce);
 				if(!ce.Handled) paintHelper.DrawFooterCell(ce);
 			}
+		}
+		/// <summary>
+		/// The arrow right of the indicator, at the row a dragged node would drop on.
+		/// </summary>
+		void DrawDragArrow(Graphics g, TreeListViewInfo vi, DragScrollInfo info) {
+			RowInfo ri = vi.RowsInfo[info.RowInfo.Node];
+			int index = info.imageIndex;
+			if(ri == null || index < 0 || index >= nodeDragImages.Images.Count) return;
+			int y = index == 1 ? ri.Bounds.Top : ri.Bounds.Top + (ri.Bounds.Height - nodeDragImages.ImageSize.Height) / 2;
+			nodeDragImages.Draw(g, vi.ViewRects.Rows.Left + vi.ViewRects.IndicatorWidth, y, index);
 		}
 		internal void DrawDragColumn(DrawDragColumnEventArgs e) {
 			GraphicsCache cache = new GraphicsCache(e.Graphics);
