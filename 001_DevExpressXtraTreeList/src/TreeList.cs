@@ -188,7 +188,7 @@ namespace DevExpress.XtraTreeList {
         static Color[] defaultForeColors = new Color[] { SystemColors.ControlText,
             SystemColors.ControlText, SystemColors.WindowText, 
             SystemColors.WindowText, SystemColors.WindowText,
-            SystemColors.Control, SystemColors.Control, 
+            SystemColors.ControlText, SystemColors.Control, 
             Color.Blue, SystemColors.ControlLightLight, SystemColors.HighlightText,
             SystemColors.WindowText, SystemColors.ControlDark, SystemColors.ControlDark,
             SystemColors.ControlText, SystemColors.WindowText, SystemColors.HighlightText,

@@ -104,6 +104,18 @@ namespace DevExpress.XtraTreeList.Handler {
 				}
 				return ht;
 			}
+			foreach(RowFooterInfo rf in vi.RowsInfo.RowFooters) {
+				if(!rf.FooterRect.Contains(pt)) continue;
+				ht.HitInfoType = HitInfoType.RowFooter;
+				ht.RowFooterInfo = rf;
+				ht.MouseDest = rf.FooterRect;
+				foreach(FooterItem item in rf.FooterItems)
+					if(pt.X >= item.ItemRect.Left && pt.X < item.ItemRect.Right) ht.FooterItem = item;
+				foreach(ColumnInfo ci in vi.ColumnsInfo.Columns)
+					if(ht.FooterItem == null && ci.Column != null && pt.X >= ci.Bounds.Left && pt.X < ci.Bounds.Right)
+						ht.FooterItem = new FooterItem(Rectangle.Empty, string.Empty, ci.Column, SummaryItemType.None);
+				return ht;
+			}
 			if(vr.Rows.Contains(pt)) ht.HitInfoType = HitInfoType.Empty;
 			return ht;
 		}
@@ -163,7 +175,8 @@ namespace DevExpress.XtraTreeList.Handler {
 					treeList.Invalidate(ht.ColumnInfo.Bounds);
 					break;
 				case HitInfoType.SummaryFooter:
-					if(e.Button == MouseButtons.Right && ht.FooterItem != null) ShowFooterMenu(ht.FooterItem.Column, pt);
+				case HitInfoType.RowFooter:
+					if(e.Button == MouseButtons.Right && ht.FooterItem != null) ShowFooterMenu(ht.FooterItem.Column, ht.HitInfoType == HitInfoType.SummaryFooter, pt);
 					break;
 				case HitInfoType.Button:
 					ht.RowInfo.Node.Expanded = !ht.RowInfo.Node.Expanded;
@@ -307,9 +320,9 @@ namespace DevExpress.XtraTreeList.Handler {
 			data.columnMenu.InitMenu(column, treeList);
 			treeList.DoShowTreeListMenu(data.columnMenu, pt);
 		}
-		void ShowFooterMenu(TreeListColumn column, Point pt) {
+		void ShowFooterMenu(TreeListColumn column, bool isFooter, Point pt) {
 			if(data.footerMenu == null) data.footerMenu = new TreeListFooterMenu();
-			data.footerMenu.InitMenu(column, true);
+			data.footerMenu.InitMenu(column, isFooter);
 			treeList.DoShowTreeListMenu(data.footerMenu, pt);
 		}
 		#endregion

@@ -98,6 +98,7 @@ namespace DevExpress.XtraTreeList.Painter {
 				foreach(RowInfo ri in vi.RowsInfo.Rows) {
 					if(ri.Bounds.IntersectsWith(e.ClipRectangle)) DrawRow(cache, vi, ri);
 				}
+				foreach(RowFooterInfo rf in vi.RowsInfo.RowFooters) DrawRowFooter(cache, vi, rf);
 				if(vr.Footer.Height > 0) DrawFooter(cache, vi);
 				if(dragInfo != null && dragInfo.RowInfo != null) DrawDragArrow(e.Graphics, vi, dragInfo);
 				if(!vr.BeyondScrollSquare.IsEmpty) e.Graphics.FillRectangle(SystemBrushes.Control, vr.BeyondScrollSquare);
@@ -160,6 +161,25 @@ namespace DevExpress.XtraTreeList.Painter {
 			}
 			finally {
 				drawnCell = null;
+			}
+		}
+		void DrawRowFooter(GraphicsCache cache, TreeListViewInfo vi, RowFooterInfo rf) {
+			Graphics g = cache.Graphics;
+			if(rf.IndicatorRect.Width > 0) {
+				CustomDrawNodeIndicatorEventArgs ie = new CustomDrawNodeIndicatorEventArgs(cache, rf.IndicatorRect, vi.RC.HeaderStyle,
+					false, -1, rf.Node, elementFactory.HeaderPainter);
+				EventHelper.DrawIndicator(ie);
+				if(!ie.Handled) paintHelper.DrawIndicator(ie);
+			}
+			if(rf.IndentInfo.Bounds.Width > 0) g.FillRectangle(rf.IndentInfo.IndentBrush, rf.IndentInfo.Bounds);
+			CustomDrawRowFooterEventArgs e = new CustomDrawRowFooterEventArgs(cache, rf.FooterRect, rf.Style, rf.Node);
+			EventHelper.DrawRowFooter(e);
+			if(!e.Handled) g.FillRectangle(rf.Style.BackBrush, rf.FooterRect);
+			foreach(FooterItem item in rf.FooterItems) {
+				CustomDrawRowFooterCellEventArgs ce = new CustomDrawRowFooterCellEventArgs(cache, item.ItemRect, rf.Style,
+					item.Column, rf.Node, item.ItemType, item.ItemText, elementFactory.FooterCellBorderPainter);
+				EventHelper.DrawRowFooterCell(ce);
+				if(!ce.Handled) paintHelper.DrawRowFooterCell(ce);
 			}
 		}
 		void DrawFooter(GraphicsCache cache, TreeListViewInfo vi) {

@@ -247,7 +247,7 @@ namespace DevExpress.XtraTreeList.ViewInfo {
 			while(node != null && y < vr.Rows.Bottom) {
 				RowInfo ri = CreateRowInfo(node, index, y);
 				RowsInfo.Rows.Add(ri);
-				y = ri.Bounds.Bottom;
+				y = AddRowFooters(ri, ri.Bounds.Bottom);
 				node = GetNextVisibleNode(node);
 				index++;
 			}
@@ -367,6 +367,39 @@ namespace DevExpress.XtraTreeList.ViewInfo {
 				}
 				else if(hasNext) ri.AddLineInfo(cx, y, 1, h + RC.hlw, brush);
 			}
+		}
+		/// <summary>
+		/// Under the last shown row of a group, one footer per group that ends there, innermost
+		/// first, with the summaries of the group's nodes. Returns the y below them.
+		/// </summary>
+		int AddRowFooters(RowInfo ri, int y) {
+			if(!treeList.IsSetOption(ViewOptionsFlags.ShowRowFooterSummary)) return y;
+			TreeListNode node = ri.Node;
+			if(node.HasChildren && node.Expanded && node.Nodes.Count > 0) return y;
+			for(; node.ParentNode != null && node.owner.IndexOf(node) == node.owner.Count - 1; node = node.ParentNode) {
+				RowFooterInfo footer = new RowFooterInfo(node.ParentNode, ri);
+				footer.Level = node.ParentNode.Level;
+				footer.Style = RC.GroupFooterStyle;
+				int left = ViewRects.Client.Left + ViewRects.IndicatorWidth - treeList.LeftCoord;
+				int indent = (footer.Level + (treeList.IsSetOption(ViewOptionsFlags.ShowRoot) ? 1 : 0)) * ViewRects.LevelWidth;
+				footer.IndicatorRect = new Rectangle(ViewRects.Rows.Left, y, ViewRects.IndicatorWidth, RC.groupFooterHeight);
+				footer.IndentInfo.Bounds = new Rectangle(left, y, indent, RC.groupFooterHeight);
+				footer.IndentInfo.Style = RC.EmptyStyle;
+				footer.FooterRect = new Rectangle(left + indent, y, ri.DataRect.Width - indent, RC.groupFooterHeight);
+				footer.Bounds = footer.FooterRect;
+				foreach(ColumnInfo ci in ColumnsInfo.Columns) {
+					TreeListColumn col = ci.Column;
+					if(col == null || col.RowFooterSummary == SummaryItemType.None) continue;
+					object val = treeList.GetSummaryValue(node.ParentNode.Nodes, col, col.RowFooterSummary, false);
+					string format = col.RowFooterSummaryStrFormat.Length > 0 ? col.RowFooterSummaryStrFormat : "{0}";
+					Rectangle r = Rectangle.FromLTRB(Math.Max(ci.Bounds.Left, footer.FooterRect.Left) + 1, y + 2, ci.Bounds.Right - 1, y + 2 + RC.groupFooterCellHeight);
+					footer.FooterItems.Add(new FooterItem(r, string.Format(format, val), col, col.RowFooterSummary));
+				}
+				RowsInfo.RowFooters.Add(footer);
+				ri.LastFooter = footer;
+				y += RC.groupFooterHeight;
+			}
+			return y;
 		}
 		/// <summary>
 		/// Lays a row out again in place, after its focus or selection changed.
