@@ -16,10 +16,14 @@ namespace DevExpress.XtraTreeList {
 			DataRow row = GetRow(nodeID);
 			return row == null ? null : row.RowError;
 		}
+		/// <summary>
+		/// The tree list asks by column handle, the position of the column's field in the view.
+		/// </summary>
 		public new string GetColumnErrorText(int nodeID, object columnID) {
 			DataRow row = GetRow(nodeID);
 			if(row == null) return null;
 			string name = dataHelper.GetColumnNameByColumnID(columnID);
+			if(columnID is int && (int)columnID >= 0 && (int)columnID < FieldCount) name = GetPropertyDescriptor((int)columnID).Name;
 			if(!row.Table.Columns.Contains(name)) return null;
 			return row.GetColumnError(name);
 		}
