@@ -23,11 +23,16 @@ namespace Ubiquity.Tests
 			frame.BorderColor = Color.Red;
 			doc.Annotate(frame);
 
+			RichTextPanel notes = CoreSetup.Place(new RichTextPanel(doc), home, 3, 0.5f, 1, 0.5f);
+			notes.Rtf = @"{\rtf1\ansi{\fonttbl{\f0 Arial;}}\f0\fs20 Pay {\b now}\par}";
+
 			HtmlRenderingContext hrc = new HtmlRenderingContext();
 			home.Diagram.Render(new DiagramRenderingContext(hrc, DiagramRenderType.Html));
 			string html = hrc.Html.ToString();
 			Assert.Contains("type=submit value=\"Order\"", html);
 			Assert.Contains("id=" + hrc.GetScriptObjectId(null, ok), html);
+			Assert.Contains("<strong>now</strong>", html);
+			home.Diagram.DiagramObjects.Remove(notes);
 
 			Bitmap page = (Bitmap) home.Diagram.RenderBitmap(false, true);
 			Assert.Equal(2.25 * 96 + 1, page.Width);
