@@ -143,6 +143,12 @@ namespace Ubiquity.Tests
 			Assert.Equal(Color.Red, b.FillColor);
 			format.RollBack();
 			Assert.False(b.Bold);
+			Hashtable plain = new Hashtable();
+			plain["Bold"] = false;
+			CompositeEdit twice = new CompositeEdit(new DocumentEdit[] { new DiagramObjectEdit(b, values), new DiagramObjectEdit(b, plain) });
+			twice.Commit();
+			twice.RollBack();
+			Assert.False(b.Bold);
 
 			DiagramEdit delete = new DiagramEdit(DiagramEditAction.Delete, d, new DiagramObjectCollection(b));
 			delete.Commit();

@@ -28,8 +28,9 @@ namespace Quaratia.Ubiquity.DocumentModel.Edit {
 		}
 
 		public override void RollBack() {
-			foreach (DocumentEdit edit in _Edits)
-				edit.RollBack();
+			// Undone last first, so each edit finds the state its own commit left.
+			for (int i = _Edits.Length - 1; i >= 0; i--)
+				_Edits[i].RollBack();
 
 			base.RollBack();
 		}
