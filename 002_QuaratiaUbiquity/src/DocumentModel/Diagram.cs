@@ -1,7 +1,6 @@
 using System;
 using System.Collections;
 using System.Drawing;
-using System.Drawing.Drawing2D;
 using System.Windows.Forms;
 using Quaratia.Ubiquity.Collections;
 using Quaratia.Ubiquity.Drawing;
