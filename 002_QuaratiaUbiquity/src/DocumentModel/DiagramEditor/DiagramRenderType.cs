@@ -6,8 +6,6 @@ namespace Quaratia.Ubiquity.DocumentModel.DiagramEditor
 	public enum DiagramRenderType
 	{
 		Graphics,
-		Html,
-		Gdi = Graphics,
-		Editor = Graphics
+		Html
 	}
 }

@@ -37,7 +37,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
         public override void Render(DiagramRenderingContext ctx)
         {
-            if (ctx.Type == DiagramRenderType.Gdi)
+            if (ctx.Type == DiagramRenderType.Graphics)
                 Render((Graphics)ctx.Context);
             else if (ctx.Type == DiagramRenderType.Html)
                 Render((HtmlRenderingContext)ctx.Context);
@@ -64,7 +64,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
         public override void RenderMove(DiagramRenderingContext ctx)
         {
-            if (ctx.Type == DiagramRenderType.Gdi)
+            if (ctx.Type == DiagramRenderType.Graphics)
                 RenderMove((Graphics)ctx.Context);
         }
 

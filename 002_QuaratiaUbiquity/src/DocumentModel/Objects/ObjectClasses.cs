@@ -54,7 +54,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         public override void Render(DiagramRenderingContext ctx)
         {
             // delegate to our parent the base-level rendering operations
-            if(ctx.Type == DiagramRenderType.Gdi) 
+            if(ctx.Type == DiagramRenderType.Graphics) 
                 Render((Graphics)ctx.Context);
             else if(ctx.Type == DiagramRenderType.Html) 
                 Render((HtmlRenderingContext)ctx.Context);
@@ -93,7 +93,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         /// <param name="ctx"></param>
         public override void RenderMove(DiagramRenderingContext ctx)
         {
-            if(ctx.Type == DiagramRenderType.Gdi)
+            if(ctx.Type == DiagramRenderType.Graphics)
                 RenderMove((Graphics)ctx.Context);
         }
 
@@ -379,7 +379,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         public override void Render(DiagramRenderingContext ctx)
         {
             // delegate to our parent the base-level rendering operations
-            if(ctx.Type == DiagramRenderType.Gdi) 
+            if(ctx.Type == DiagramRenderType.Graphics) 
                 Render((Graphics)ctx.Context);
             else if(ctx.Type == DiagramRenderType.Html) 
                 Render((HtmlRenderingContext)ctx.Context);
@@ -421,7 +421,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         /// <param name="ctx"></param>
         public override void RenderMove(DiagramRenderingContext ctx)
         {
-            if(ctx.Type == DiagramRenderType.Gdi)
+            if(ctx.Type == DiagramRenderType.Graphics)
                 RenderMove((Graphics)ctx.Context);
         }
 
@@ -549,7 +549,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         public override void Render(DiagramRenderingContext ctx)
         {
             // delegate to our parent the base-level rendering operations
-            if(ctx.Type == DiagramRenderType.Gdi) 
+            if(ctx.Type == DiagramRenderType.Graphics) 
                 Render((Graphics)ctx.Context);
             else if(ctx.Type == DiagramRenderType.Html) 
                 Render((HtmlRenderingContext)ctx.Context);
@@ -588,7 +588,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         /// <param name="ctx"></param>
         public override void RenderMove(DiagramRenderingContext ctx)
         {
-            if(ctx.Type == DiagramRenderType.Gdi)
+            if(ctx.Type == DiagramRenderType.Graphics)
                 RenderMove((Graphics)ctx.Context);
         }
 
@@ -740,7 +740,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         public override void Render(DiagramRenderingContext ctx)
         {
             // delegate to our parent the base-level rendering operations
-            if(ctx.Type == DiagramRenderType.Gdi) 
+            if(ctx.Type == DiagramRenderType.Graphics) 
                 Render((Graphics)ctx.Context);
             else if(ctx.Type == DiagramRenderType.Html) 
                 Render((HtmlRenderingContext)ctx.Context);
@@ -830,7 +830,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         /// <param name="ctx"></param>
         public override void RenderMove(DiagramRenderingContext ctx)
         {
-            if(ctx.Type == DiagramRenderType.Gdi)
+            if(ctx.Type == DiagramRenderType.Graphics)
                 RenderMove((Graphics)ctx.Context);
         }
 

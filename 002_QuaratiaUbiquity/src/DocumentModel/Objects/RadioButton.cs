@@ -47,7 +47,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         #region Rendering
         public override void Render(DiagramRenderingContext ctx)
         {
-            if (ctx.Type == DiagramRenderType.Editor)
+            if (ctx.Type == DiagramRenderType.Graphics)
                 Render((Graphics)ctx.Context);
             else if (ctx.Type == DiagramRenderType.Html)
                 Render((HtmlRenderingContext)ctx.Context);
@@ -77,7 +77,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
 		public override void RenderMove(DiagramRenderingContext ctx)
 		{
-			if(ctx.Type == DiagramRenderType.Editor)
+			if(ctx.Type == DiagramRenderType.Graphics)
 				RenderMove((Graphics)ctx.Context);
 		}
 

@@ -237,7 +237,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 			// afterwards, even for render types that draw nothing.
 			ctx.ReferenceMode = true;
 
-			if(ctx.Type == DiagramRenderType.Editor)
+			if(ctx.Type == DiagramRenderType.Graphics)
 				Render(ctx, this.Rectangle);
             else if (ctx.Type == DiagramRenderType.Html)
                 Render((HtmlRenderingContext)ctx.Context);
@@ -251,7 +251,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
         public override void RenderMove(DiagramRenderingContext ctx)
         {
-            if (ctx.Type == DiagramRenderType.Editor)
+            if (ctx.Type == DiagramRenderType.Graphics)
                 Render(ctx, this.MovedRectangle);
         }
 
