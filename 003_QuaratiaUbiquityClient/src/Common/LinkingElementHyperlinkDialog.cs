@@ -1,7 +1,5 @@
 using System.Windows.Forms;
 using Quaratia.Ubiquity.DocumentModel;
-using DevExpress.XtraTreeList.Nodes;
-using Quaratia.Ubiquity.Client.Common.HelperFunctions;
 
 namespace Quaratia.Ubiquity.Client.Common
 {

@@ -782,7 +782,7 @@ namespace Quaratia.Ubiquity.Client.Common
 					else
 					{
 						// Create an edit for the rename
-						TreeEdit edit = GetTreeEdit(TreeEditType.RenamePage, (Node)e.Node.Tag);
+						TreeEdit edit = GetTreeEdit(TreeEditType.RenameNode, (Node)e.Node.Tag);
 						edit.NewName = e.Label;
 				
 
@@ -796,6 +796,8 @@ namespace Quaratia.Ubiquity.Client.Common
 					e.CancelEdit = true;
 				}
 			}
+			else if (e.Label != null)
+				e.CancelEdit = true;
 		}
 
 		/// <summary>
@@ -887,7 +889,7 @@ namespace Quaratia.Ubiquity.Client.Common
 					((TreeNode)_NodeTable[edit.EditNode]).Remove();
 					((TreeNode)_NodeTable[edit.TargetNode]).Nodes.Insert(edit.InsertIndex, (TreeNode)_NodeTable[edit.EditNode]);
 					break;
-				case TreeEditType.RenamePage:
+				case TreeEditType.RenameNode:
 					((TreeNode)_NodeTable[edit.EditNode]).Text = edit.NewName;
 					break;
 			}
@@ -919,7 +921,7 @@ namespace Quaratia.Ubiquity.Client.Common
 					((TreeNode)_NodeTable[edit.EditNode]).Remove();
 					((TreeNode)_NodeTable[edit.OldParentNode]).Nodes.Insert(edit.OldIndexInParent, (TreeNode)_NodeTable[edit.EditNode]);
 					break;
-				case TreeEditType.RenamePage:
+				case TreeEditType.RenameNode:
 					((TreeNode)_NodeTable[edit.EditNode]).Text = edit.OldName;
 					break;
 			}

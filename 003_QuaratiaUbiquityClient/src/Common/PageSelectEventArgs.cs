@@ -1,9 +1,5 @@
 using System.Windows.Forms;
 using Quaratia.Ubiquity.DocumentModel;
-using Quaratia.Ubiquity.Global.GlobalFunctions;
-using Quaratia.Ubiquity.Global.GlobalStrings;
-using Quaratia.Ubiquity.Client.Common.HelperFunctions;
-using DevExpress.XtraTreeList.Nodes;
 
 namespace Quaratia.Ubiquity.Client.Common
 {

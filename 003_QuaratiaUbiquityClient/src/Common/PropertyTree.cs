@@ -5,7 +5,6 @@ using System.Diagnostics;
 using System.Drawing;
 using System.Windows.Forms;
 using Quaratia.Ubiquity.DocumentModel;
-using Quaratia.Ubiquity.Client.Components.ContainerManager;
 using DevExpress.XtraEditors.Controls;
 using DevExpress.XtraEditors.Repository;
 using DevExpress.XtraTreeList;
@@ -14,9 +13,6 @@ using DevExpress.XtraTreeList.Nodes;
 
 namespace Quaratia.Ubiquity.Client.Common
 {
-	public delegate void WorkflowEditorRequestHandler (object sender, WorkflowEditorRequestArgs e);
-	public delegate void ObjectNameChangeRequestHandler (object sender, ObjectNameChangeRequestArgs e);
-	public delegate void ObjectNameChangedHandler (object sender, ObjectNameChangedEventArgs e);
 
 	public class PropertyTree : System.Windows.Forms.UserControl
 	{
@@ -419,14 +415,14 @@ namespace Quaratia.Ubiquity.Client.Common
 		private ArrayList GetProperties(Annotation ann)
 		{
 			ArrayList retVal = new ArrayList();
-			retVal.Add(new KeyValue("Label", ann.Label, DocumentDataType.text, 0));
+			retVal.Add(new KeyValue("Label", ann.Label, DocumentDataType.Text, 0));
 			int annsize = 1;
 			for (int i = 0; i < ann.EffectivePropertyKey.KeyNames.Length; i++)
 			{
 				string s = ann.EffectivePropertyKey.KeyNames[i];
 				object o;
 				string val = ann.GetPropertyValue(s);
-				if (ann.EffectivePropertyKey.GetPropertyDataType(s) == DocumentDataType.date)
+				if (ann.EffectivePropertyKey.GetPropertyDataType(s) == DocumentDataType.Date)
 					o = GetDateTime(val);
 				else
 					o = val;
@@ -817,7 +813,7 @@ namespace Quaratia.Ubiquity.Client.Common
 		{
 			if (_CurrentObject == null)
 				return;
-			CustomFieldsDialog dlg = new CustomFieldsDialog(_CurrentObject.ContainingDocument, _CurrentObject.PropertyIdentifier);
+			CustomFieldsDialog dlg = new CustomFieldsDialog((DesignDocument)_CurrentObject.ContainingDocument, _CurrentObject.PropertyIdentifier);
 			if (dlg.ShowDialog() == DialogResult.OK)
 				UpdateValues();
 		}

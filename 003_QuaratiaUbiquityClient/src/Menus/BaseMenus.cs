@@ -30,6 +30,7 @@ namespace Quaratia.Ubiquity.Client.Menus
             _ToolBarsMenuItem = new MenuItem(@"&Toolbars", new MenuItem[0]);
 
             _ViewMenu = new Menu(@"&View", new MenuItem[1] {_ToolBarsMenuItem}, MenuMergeType.Add);
+            _ViewMenu.MergeOrder = 2;
 
             // The View menu is registered with the component's resources, with merge type Add,
             // before any item is placed under Reset Windows.

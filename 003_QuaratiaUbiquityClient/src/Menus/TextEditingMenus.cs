@@ -285,7 +285,7 @@ namespace Quaratia.Ubiquity.Client.Menus
             _BoldCommand.Enabled = 
                 (caps & TextEditCapabilities.Bold) > 0;
             _FontNameCommand.Enabled = 
-                (caps & TextEditCapabilities.FontName) > 0;
+                (caps & TextEditCapabilities.FontFamily) > 0;
             _FontSizeCommand.Enabled = 
                 (caps & TextEditCapabilities.FontSize) > 0;
             _ItalicCommand.Enabled = 
@@ -301,17 +301,17 @@ namespace Quaratia.Ubiquity.Client.Menus
             _FillColorCommand.Enabled = 
                 (caps & TextEditCapabilities.FillColor) > 0;
             _AlignHorizontalLeftCommand.Enabled =
-                (caps & TextEditCapabilities.AlignHorizontalLeft) > 0;
+                (caps & TextEditCapabilities.HorizontalAlignLeft) > 0;
             _AlignHorizontalCenterCommand.Enabled =
-                (caps & TextEditCapabilities.AlignHorizontalCenter) > 0;
+                (caps & TextEditCapabilities.HorizontalAlignCenter) > 0;
             _AlignHorizontalRightCommand.Enabled =
-                (caps & TextEditCapabilities.AlignHorizontalRight) > 0;
+                (caps & TextEditCapabilities.HorizontalAlignRight) > 0;
             _AlignVerticalTopCommand.Enabled =
-                (caps & TextEditCapabilities.AlignVerticalTop) > 0;
+                (caps & TextEditCapabilities.VerticalAlignTop) > 0;
             _AlignVerticalMiddleCommand.Enabled =
-                (caps & TextEditCapabilities.AlignVerticalMiddle) > 0;
+                (caps & TextEditCapabilities.VerticalAlignMiddle) > 0;
             _AlignVerticalBottomCommand.Enabled =
-                (caps & TextEditCapabilities.AlignVerticalBottom) > 0;
+                (caps & TextEditCapabilities.VerticalAlignBottom) > 0;
             _BorderColorCommand.Enabled =
                 (caps & TextEditCapabilities.BorderColor) > 0;
             _BorderWidthCommand.Enabled =

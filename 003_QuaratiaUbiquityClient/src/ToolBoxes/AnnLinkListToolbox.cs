@@ -2,7 +2,6 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 
-using Quaratia.Ubiquity.Model;
 using Quaratia.Ubiquity.Client;
 using Quaratia.Ubiquity.Client.Common;
 using Quaratia.Ubiquity.Component;

@@ -139,7 +139,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 						// The displayed image must be loaded before the handle is moved, so that
 						// Resize works from the loaded picture.
 						image.LoadDisplayedImage(ImageListContainer.LibraryIconsImageList.Images[13],"");
-						resizeBox.MoveBox(new SizeF(0.5f, 0.5f), ResizeBoxMovementFreedom.Free);
+						resizeBox.MoveBox(new SizeF(0.5f, 0.5f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
 						image.Resize();
 					}
 					DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);
@@ -155,7 +155,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 						// Only the right handle is moved, so the text panel gets a default width
 						// and keeps its own height.
 						ResizeBox resizeBox = RTP.ResizeBoxes[ResizeBoxPosition.Right];
-						resizeBox.MoveBox(new SizeF(1.5f, 0.0f), ResizeBoxMovementFreedom.Free);
+						resizeBox.MoveBox(new SizeF(1.5f, 0.0f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
                         RTP.Resize();
 					}
 					DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);
@@ -169,7 +169,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 					{
 						hyperLink.Location = new PointF(0.0F, 0.0F);
 						ResizeBox resizeBox = hyperLink.ResizeBoxes[ResizeBoxPosition.Right];
-						resizeBox.MoveBox(new SizeF(1.0f, 0.0f), ResizeBoxMovementFreedom.Free);
+						resizeBox.MoveBox(new SizeF(1.0f, 0.0f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
 						hyperLink.Resize();
 					}
 					DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);
@@ -188,7 +188,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 						rectangle.BorderWidth = 1.0F;
 						rectangle.FillColor = Color.White;
 						ResizeBox resizeBox = rectangle.ResizeBoxes[ResizeBoxPosition.BottomRight];
-						resizeBox.MoveBox(new SizeF(1.75f, 0.75f), ResizeBoxMovementFreedom.Free);
+						resizeBox.MoveBox(new SizeF(1.75f, 0.75f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
 						rectangle.Resize();
 					}
 					DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);
@@ -205,7 +205,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
                     {
                         button.Location = new PointF(0.0F, 0.0F);
                         ResizeBox resizeBox = button.ResizeBoxes[ResizeBoxPosition.BottomRight];
-                        resizeBox.MoveBox(new SizeF(0.875f, 0.25f), ResizeBoxMovementFreedom.Free);
+                        resizeBox.MoveBox(new SizeF(0.875f, 0.25f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
                         button.Resize();
                     }
                     DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);
@@ -219,7 +219,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
                     {
                         textBox.Location = new PointF(0.0F, 0.0F);
                         ResizeBox resizeBox = textBox.ResizeBoxes[ResizeBoxPosition.BottomRight];
-                        resizeBox.MoveBox(new SizeF(1.75f, 0.25f), ResizeBoxMovementFreedom.Free);
+                        resizeBox.MoveBox(new SizeF(1.75f, 0.25f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
                         textBox.Resize();
                     }
                     DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);
@@ -233,7 +233,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
                     {
                         textBox.Location = new PointF(0.0F, 0.0F);
                         ResizeBox resizeBox = textBox.ResizeBoxes[ResizeBoxPosition.BottomRight];
-                        resizeBox.MoveBox(new SizeF(1.75f, 0.75f), ResizeBoxMovementFreedom.Free);
+                        resizeBox.MoveBox(new SizeF(1.75f, 0.75f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
                         textBox.Resize();
                     }
                     DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);
@@ -247,7 +247,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
                     {
                         comboBox.Location = new PointF(0.0F, 0.0F);
                         ResizeBox resizeBox = comboBox.ResizeBoxes[ResizeBoxPosition.BottomRight];
-                        resizeBox.MoveBox(new SizeF(1.75f, 0.25f), ResizeBoxMovementFreedom.Free);
+                        resizeBox.MoveBox(new SizeF(1.75f, 0.25f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
                         // All handles on the left, top and bottom edges are locked after the
                         // default size is set, so the user can change only the droplist's width,
                         // through the right-hand handles. The handle is moved before it is locked
@@ -271,7 +271,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
                     {
                         listBox.Location = new PointF(0.0F, 0.0F);
                         ResizeBox resizeBox = listBox.ResizeBoxes[ResizeBoxPosition.BottomRight];
-                        resizeBox.MoveBox(new SizeF(1.75f, 0.75f), ResizeBoxMovementFreedom.Free);
+                        resizeBox.MoveBox(new SizeF(1.75f, 0.75f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
                         listBox.Resize();
                     }
                     DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);
@@ -287,7 +287,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
                         // The checkbox and radio button are only widened; their height is left to
                         // the object.
                         ResizeBox resizeBox = box.ResizeBoxes[ResizeBoxPosition.Right];
-                        resizeBox.MoveBox(new SizeF(1f, 0.0f), ResizeBoxMovementFreedom.Free);
+                        resizeBox.MoveBox(new SizeF(1f, 0.0f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
                         box.Resize();
                     }
                     DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);
@@ -301,7 +301,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
                     {
                         radioButton.Location = new PointF(0.0F, 0.0F);
                         ResizeBox resizeBox = radioButton.ResizeBoxes[ResizeBoxPosition.Right];
-                        resizeBox.MoveBox(new SizeF(1f, 0.0f), ResizeBoxMovementFreedom.Free);
+                        resizeBox.MoveBox(new SizeF(1f, 0.0f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
                         radioButton.Resize();
                     }
                     DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);

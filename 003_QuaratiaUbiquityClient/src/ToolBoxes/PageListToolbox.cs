@@ -4,7 +4,7 @@ using System.Drawing;
 using System.Drawing.Text;
 using System.Windows.Forms;
 
-using Win32Wrapper;
+using Quaratia.Win32Wrapper;
 
 using Quaratia.Ubiquity;
 using Quaratia.Ubiquity.Component;

@@ -6,7 +6,6 @@ using Quaratia.Ubiquity.Component;
 using Quaratia.Ubiquity.Component.Commands;
 using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.Libraries;
-using Quaratia.Ubiquity.Serialization;
 
 using Quaratia.Ubiquity.Client.Common;
 

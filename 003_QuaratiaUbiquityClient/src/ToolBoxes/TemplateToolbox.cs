@@ -5,7 +5,6 @@ using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.Client.Common;
 using Quaratia.Ubiquity.Component;
 using Quaratia.Ubiquity.Component.Commands;
-using Quaratia.Ubiquity.Utility;
 using Quaratia.Ubiquity.Libraries;
 using MenuItem = Quaratia.Ubiquity.Component.MenuItem;
 using ContextMenu = Quaratia.Ubiquity.Component.ContextMenu;

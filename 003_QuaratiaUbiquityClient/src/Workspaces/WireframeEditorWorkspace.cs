@@ -1023,13 +1023,13 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 			// bool, Color or StringAlignment, so SetTextProperties skips the property. For
 			// example, two objects with font sizes 10 and 12 leave a plain object under FontSize,
 			// and the controller's size is left untouched.
-			if (!t.ContainsKey(TextEditCapabilities.FontFamilyName))
-				t[TextEditCapabilities.FontFamilyName] = obj.FontName;
+			if (!t.ContainsKey(TextEditCapabilities.FontFamily))
+				t[TextEditCapabilities.FontFamily] = obj.FontName;
 			else
 			{
-				object val = t[TextEditCapabilities.FontFamilyName];
+				object val = t[TextEditCapabilities.FontFamily];
 				if (!val.Equals(obj.FontName))
-					t[TextEditCapabilities.FontFamilyName] = new object();
+					t[TextEditCapabilities.FontFamily] = new object();
 			}
 
 			if (!t.ContainsKey(TextEditCapabilities.FontSize))
@@ -1104,22 +1104,22 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 					t[TextEditCapabilities.FontColor] = new object();
 			}
 
-			if (!t.ContainsKey(TextEditCapabilities.VerticalAlignment))
-				t[TextEditCapabilities.VerticalAlignment] = obj.VerticalAlignment;
+			if (!t.ContainsKey(TextEditCapabilities.AllVerticalAlign))
+				t[TextEditCapabilities.AllVerticalAlign] = obj.VerticalAlignment;
 			else
 			{
-				object val = t[TextEditCapabilities.VerticalAlignment];
+				object val = t[TextEditCapabilities.AllVerticalAlign];
 				if (!val.Equals(obj.VerticalAlignment))
-					t[TextEditCapabilities.VerticalAlignment] = new object();
+					t[TextEditCapabilities.AllVerticalAlign] = new object();
 			}
 
-			if (!t.ContainsKey(TextEditCapabilities.HorizontalAlignment))
-				t[TextEditCapabilities.HorizontalAlignment] = obj.HorizontalAlignment;
+			if (!t.ContainsKey(TextEditCapabilities.AllHorizontalAlign))
+				t[TextEditCapabilities.AllHorizontalAlign] = obj.HorizontalAlignment;
 			else
 			{
-				object val = t[TextEditCapabilities.HorizontalAlignment];
+				object val = t[TextEditCapabilities.AllHorizontalAlign];
 				if (!val.Equals(obj.HorizontalAlignment))
-					t[TextEditCapabilities.HorizontalAlignment] = new object();
+					t[TextEditCapabilities.AllHorizontalAlign] = new object();
 			}
 		}
 
@@ -1133,10 +1133,10 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 			// Each property is applied only when its capability bit is in cap and the table holds
 			// a value of the expected type. A mixed-value sentinel fails the type test and is
 			// skipped.
-			if((cap & TextEditCapabilities.FontFamilyName) > 0 &&
-				t[TextEditCapabilities.FontFamilyName] is string) 
+			if((cap & TextEditCapabilities.FontFamily) > 0 &&
+				t[TextEditCapabilities.FontFamily] is string) 
 			{
-				ctrl.FontFamilyName = (string)t[TextEditCapabilities.FontFamilyName];
+				ctrl.FontFamilyName = (string)t[TextEditCapabilities.FontFamily];
 			}
 			if((cap & TextEditCapabilities.FontSize) > 0 &&
 				t[TextEditCapabilities.FontSize] is float)
@@ -1179,44 +1179,42 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 				ctrl.FontColor = (Color)t[TextEditCapabilities.FontColor];
 			
 			}
-			// These alignment checks OR cap with the flag, so they do not gate on the capability
-			// the way the other properties do. Whether the alignment is applied depends only on
-			// the value stored in the table.
-			if(t[TextEditCapabilities.VerticalAlignment] is StringAlignment)
+			// Each alignment is applied only when its capability is on, like the other properties.
+			if(t[TextEditCapabilities.AllVerticalAlign] is StringAlignment)
 			{
-				StringAlignment align = (StringAlignment)t[TextEditCapabilities.VerticalAlignment];
+				StringAlignment align = (StringAlignment)t[TextEditCapabilities.AllVerticalAlign];
 				if(align == StringAlignment.Near && 
-					(cap | TextEditCapabilities.VerticalNearAlignment) > 0 && 
+					(cap & TextEditCapabilities.VerticalAlignTop) > 0 && 
 					align == StringAlignment.Near)
 
 					ctrl.VerticalAlignment = align;
 				if(align == StringAlignment.Center && 
-					(cap | TextEditCapabilities.VerticalCenterAlignment) > 0 &&
+					(cap & TextEditCapabilities.VerticalAlignMiddle) > 0 &&
 					align == StringAlignment.Center)
 
 					ctrl.VerticalAlignment = align;
 				if(align == StringAlignment.Far && 
-					(cap | TextEditCapabilities.VerticalFarAlignment) > 0 &&
+					(cap & TextEditCapabilities.VerticalAlignBottom) > 0 &&
 					align == StringAlignment.Far)
 
 					ctrl.VerticalAlignment = align;
 			}
 
-			if(t[TextEditCapabilities.HorizontalAlignment] is StringAlignment)
+			if(t[TextEditCapabilities.AllHorizontalAlign] is StringAlignment)
 			{
-				StringAlignment align = (StringAlignment)t[TextEditCapabilities.HorizontalAlignment];
+				StringAlignment align = (StringAlignment)t[TextEditCapabilities.AllHorizontalAlign];
 				if(align == StringAlignment.Near && 
-					(cap | TextEditCapabilities.HorizontalNearAlignment) > 0 &&
+					(cap & TextEditCapabilities.HorizontalAlignLeft) > 0 &&
 					align == StringAlignment.Near)
 
 					ctrl.HorizontalAlignment = align;
 				if(align == StringAlignment.Center && 
-					(cap | TextEditCapabilities.HorizontalCenterAlignment) > 0 &&
+					(cap & TextEditCapabilities.HorizontalAlignCenter) > 0 &&
 					align == StringAlignment.Center)
 
 					ctrl.HorizontalAlignment = align;
 				if(align == StringAlignment.Far && 
-					(cap | TextEditCapabilities.HorizontalFarAlignment) > 0 &&
+					(cap & TextEditCapabilities.HorizontalAlignRight) > 0 &&
 					align == StringAlignment.Far)
 
 					ctrl.HorizontalAlignment = align;

@@ -259,7 +259,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 
 			// A shift of a full width or more leaves no drawn pixels to reuse, so the whole
 			// control is repainted instead of scrolled.
-			if (Math.Abs(delta) >= Width) 
+			if (System.Math.Abs(delta) >= Width) 
 				Invalidate();
 			else	
 			{
@@ -369,7 +369,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 
 			// A shift of a full height or more leaves nothing to reuse, so the whole control is
 			// repainted.
-			if (Math.Abs(delta) >= Height) 
+			if (System.Math.Abs(delta) >= Height) 
 				Invalidate();
 			else	
 			{
