@@ -103,6 +103,37 @@ namespace Quaratia.Ubiquity.Drawing
 		}
 
 		/// <summary>
+		/// Maps points between the world, page and device spaces of gfx from its world transform,
+		/// page unit and page scale; libgdiplus (Mono) leaves the device space unimplemented.
+		/// </summary>
+		private static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
+			Matrix m = ToDevice(src, gfx);
+			Matrix back = ToDevice(dest, gfx);
+			back.Invert();
+			m.Multiply(back, MatrixOrder.Append);
+			m.TransformPoints(points);
+		}
+
+		private static Matrix ToDevice(CoordinateSpace space, Graphics gfx) {
+			Matrix m = (space == CoordinateSpace.World) ? gfx.Transform : new Matrix();
+			if (space == CoordinateSpace.Device)
+				return m;
+			float perUnit;
+			switch (gfx.PageUnit) {
+				case GraphicsUnit.Inch: perUnit = 1f; break;
+				case GraphicsUnit.Point: perUnit = 1f / 72; break;
+				case GraphicsUnit.Document: perUnit = 1f / 300; break;
+				case GraphicsUnit.Millimeter: perUnit = 1f / 25.4f; break;
+				default: perUnit = 0; break;
+			}
+			// Display, Pixel and World page units are device pixels on the screen.
+			float sx = (perUnit == 0 ? 1 : perUnit * gfx.DpiX) * gfx.PageScale;
+			float sy = (perUnit == 0 ? 1 : perUnit * gfx.DpiY) * gfx.PageScale;
+			m.Scale(sx, sy, MatrixOrder.Append);
+			return m;
+		}
+
+		/// <summary>
 		/// Transforms a rectangle from src to dest space.
 		/// </summary>
 		/// <param name="dest">The destination space.</param>
@@ -120,7 +151,7 @@ namespace Quaratia.Ubiquity.Drawing
 			// Under rotation or shear the other corners are ignored, and a mirrored transform
 			// yields a negative width or height. For example, scale 2 then offset (10,0) maps
 			// (1,1,3,4) to corners (12,2) and (18,10), giving (12,2,6,8).
-			gfx.TransformPoints(dest,src,points);
+			TransformPoints(dest,src,points,gfx);
 			// now return a new rectangle with the transformed corners
 			return new DualRectangle(points[0],new SizeF(points[1].X - points[0].X, points[1].Y - points[0].Y));
 		}
@@ -142,7 +173,7 @@ namespace Quaratia.Ubiquity.Drawing
 			// Subtracting the mapped origin cancels the translation and leaves only the scale.
 			// With scale 2 and offset (10,20), (0,0) maps to (10,20) and (3,4) maps to (16,28), so
 			// the size becomes (6,8).
-			gfx.TransformPoints(dest,src,points);
+			TransformPoints(dest,src,points,gfx);
 			// now return a new size with the transformed poitns
 			return new DualSize(points[1].X - points[0].X, points[1].Y - points[0].Y);
 		}
@@ -160,7 +191,7 @@ namespace Quaratia.Ubiquity.Drawing
 			PointF[] points = new PointF[] {
 											point
 										   };
-			gfx.TransformPoints(dest,src,points);
+			TransformPoints(dest,src,points,gfx);
 			// The PointF converts implicitly to a DualPoint.
 			return points[0];
 		}
