@@ -106,7 +106,7 @@ namespace Quaratia.Ubiquity.Drawing
 		/// Maps points between the world, page and device spaces of gfx from its world transform,
 		/// page unit and page scale; libgdiplus (Mono) leaves the device space unimplemented.
 		/// </summary>
-		private static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
+		public static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
 			Matrix m = ToDevice(src, gfx);
 			Matrix back = ToDevice(dest, gfx);
 			back.Invert();

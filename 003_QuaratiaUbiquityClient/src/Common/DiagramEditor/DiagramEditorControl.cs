@@ -39,8 +39,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		private const int _RULER_SIZE = 20;
 		private static Pen _GridPen = new Pen(Color.Gainsboro, 0);
 		private static Pen _RubberBandPen = new Pen(Color.Gray, 0);
-		private static Font _FootnoteFont = new Font("Arial", 7f);
-
+	
 		public event DiagramObjectEventHandler DiagramObjectAction;
 		public event EventHandler CurrentEditorChanged;
 		public event EventHandler DragFinished;
@@ -75,6 +74,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		private DiagramObject _ResizeObject;
 		private ResizeBox _ResizeBox;
 		private int _PasteCount;
+		private Point _LastMouseDown;
 
 		public DiagramEditor()
 		{
@@ -128,7 +128,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 				_Diagram = value;
 				_SelectedObjects = new DiagramObjectCollection();
 				if (_Diagram != null)
-					_Diagram.UpdateAnnLinkList();
+					_Diagram.ShowFootnotes = _ShowFootnotes;
 				UpdateCanvasSize();
 				_Canvas.Invalidate();
 				OnSelectionChanged(EventArgs.Empty);
@@ -138,7 +138,14 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		public bool ShowFootnotes
 		{
 			get { return _ShowFootnotes; }
-			set { _ShowFootnotes = value; UbiquityRegistry.ShowFootnotes = value; _Canvas.Invalidate(); }
+			set
+			{
+				_ShowFootnotes = value;
+				UbiquityRegistry.ShowFootnotes = value;
+				if (_Diagram != null)
+					_Diagram.ShowFootnotes = value;
+				_Canvas.Invalidate();
+			}
 		}
 
 		public bool MaskReferences
@@ -282,25 +289,12 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 
 			DrawGrid(gfx);
 
+			// The diagram draws its template, its objects and the footnote numbers through their own
+			// Render; an object being resized is drawn again at its new size.
 			DiagramRenderingContext ctx = new DiagramRenderingContext(gfx, DiagramRenderType.Graphics, _MaskTemplates, _MaskReferences);
-			if (_Diagram.ActiveTemplate != null)
-			{
-				ctx.TemplateMode = true;
-				foreach (DiagramObject obj in _Diagram.ActiveTemplate.Diagram.DiagramObjects)
-					obj.Render(ctx);
-				ctx.TemplateMode = false;
-			}
-
-			foreach (DiagramObject obj in _Diagram.DiagramObjects)
-			{
-				if (_DragMode == DragMode.Resize && obj == _ResizeObject)
-					obj.RenderMove(ctx);
-				else
-					obj.Render(ctx);
-			}
-
-			if (_ShowFootnotes)
-				DrawFootnotes(gfx);
+			_Diagram.Render(ctx);
+			if (_DragMode == DragMode.Resize)
+				_ResizeObject.RenderMove(ctx);
 
 			foreach (DiagramObject obj in _SelectedObjects)
 			{
@@ -344,26 +338,6 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 				for (float x = 0; x < area.Width; x += _GridSize.Width)
 					for (float y = 0; y < area.Height; y += _GridSize.Height)
 						gfx.FillRectangle(Brushes.DarkGray, x, y, dot.Width, dot.Height);
-			}
-		}
-
-		/// <summary>
-		/// Numbers each annotated or linked object by its place in the diagram's footnote list, in
-		/// a small box at its top-right corner.
-		/// </summary>
-		private void DrawFootnotes(Graphics gfx)
-		{
-			int number = 0;
-			foreach (DiagramObject obj in _Diagram.AnnLinkList)
-			{
-				number++;
-				string text = number.ToString();
-				SizeF size = gfx.MeasureString(text, _FootnoteFont);
-				RectangleF rect = (RectangleF)obj.Rectangle;
-				RectangleF box = new RectangleF(rect.Right, rect.Top - size.Height, size.Width, size.Height);
-				gfx.FillRectangle(Brushes.LightYellow, box);
-				gfx.DrawRectangle(_RubberBandPen, box.X, box.Y, box.Width, box.Height);
-				gfx.DrawString(text, _FootnoteFont, Brushes.Black, box.Location);
 			}
 		}
 
@@ -442,6 +416,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 				return;
 			ClearCurrentEditor();
 
+			_LastMouseDown = e.Location;
 			PointF p = ToWorld(e.Location);
 			DiagramObject hit = _Diagram.DiagramObjects.GetTopObjectAtPoint(p);
 			bool adding = (ModifierKeys & (Keys.Shift | Keys.Control)) != 0;
@@ -586,7 +561,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		{
 			if (_Diagram == null)
 				return;
-			Point at = _Canvas.PointToClient(MousePosition);
+			Point at = _LastMouseDown;
 			DiagramObject hit = _Diagram.DiagramObjects.GetTopObjectAtPoint(ToWorld(at));
 			if (hit != null)
 			{
@@ -603,7 +578,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		/// Opens the object's own editor: in place over the canvas, or as a dialog. An in-place
 		/// editor saves itself back through ApplyEdit when it is hidden.
 		/// </summary>
-		public void OpenEditor(DiagramObject obj)
+		private void OpenEditor(DiagramObject obj)
 		{
 			IEditableObject editable = obj as IEditableObject;
 			if (editable == null || !editable.CanEdit)
@@ -852,7 +827,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		{
 			if (_Diagram == null)
 				return;
-			Diagram clip = Clipboard.GetDataObject().GetData(typeof(Diagram)) as Diagram;
+			DiagramObjectCollection clip = Clipboard.GetDataObject().GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
 			if (clip == null)
 				return;
 			SizeF offset = new SizeF(_GridSize.Width * _PasteCount, _GridSize.Height * _PasteCount);
@@ -860,9 +835,9 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			AddObjects(clip, offset);
 		}
 
-		private void AddObjects(Diagram source, SizeF offset)
+		private void AddObjects(DiagramObjectCollection source, SizeF offset)
 		{
-			DiagramObjectCollection objs = source.DiagramObjects.DeepCopy(_Diagram.ContainingDocument);
+			DiagramObjectCollection objs = source.DeepCopy(_Diagram.ContainingDocument);
 			Edit.DiagramEdit edit = NewEdit(DiagramEditAction.Add, objs);
 			edit.MovementOffset = offset;
 			ApplyEdit(edit);
@@ -872,7 +847,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		private void Canvas_DragOver(object sender, DragEventArgs e)
 		{
 			bool accepted = _Diagram != null &&
-				(e.Data.GetDataPresent(typeof(Diagram)) || e.Data.GetDataPresent(typeof(Template)));
+				(e.Data.GetDataPresent(typeof(DiagramObjectCollection)) || e.Data.GetDataPresent(typeof(Template)));
 			e.Effect = accepted ? DragDropEffects.Copy : DragDropEffects.None;
 		}
 
@@ -892,11 +867,11 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 				ApplyEdit(edit);
 				return;
 			}
-			Diagram source = e.Data.GetData(typeof(Diagram)) as Diagram;
-			if (source == null || source.DiagramObjects.Count == 0)
+			DiagramObjectCollection source = e.Data.GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
+			if (source == null || source.Count == 0)
 				return;
 			PointF p = ToWorld(_Canvas.PointToClient(new Point(e.X, e.Y)));
-			RectangleF bounds = source.DiagramObjects.BoundingRectangle;
+			RectangleF bounds = source.BoundingRectangle;
 			AddObjects(source, new SizeF(Snap(p.X, _GridSize.Width) - bounds.Left, Snap(p.Y, _GridSize.Height) - bounds.Top));
 		}
 

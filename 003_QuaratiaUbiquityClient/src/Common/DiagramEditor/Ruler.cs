@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using System.Collections;
 
 using Quaratia.Win32Wrapper;
+using Quaratia.Ubiquity.Drawing;
 
 namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 {
@@ -216,13 +217,13 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			gfx.TranslateTransform (-StartPosition, 0f);
 
 			PointF [] pts = { LastCanvasPosition };
-			gfx.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, pts);
+			pts [0] = DrawingFunctions.TransformPoint (CoordinateSpace.World, CoordinateSpace.Device, pts [0], gfx);
 			// The scale is shifted by the canvas position mapped through the current transform, so
 			// ticks follow the scroll.
 			gfx.TranslateTransform (-pts [0].X, 0f);
 
 			PointF [] rectPts = { new PointF (cr.Left, Top), new PointF (cr.Right, Bottom) };
-			gfx.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, rectPts);
+			DrawingFunctions.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, rectPts, gfx);
 
 			DrawMarkers (gfx, rectPts [0], rectPts [1]);
 			base.OnPaint(e);
@@ -318,11 +319,11 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			gfx.TranslateTransform (0f, -StartPosition);
 
 			PointF [] pts = { LastCanvasPosition };
-			gfx.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, pts);
+			pts [0] = DrawingFunctions.TransformPoint (CoordinateSpace.World, CoordinateSpace.Device, pts [0], gfx);
 			gfx.TranslateTransform (0f, -pts [0].Y);
 
 			PointF [] rectPts = { new PointF (Left, cr.Top), new PointF (Right, cr.Bottom) };
-			gfx.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, rectPts);
+			DrawingFunctions.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, rectPts, gfx);
 
 			DrawMarkers (gfx, rectPts [0], rectPts [1]);
 			base.OnPaint(e);
