@@ -98,7 +98,7 @@ namespace Quaratia.Ubiquity.Client
 				if(UbiquityUserRegistryKey.GetValue("gridstyle")!=null)
 					return (GridStyle)Enum.Parse(typeof(GridStyle), (string)UbiquityUserRegistryKey.GetValue("gridstyle"));
 				else
-					return GridStyle.Invisible;					
+					return GridStyle.None;					
 			}
 			set
 			{
