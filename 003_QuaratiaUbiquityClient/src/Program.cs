@@ -39,8 +39,10 @@ namespace Quaratia.Ubiquity.Client
 			client.Components.Add(new TextEditingMenus());
 
 			client.ToolBoxes.Add(new PageListToolbox());
+			client.ToolBoxes.Add(new LinkEditToolbox());
 			client.ToolBoxes.Add(new AnnLinkListToolbox());
 
+			client.Workspaces.Add(new WireframeEditorWorkspace());
 			client.Workspaces.Add(new PageExplorerWorkspace());
 
 			return client;
