@@ -51,7 +51,7 @@ namespace Quaratia.Ubiquity.Client
 
 		private DesignDocument _Document;
 		private PersistableObject _OuterObject;
-		private object _InnerObject;
+		private PersistableObject _InnerObject;
 		private string _CurrentFilePath = "";
 		private bool _WorkspaceIsDialog;
 		private PersistableObject _DialogReturnObject;
@@ -123,7 +123,7 @@ namespace Quaratia.Ubiquity.Client
 			get { return _OuterObject; }
 		}
 
-		public object InnerObject
+		public PersistableObject InnerObject
 		{
 			get { return _InnerObject; }
 		}
@@ -639,7 +639,7 @@ namespace Quaratia.Ubiquity.Client
 			SetOuterObject(_DialogReturnObject);
 		}
 
-		public void SetInnerObject(object innerObject)
+		public void SetInnerObject(PersistableObject innerObject)
 		{
 			_InnerObject = innerObject;
 			Raise(InnerObjectChanged);

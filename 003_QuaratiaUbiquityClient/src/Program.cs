@@ -39,11 +39,16 @@ namespace Quaratia.Ubiquity.Client
 			client.Components.Add(new TextEditingMenus());
 
 			client.ToolBoxes.Add(new PageListToolbox());
+			client.ToolBoxes.Add(new LibraryToolbox());
+			client.ToolBoxes.Add(new ReferenceToolbox());
+			client.ToolBoxes.Add(new TemplateToolbox());
+			client.ToolBoxes.Add(new PropertyGridToolBox());
 			client.ToolBoxes.Add(new LinkEditToolbox());
 			client.ToolBoxes.Add(new AnnLinkListToolbox());
 
 			client.Workspaces.Add(new WireframeEditorWorkspace());
 			client.Workspaces.Add(new PageExplorerWorkspace());
+			client.Workspaces.Add(new VisionWorkspace());
 
 			return client;
 		}

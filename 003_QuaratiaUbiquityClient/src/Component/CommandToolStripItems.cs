@@ -2,6 +2,8 @@ using System;
 using System.Drawing;
 using System.Windows.Forms;
 using Quaratia.Ubiquity.Component.Commands;
+using Quaratia.Ubiquity.Client.Common;
+using Quaratia.Ubiquity.Client.Common.ColorSelector;
 
 namespace Quaratia.Ubiquity.Component
 {
@@ -56,51 +58,49 @@ namespace Quaratia.Ubiquity.Component
 	}
 
 	/// <summary>
-	/// The toolbar button of a colour command: its drop-down offers
-	/// the palette, "Auto" and "Other...".
+	/// The toolbar button of a colour command: a click opens the colour palette beneath it,
+	/// whose "Auto" (when allowed) gives Color.Empty and "Other" (when allowed) a colour dialog.
 	/// </summary>
-	internal class CommandColorButton : ToolStripDropDownButton
+	internal class CommandColorButton : ToolStripButton
 	{
 		private ColorSelectCommandInfo _Info;
+		private NonFocusingPopupControlContainer _Popup = new NonFocusingPopupControlContainer();
+		private ColorSelectorPanel _Panel = new ColorSelectorPanel();
 
 		public CommandColorButton(Command command, string text) : base(text)
 		{
 			_Info = (ColorSelectCommandInfo)command.Info;
+			_Popup.Size = _Panel.Size;
+			_Popup.Controls.Add(_Panel);
+			_Panel.ColorSelected += new ColorSelectedEventHandler(Panel_ColorSelected);
+			_Panel.AutoSelected += new EventHandler(Panel_AutoSelected);
+			_Panel.OtherSelected += new EventHandler(Panel_OtherSelected);
+		}
+
+		protected override void OnClick(EventArgs e)
+		{
+			base.OnClick(e);
+			_Popup.ShowPopup(Parent.PointToScreen(new Point(Bounds.Left, Bounds.Bottom)));
+		}
+
+		private void Panel_ColorSelected(object sender, ColorSelectedEventArgs e)
+		{
+			_Popup.HidePopup();
+			_Info.Execute(e.Color);
+		}
+
+		private void Panel_AutoSelected(object sender, EventArgs e)
+		{
+			_Popup.HidePopup();
 			if (_Info.AllowAuto)
-				DropDownItems.Add(new ToolStripMenuItem("Auto", null, new EventHandler(Auto_Click)));
-			foreach (Color color in _Info.Colors)
-			{
-				ToolStripMenuItem item = new ToolStripMenuItem(color.Name, SwatchImage(color), new EventHandler(Color_Click));
-				item.Tag = color;
-				DropDownItems.Add(item);
-			}
-			if (_Info.AllowOther)
-				DropDownItems.Add(new ToolStripMenuItem("Other...", null, new EventHandler(Other_Click)));
+				_Info.Execute(Color.Empty);
 		}
 
-		private static Image SwatchImage(Color color)
+		private void Panel_OtherSelected(object sender, EventArgs e)
 		{
-			Bitmap bitmap = new Bitmap(16, 16);
-			using (Graphics g = Graphics.FromImage(bitmap))
-			{
-				g.Clear(color);
-				g.DrawRectangle(Pens.Gray, 0, 0, 15, 15);
-			}
-			return bitmap;
-		}
-
-		private void Auto_Click(object sender, EventArgs e)
-		{
-			_Info.Execute(Color.Empty);
-		}
-
-		private void Color_Click(object sender, EventArgs e)
-		{
-			_Info.Execute((Color)((ToolStripItem)sender).Tag);
-		}
-
-		private void Other_Click(object sender, EventArgs e)
-		{
+			_Popup.HidePopup();
+			if (!_Info.AllowOther)
+				return;
 			ColorDialog dialog = new ColorDialog();
 			if (_Info.Value is Color)
 				dialog.Color = (Color)_Info.Value;

@@ -33,7 +33,7 @@ namespace Quaratia.Ubiquity.Component
 		event CancelEventHandler ClientClosing;
 
 		PersistableObject OuterObject { get; }
-		object InnerObject { get; }
+		PersistableObject InnerObject { get; }
 		DesignDocument Document { get; }
 		Form Form { get; }
 		string CurrentFilePath { get; }
@@ -52,7 +52,7 @@ namespace Quaratia.Ubiquity.Component
 
 		void SetOuterObject(PersistableObject outerObject);
 		void SetOuterObjectDialog(PersistableObject outerObject);
-		void SetInnerObject(object innerObject);
+		void SetInnerObject(PersistableObject innerObject);
 		void ClearEditors();
 		void RequestReferenceRefresh();
 		void BringToFront(IToolBox toolBox);

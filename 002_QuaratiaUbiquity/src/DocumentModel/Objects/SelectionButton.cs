@@ -54,11 +54,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
     {
         #region Private Static Fields
 
-        /// <summary>
-        /// This static field is never assigned in this file, so it must be set before any editing
-        /// or auto-size call, or those calls get a null reference.
-        /// </summary>
-        private static ControlledPanel _EDITOR_CONTAINER;
+        private static ControlledPanel _EDITOR_CONTAINER = new ControlledPanel();
 
         #endregion
 

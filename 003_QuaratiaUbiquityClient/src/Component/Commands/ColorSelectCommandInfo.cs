@@ -3,8 +3,8 @@ using System.Drawing;
 namespace Quaratia.Ubiquity.Component.Commands
 {
 	/// <summary>
-	/// A colour chosen from a palette. With allowAuto the palette offers "Auto" (Color.Empty); with
-	/// allowOther it offers "Other", a free choice of colour.
+	/// A colour chosen from the colour palette. With allowAuto its "Auto" gives Color.Empty; with
+	/// allowOther its "Other" gives a free choice of colour.
 	/// </summary>
 	public class ColorSelectCommandInfo : CommandInfo
 	{
