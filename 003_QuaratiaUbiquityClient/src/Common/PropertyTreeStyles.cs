@@ -28,7 +28,7 @@ namespace Quaratia.Ubiquity.Client.Common
 		private string DefStyle="(Default)";
 		public PropertyTreeStyles()
 		{
-			string filename=System.Environment.GetFolderPath(Environment.SpecialFolder.System) + @"\DevExpress.XtraTreeList.Styles.xml";
+			string filename=Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.System), "DevExpress.XtraTreeList.Styles.xml");
 			// "(Default)" is always the first entry, even when the file is missing, so Styles is
 			// never empty.
 			styles.Add(DefStyle);
