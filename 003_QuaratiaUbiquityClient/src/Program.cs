@@ -36,6 +36,7 @@ namespace Quaratia.Ubiquity.Client
 			client.LoadDefaultDocument();
 
 			client.Components.Add(new BaseMenus());
+			client.Components.Add(new FileEditMenus());
 			client.Components.Add(new TextEditingMenus());
 
 			client.ToolBoxes.Add(new PageListToolbox());

@@ -64,6 +64,19 @@ namespace Ubiquity.Tests
 		}
 
 		/// <summary>
+		/// Answers the next message box with its button of that text.
+		/// </summary>
+		static void AnswerMessage(string button)
+		{
+			Answer("", delegate(Form form)
+			{
+				foreach (Control control in form.Controls)
+					if (control.Text == button)
+						((Button)control).PerformClick();
+			});
+		}
+
+		/// <summary>
 		/// Edits a node's label as the user does: type the name, then leave the editor.
 		/// </summary>
 		static void Rename(TreeView tree, TreeNode node, string name)
@@ -132,6 +145,28 @@ namespace Ubiquity.Tests
 		}
 
 		[Fact]
+		public void FilesRoundTripTheDocumentAndExitAsksToSave()
+		{
+			string path = Path.Combine(ApplicationFiles.TemporaryPath, "site.ubx");
+			_Client.Document.Sitemap.RootPage.Name = "Start";
+			_Client.SaveDocument(path);
+			AnswerMessage("No");
+			MenuItem("&File", "&New").PerformClick();
+			Assert.Equal("Home", ((Page)_Client.OuterObject).Name);
+			Assert.Equal("", _Client.CurrentFilePath);
+
+			_Client.LoadDocument(path);
+			Assert.Equal(path, _Client.CurrentFilePath);
+			Assert.Equal("Start", ((Page)_Client.OuterObject).Name);
+			Assert.Equal("(Start(Page 1,Page 2,Page 3))", Outline(_Client.Document.Sitemap.Tree));
+
+			// Exit asks whether to save; Cancel keeps the window open
+			AnswerMessage("Cancel");
+			MenuItem("&File", "E&xit").PerformClick();
+			Assert.True(_Client.Visible);
+		}
+
+		[Fact]
 		public void PageTreeEditsAreUndoneAndRedone()
 		{
 			PageListToolbox box = Find<PageListToolbox>(_Client.ToolBoxes);
@@ -151,7 +186,7 @@ namespace Ubiquity.Tests
 
 			// Renames through the label editor: an empty or taken name is refused
 			Rename(tree, home.Nodes[1], "");
-			Answer("", delegate(Form form) { form.Close(); });
+			AnswerMessage("OK");
 			Rename(tree, home.Nodes[1], "Page 3");
 			Assert.Equal(outlines[8], Outline(_Client.Document.Sitemap.Tree));
 			Rename(tree, home.Nodes[1], "Contact");
@@ -208,7 +243,7 @@ namespace Ubiquity.Tests
 				Get<Button>(form, "ButtonOK").PerformClick();
 			});
 			MenuItem("&Wireframe", "&Grid").PerformClick();
-			_Client.ActiveControl = null;
+			AnswerMessage("No");
 			_Client.Close();
 
 			MainForm next = Program.CreateClient();
