@@ -66,7 +66,7 @@ namespace Quaratia.Ubiquity.Client
 		private Hashtable _ToolBoxPages = new Hashtable();
 
 		private MenuStrip _MenuStrip = new MenuStrip();
-		private ToolStripPanel _ToolBarPanel = new ToolStripPanel();
+		private Panel _ToolBarPanel = new Panel();
 		private StatusStrip _StatusStrip = new StatusStrip();
 		private TabControl _LeftTabs = new TabControl();
 		private TabControl _RightTabs = new TabControl();
@@ -90,6 +90,7 @@ namespace Quaratia.Ubiquity.Client
 			_LeftSplitter.Dock = DockStyle.Left;
 			_RightSplitter.Dock = DockStyle.Right;
 			_ToolBarPanel.Dock = DockStyle.Top;
+			_ToolBarPanel.AutoSize = true;
 
 			_Header.Dock = DockStyle.Top;
 			_Header.Height = 28;
@@ -366,31 +367,52 @@ namespace Quaratia.Ubiquity.Client
 				command.Info.Execute(command.Info.Value);
 		}
 
+		// Maps each toolbar row number to the panel holding that row
+		private SortedList _ToolBarRows = new SortedList();
+
 		private void AddToolBar(ToolBar toolBar)
 		{
 			ToolStrip strip = new ToolStrip();
+			strip.Name = toolBar.Text;
 			strip.Text = toolBar.Text;
 			strip.Tag = toolBar;
+			strip.Dock = DockStyle.None;
+			strip.GripStyle = ToolStripGripStyle.Hidden;
 			foreach (MenuItem item in toolBar.MenuItems)
 				strip.Items.Add(CreateToolBarItem(item));
 			strip.Visible = toolBar.Visible;
 			toolBar.VisibleChanged += new EventHandler(ToolBar_VisibleChanged);
-			// The toolbars of a row are placed by column; rows follow the row numbers.
-			_ToolBarPanel.Join(strip, toolBar.DockRow);
+			_ToolStrips[toolBar] = strip;
+
+			// One row a row number, top to bottom; in a row the toolbars go by column.
+			FlowLayoutPanel row = (FlowLayoutPanel)_ToolBarRows[toolBar.DockRow];
+			if (row == null)
+			{
+				row = new FlowLayoutPanel();
+				row.Dock = DockStyle.Top;
+				row.AutoSize = true;
+				row.WrapContents = false;
+				_ToolBarRows[toolBar.DockRow] = row;
+				_ToolBarPanel.Controls.Add(row);
+				// A top-docked control further back is placed higher.
+				foreach (FlowLayoutPanel each in _ToolBarRows.Values)
+					each.BringToFront();
+			}
+			row.Controls.Add(strip);
+			int index = 0;
+			foreach (ToolStrip other in row.Controls)
+				if (((ToolBar)other.Tag).DockCol <= toolBar.DockCol && other != strip)
+					index++;
+			row.Controls.SetChildIndex(strip, index);
 		}
 
-		private ToolStrip FindToolStrip(ToolBar toolBar)
-		{
-			foreach (Control control in _ToolBarPanel.Controls)
-				if (control.Tag == toolBar)
-					return (ToolStrip)control;
-			return null;
-		}
+		// Maps each toolbar to the strip showing it
+		private Hashtable _ToolStrips = new Hashtable();
 
 		private void ToolBar_VisibleChanged(object sender, EventArgs e)
 		{
 			ToolBar toolBar = (ToolBar)sender;
-			FindToolStrip(toolBar).Visible = toolBar.Visible;
+			((ToolStrip)_ToolStrips[toolBar]).Visible = toolBar.Visible;
 		}
 
 		/// <summary>

@@ -26,8 +26,6 @@ namespace Ubiquity.Tests
 
 		public ClientTests()
 		{
-			// The program runs from its folder, where the property tree finds its styles file.
-			Environment.CurrentDirectory = Path.GetDirectoryName(typeof(MainForm).Assembly.Location);
 			ApplicationFiles.Initialize();
 			_Client = Program.CreateClient();
 			_Client.Show();
@@ -215,12 +213,7 @@ namespace Ubiquity.Tests
 			Assert.False(box.BoxVisible);
 			Assert.Null(box.Parent.Parent);
 			MenuItem("&View", "&Toolbars", "Formatting").PerformClick();
-			ToolStrip formatting = null;
-			foreach (Control control in _Client.Controls)
-				if (control is ToolStripPanel)
-					foreach (ToolStrip strip in control.Controls)
-						if (strip.Text == "Formatting")
-							formatting = strip;
+			Control formatting = _Client.Controls.Find("Formatting", true)[0];
 			Assert.False(formatting.Visible);
 
 			MenuItem("&View", "&Reset Windows").PerformClick();

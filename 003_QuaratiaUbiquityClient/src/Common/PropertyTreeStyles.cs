@@ -28,7 +28,10 @@ namespace Quaratia.Ubiquity.Client.Common
 		private string DefStyle="(Default)";
 		public PropertyTreeStyles()
 		{
-			string filename=Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.System), "DevExpress.XtraTreeList.Styles.xml");
+			// Mono has no system folder (""): the file is then looked for beside the program.
+			string folder=System.Environment.GetFolderPath(Environment.SpecialFolder.System);
+			if (folder.Length==0) folder=Path.GetDirectoryName(typeof(PropertyTreeStyles).Assembly.Location);
+			string filename=Path.Combine(folder, "DevExpress.XtraTreeList.Styles.xml");
 			// "(Default)" is always the first entry, even when the file is missing, so Styles is
 			// never empty.
 			styles.Add(DefStyle);
