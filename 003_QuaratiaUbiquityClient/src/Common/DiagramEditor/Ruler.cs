@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using System.Collections;
 
 using Quaratia.Win32Wrapper;
+using Quaratia.Ubiquity.Drawing;
 
 namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 {
@@ -216,13 +217,13 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			gfx.TranslateTransform (-StartPosition, 0f);
 
 			PointF [] pts = { LastCanvasPosition };
-			Quaratia.Ubiquity.Drawing.DrawingFunctions.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, pts, gfx);
+			pts [0] = DrawingFunctions.TransformPoint (CoordinateSpace.World, CoordinateSpace.Device, pts [0], gfx);
 			// The scale is shifted by the canvas position mapped through the current transform, so
 			// ticks follow the scroll.
 			gfx.TranslateTransform (-pts [0].X, 0f);
 
 			PointF [] rectPts = { new PointF (cr.Left, Top), new PointF (cr.Right, Bottom) };
-			Quaratia.Ubiquity.Drawing.DrawingFunctions.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, rectPts, gfx);
+			DrawingFunctions.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, rectPts, gfx);
 
 			DrawMarkers (gfx, rectPts [0], rectPts [1]);
 			base.OnPaint(e);
@@ -259,7 +260,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 
 			// A shift of a full width or more leaves no drawn pixels to reuse, so the whole
 			// control is repainted instead of scrolled.
-			if (Math.Abs(delta) >= Width) 
+			if (System.Math.Abs(delta) >= Width) 
 				Invalidate();
 			else	
 			{
@@ -318,11 +319,11 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			gfx.TranslateTransform (0f, -StartPosition);
 
 			PointF [] pts = { LastCanvasPosition };
-			Quaratia.Ubiquity.Drawing.DrawingFunctions.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, pts, gfx);
+			pts [0] = DrawingFunctions.TransformPoint (CoordinateSpace.World, CoordinateSpace.Device, pts [0], gfx);
 			gfx.TranslateTransform (0f, -pts [0].Y);
 
 			PointF [] rectPts = { new PointF (Left, cr.Top), new PointF (Right, cr.Bottom) };
-			Quaratia.Ubiquity.Drawing.DrawingFunctions.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, rectPts, gfx);
+			DrawingFunctions.TransformPoints (CoordinateSpace.World, CoordinateSpace.Device, rectPts, gfx);
 
 			DrawMarkers (gfx, rectPts [0], rectPts [1]);
 			base.OnPaint(e);
@@ -369,7 +370,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 
 			// A shift of a full height or more leaves nothing to reuse, so the whole control is
 			// repainted.
-			if (Math.Abs(delta) >= Height) 
+			if (System.Math.Abs(delta) >= Height) 
 				Invalidate();
 			else	
 			{
