@@ -33,6 +33,8 @@ namespace Ubiquity.Tests
 
 		public CanvasTests()
 		{
+			// An existing Libraries folder tells Initialize the default settings were copied before.
+			System.IO.Directory.CreateDirectory(System.IO.Path.Combine(Application.LocalUserAppDataPath, "Libraries"));
 			ApplicationFiles.Initialize();
 			_Doc = new DesignDocument();
 			_Form.Size = new Size(900, 700);
@@ -47,7 +49,9 @@ namespace Ubiquity.Tests
 			_Form.Controls.Add(_Editor);
 			_Form.Show();
 			_Editor.Diagram = _Doc.Sitemap.RootPage.Diagram;
-			_Canvas = _Editor.Controls[_Editor.Controls.Count - 1].Controls[0];
+			foreach (Control c in _Editor.Controls)
+				if (c is Panel)
+					_Canvas = c.Controls[0];
 		}
 
 		public void Dispose()
@@ -112,7 +116,8 @@ namespace Ubiquity.Tests
 
 		static bool Drawn(Bitmap bmp, RectangleF inches)
 		{
-			Rectangle r = Rectangle.Round(new RectangleF(inches.X * 96, inches.Y * 96, inches.Width * 96, inches.Height * 96));
+			Rectangle r = Rectangle.Intersect(new Rectangle(0, 0, bmp.Width - 1, bmp.Height - 1),
+				Rectangle.Round(new RectangleF(inches.X * 96, inches.Y * 96, inches.Width * 96, inches.Height * 96)));
 			for (int x = r.Left; x <= r.Right; x++)
 				for (int y = r.Top; y <= r.Bottom; y++)
 					if (bmp.GetPixel(x, y).ToArgb() != Color.White.ToArgb())
@@ -196,9 +201,11 @@ namespace Ubiquity.Tests
 			RectangularDiagramObject rect = Add(new RectangleObject(_Doc), 2, 2, 1, 1);
 			_Editor.AddAnnotation(rect);
 			Assert.NotNull(rect.Annotation);
-			Assert.False(Drawn(Render(), new RectangleF(1.96f, 1.96f, 0.02f, 0.02f)));
+			Mouse("OnMouseDown", 5, 5);
+			RectangleF corner = new RectangleF(1.93f, 1.93f, 0.02f, 0.02f);
+			Assert.False(Drawn(Render(), corner));
 			_Editor.ShowFootnotes = true;
-			Assert.True(Drawn(Render(), new RectangleF(1.96f, 1.96f, 0.02f, 0.02f)));
+			Assert.True(Drawn(Render(), corner));
 			UndoRedo(delegate { Assert.Null(rect.Annotation); });
 			Assert.NotNull(rect.Annotation);
 		}

@@ -30,10 +30,10 @@ namespace Quaratia.Ubiquity.DocumentModel
 
         protected static Color _DEFAULT_FONT_COLOR = Color.Black;
         private static PointF[] _NO_CONNECTION_POINTS = null;
-        private static Pen _SelectBorderPen = null;
-        private static Pen _HairlinePen = null;
-        private static Brush _AllowMoveDragRectangleBrush = null;
-        private static Brush _NoMoveDragRectangleBrush = null;
+        private static Pen _SelectBorderPen = new Pen(Color.DimGray, 0f);
+        private static Pen _HairlinePen = new Pen(Color.Black, 0f);
+        private static Brush _AllowMoveDragRectangleBrush = new SolidBrush(Color.White);
+        private static Brush _NoMoveDragRectangleBrush = new SolidBrush(Color.DarkGray);
         /// <summary>
         /// Handle size in device units. It is converted to world units each time the handles are
         /// laid out.

@@ -196,8 +196,8 @@ namespace Quaratia.Ubiquity.DocumentModel
 		public void GetResizeBoxAt(PointF loc, Graphics gfx, out DiagramObject foundObject, out ResizeBox box)
 		{
 			//calculate threshold length in 'document coordinates' - from device coordinates
-			float threshold = Quaratia.Ubiquity.Drawing.DrawingFunctions.TransformSize(System.Drawing.Drawing2D.CoordinateSpace.Device,
-				System.Drawing.Drawing2D.CoordinateSpace.World,
+			float threshold = Quaratia.Ubiquity.Drawing.DrawingFunctions.TransformSize(System.Drawing.Drawing2D.CoordinateSpace.World,
+				System.Drawing.Drawing2D.CoordinateSpace.Device,
 				new SizeF(_RESIZE_RECT_THRESHOLD, 0),
 				gfx).Width;
 

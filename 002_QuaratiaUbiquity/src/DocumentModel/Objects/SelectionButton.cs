@@ -55,10 +55,10 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         #region Private Static Fields
 
         /// <summary>
-        /// This static field is never assigned in this file, so it must be set before any editing
-        /// or auto-size call, or those calls get a null reference.
+        /// Shared by every selection button: holds the text panel and the selection box while one
+        /// is edited, and measures the auto size.
         /// </summary>
-        private static ControlledPanel _EDITOR_CONTAINER;
+        private static ControlledPanel _EDITOR_CONTAINER = new ControlledPanel();
 
         #endregion
 
@@ -71,10 +71,9 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
         const float _PADDING = 2;
         /// <summary>
-        /// Static readonly and not assigned in this file, so unless it is set elsewhere it stays at
-        /// its default size.
+        /// The check or radio box, in device pixels.
         /// </summary>
-        protected static readonly DualSize _SELECTION_BUTTON_SIZE;
+        protected static readonly DualSize _SELECTION_BUTTON_SIZE = new DualSize(13f, 13f);
 
         #endregion
 

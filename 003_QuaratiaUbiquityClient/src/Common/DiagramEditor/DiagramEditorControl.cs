@@ -75,6 +75,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		private ResizeBox _ResizeBox;
 		private int _PasteCount;
 		private Point _LastMouseDown;
+		private static IDataObject _CopiedData;
 
 		public DiagramEditor()
 		{
@@ -808,7 +809,8 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			if (_Diagram == null || _SelectedObjects.Count == 0)
 				return;
 			Diagram clip = new Diagram(false, _Diagram.ContainingDocument, _SelectedObjects.DeepCopy(_Diagram.ContainingDocument));
-			Clipboard.SetDataObject(clip.GetDataObject());
+			_CopiedData = clip.GetDataObject();
+			Clipboard.SetDataObject(_CopiedData);
 			_PasteCount = 1;
 		}
 
@@ -827,7 +829,17 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		{
 			if (_Diagram == null)
 				return;
-			DiagramObjectCollection clip = Clipboard.GetDataObject().GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
+			DiagramObjectCollection clip;
+			try
+			{
+				clip = Clipboard.GetDataObject().GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
+			}
+			catch (System.Runtime.Serialization.SerializationException)
+			{
+				// Mono's clipboard hands over only serializable data, so objects copied in this
+				// process are read from the data kept at the copy.
+				clip = _CopiedData.GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
+			}
 			if (clip == null)
 				return;
 			SizeF offset = new SizeF(_GridSize.Width * _PasteCount, _GridSize.Height * _PasteCount);
