@@ -369,9 +369,10 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		protected override void OnLayout(LayoutEventArgs e)
 		{
 			base.OnLayout(e);
-			// The top ruler starts above the left ruler, so its zero is moved right by that width.
+			// The top ruler starts above the left ruler, so its zero is moved right by that width;
+			// the ruler applies its start position twice (once more through the canvas position).
 			Graphics gfx = _HRuler.CreateGraphics();
-			_HRuler.StartPosition = -_VRuler.Width / gfx.DpiX;
+			_HRuler.StartPosition = -_VRuler.Width / 2 / gfx.DpiX;
 			gfx.Dispose();
 		}
 
