@@ -55,8 +55,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         #region Private Static Fields
 
         /// <summary>
-        /// Shared by every selection button: holds the text panel and the selection box while one
-        /// is edited, and measures the auto size.
+        /// Shared by every selection button, like the text editor of PlainTextObject.
         /// </summary>
         private static ControlledPanel _EDITOR_CONTAINER = new ControlledPanel();
 
@@ -71,9 +70,9 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
         const float _PADDING = 2;
         /// <summary>
-        /// The check or radio box, in device pixels.
+        /// The check box or radio circle, in device pixels.
         /// </summary>
-        protected static readonly DualSize _SELECTION_BUTTON_SIZE = new DualSize(13f, 13f);
+        protected static readonly DualSize _SELECTION_BUTTON_SIZE = new DualSize(13, 13);
 
         #endregion
 
