@@ -552,11 +552,11 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 
 			if (mode != DragMode.None && DragFinished != null)
 				DragFinished(this, EventArgs.Empty);
-			if (e.Button == MouseButtons.Right)
-			{
-				DiagramObject hit = _Diagram.DiagramObjects.GetTopObjectAtPoint(ToWorld(e.Location));
-				OnDiagramObjectAction(new DiagramObjectEventArgs(hit, _Canvas.PointToScreen(e.Location), e.Button, MouseAction.Up));
-			}
+			// Raised after every click or drag so the selection's commands follow it; a right
+			// button gets the screen point for its context menu.
+			DiagramObject hit = _Diagram.DiagramObjects.GetTopObjectAtPoint(ToWorld(e.Location));
+			Point at = (e.Button == MouseButtons.Right) ? _Canvas.PointToScreen(e.Location) : e.Location;
+			OnDiagramObjectAction(new DiagramObjectEventArgs(hit, at, e.Button, MouseAction.Up));
 		}
 
 		private void Canvas_DoubleClick(object sender, EventArgs e)
