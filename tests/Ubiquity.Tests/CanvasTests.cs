@@ -1,72 +1,81 @@
 using System;
 using System.Collections;
 using System.Drawing;
+using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
 using Quaratia.Ubiquity;
+using Quaratia.Ubiquity.Client;
 using Quaratia.Ubiquity.Client.Common.DiagramEditor;
+using Quaratia.Ubiquity.Client.Workspaces;
 using Quaratia.Ubiquity.DocumentModel;
-using Quaratia.Ubiquity.DocumentModel.Edit;
 using Quaratia.Ubiquity.DocumentModel.Objects;
 using Quaratia.Ubiquity.Libraries;
 using Xunit;
-using Button = Quaratia.Ubiquity.DocumentModel.Objects.Button;
-using CheckBox = Quaratia.Ubiquity.DocumentModel.Objects.Checkbox;
-using ComboBox = Quaratia.Ubiquity.DocumentModel.Objects.ComboBox;
-using ListBox = Quaratia.Ubiquity.DocumentModel.Objects.ListBox;
-using RadioButton = Quaratia.Ubiquity.DocumentModel.Objects.RadioButton;
 using TextBox = Quaratia.Ubiquity.DocumentModel.Objects.TextBox;
 
 namespace Ubiquity.Tests
 {
 	/// <summary>
-	/// The wireframe canvas on a page of a new document, with its edits committed and kept for
-	/// undo the way the wireframe workspace does; the mouse is driven through the canvas control.
+	/// The wireframe canvas in the program's main window, on the Home page: the mouse is driven
+	/// through the canvas control, commands through the menus, undo and redo through the window.
 	/// </summary>
 	public class CanvasTests : IDisposable
 	{
-		DesignDocument _Doc;
-		Form _Form = new Form();
-		DiagramEditor _Editor = new DiagramEditor();
+		MainForm _Client;
+		DiagramEditor _Editor;
 		Control _Canvas;
-		ArrayList _Undo = new ArrayList();
 
 		public CanvasTests()
 		{
+			Environment.CurrentDirectory = Path.GetDirectoryName(typeof(MainForm).Assembly.Location);
 			// An existing Libraries folder tells Initialize the default settings were copied before.
-			System.IO.Directory.CreateDirectory(System.IO.Path.Combine(Application.LocalUserAppDataPath, "Libraries"));
+			Directory.CreateDirectory(Path.Combine(Application.LocalUserAppDataPath, "Libraries"));
 			ApplicationFiles.Initialize();
-			_Doc = new DesignDocument();
-			_Form.Size = new Size(900, 700);
-			_Editor.Dock = DockStyle.Fill;
-			_Editor.BackColor = Color.White;
-			_Editor.TextEditController = new TextEditController();
-			_Editor.GridStyle = GridStyle.None;
-			_Editor.GridSize = new SizeF(0.25f, 0.25f);
-			_Editor.SnapToGrid = true;
-			_Editor.ShowFootnotes = false;
-			_Editor.DiagramEdit += delegate(object s, DocumentEditEventArgs e) { e.Edit.Commit(); _Undo.Add(e.Edit); };
-			_Form.Controls.Add(_Editor);
-			_Form.Show();
-			_Editor.Diagram = _Doc.Sitemap.RootPage.Diagram;
+			_Client = Program.CreateClient();
+			_Client.Show();
+			Application.DoEvents();
+			foreach (object component in _Client.Workspaces)
+				if (component is WireframeEditorWorkspace)
+					_Editor = (DiagramEditor)((Control)component).Controls[0];
 			foreach (Control c in _Editor.Controls)
 				if (c is Panel)
 					_Canvas = c.Controls[0];
+			_Editor.GridSize = new SizeF(0.25f, 0.25f);
+			_Editor.SnapToGrid = true;
+			_Editor.GridStyle = GridStyle.None;
 		}
 
 		public void Dispose()
 		{
-			_Form.Dispose();
+			_Client.Dispose();
+		}
+
+		void Menu(params string[] path)
+		{
+			// Each menu is opened on the way, since a menu fills itself as it opens.
+			ToolStripItemCollection items = _Client.MainMenuStrip.Items;
+			ToolStripMenuItem item = null;
+			foreach (string text in path)
+			{
+				foreach (ToolStripItem candidate in items)
+					if (candidate.Text == text)
+						item = (ToolStripMenuItem)candidate;
+				item.ShowDropDown();
+				items = item.DropDownItems;
+			}
+			Assert.True(item.Enabled, path[path.Length - 1]);
+			item.PerformClick();
+			((ToolStripMenuItem)_Client.MainMenuStrip.Items[0]).HideDropDown();
 		}
 
 		Diagram Diagram { get { return _Editor.Diagram; } }
 
 		void UndoRedo(Action undone)
 		{
-			DocumentEdit edit = (DocumentEdit)_Undo[_Undo.Count - 1];
-			edit.RollBack();
+			_Client.Undo();
 			undone();
-			edit.Commit();
+			_Client.Redo();
 		}
 
 		void Call(Control c, string method, EventArgs e)
@@ -95,14 +104,12 @@ namespace Ubiquity.Tests
 			Call(_Canvas, "OnDragDrop", new DragEventArgs(data, 0, p.X, p.Y, DragDropEffects.All, DragDropEffects.Copy));
 		}
 
-		RectangularDiagramObject Add(RectangularDiagramObject obj, float x, float y, float w, float h)
+		/// <summary>
+		/// Drops the gallery's widget of that name with its top-left corner at x, y.
+		/// </summary>
+		RectangularDiagramObject Add(string widget, float x, float y)
 		{
-			obj.BorderWidth = 1;
-			obj.ResizeBoxes[ResizeBoxPosition.BottomRight].MoveBox(new SizeF(w, h), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
-			obj.Resize();
-			DiagramLibraryElement element = new DiagramLibraryElement(_Doc);
-			element.LibraryDiagram.DiagramObjects.Add(obj);
-			Drop(element.DropData, x, y);
+			Drop(_Client.Document.HtmlLibrary.GetLibraryElement(widget).DropData, x, y);
 			return (RectangularDiagramObject)Diagram.DiagramObjects[Diagram.DiagramObjects.Count - 1];
 		}
 
@@ -126,30 +133,25 @@ namespace Ubiquity.Tests
 		}
 
 		[Fact]
-		public void EachDroppedWidgetIsAddedAtTheDropPointAndDrawn()
+		public void EachGalleryWidgetDropsAtThePointAndIsDrawn()
 		{
-			ImageBox image = new ImageBox(_Doc);
-			Bitmap picture = new Bitmap(8, 8);
-			using (Graphics g = Graphics.FromImage(picture)) g.Clear(Color.Blue);
-			image.LoadDisplayedImage(picture, "");
-			RichTextPanel panel = new RichTextPanel(_Doc);
-			panel.Text = "rich";
-			Hyperlink link = new Hyperlink(_Doc);
-			link.Text = "link";
-			RectangularDiagramObject[] widgets = { image, panel, link, new RectangleObject(_Doc), new Button(_Doc), new TextBox(_Doc),
-				new TextArea(_Doc), new ComboBox(_Doc), new ListBox(_Doc), new CheckBox(_Doc), new RadioButton(_Doc) };
+			ILibraryElement[] widgets = _Client.Document.HtmlLibrary.Elements;
 			Bitmap before = Render();
 			for (int i = 0; i < widgets.Length; i++)
 			{
-				RectangularDiagramObject added = Add(widgets[i], 1.1f + 2 * (i % 3), 1.1f + i / 3, 1.5f, 0.5f);
-				Assert.Equal(widgets[i].GetType(), added.GetType());
-				Assert.Equal(new PointF(1 + 2 * (i % 3), 1 + i / 3), added.Location);
+				Drop(widgets[i].DropData, 0.6f + 2.5f * (i % 3), 0.6f + i / 3);
+				DiagramObject added = Diagram.DiagramObjects[i];
+				Assert.Same(((DiagramLibraryElement)widgets[i]).LibraryDiagram.DiagramObjects[0].GetType(), added.GetType());
+				Assert.Equal(new PointF(0.5f + 2.5f * (i % 3), 0.5f + i / 3), added.Location);
 			}
 			Bitmap after = Render();
-			foreach (DiagramObject obj in Diagram.DiagramObjects)
+			// The widgets with frames; the others show only their text (or a blank image), which
+			// libgdiplus places in pixels whatever the page unit.
+			foreach (string framed in new string[] { "Rectangle", "Button", "Text Area", "Droplist", "List Box" })
 			{
+				DiagramObject obj = Diagram.DiagramObjects[Array.IndexOf(widgets, _Client.Document.HtmlLibrary.GetLibraryElement(framed))];
 				Assert.False(Drawn(before, obj.Rectangle));
-				Assert.True(Drawn(after, obj.Rectangle), obj.GetType().Name);
+				Assert.True(Drawn(after, obj.Rectangle), framed);
 			}
 			UndoRedo(delegate { Assert.Equal(widgets.Length - 1, Diagram.DiagramObjects.Count); });
 			Assert.Equal(widgets.Length, Diagram.DiagramObjects.Count);
@@ -158,21 +160,21 @@ namespace Ubiquity.Tests
 		[Fact]
 		public void MouseMovesAndResizesOnTheGrid()
 		{
-			RectangularDiagramObject rect = Add(new RectangleObject(_Doc), 1, 1, 1, 0.5f);
+			RectangularDiagramObject rect = Add("Rectangle", 1, 1);
 			Drag(1.5f, 1.25f, 1.8f, 1.45f);
-			Assert.Equal(new RectangleF(1.25f, 1.25f, 1, 0.5f), (RectangleF)rect.Rectangle);
+			Assert.Equal(new RectangleF(1.25f, 1.25f, 1.75f, 0.75f), (RectangleF)rect.Rectangle);
 			UndoRedo(delegate { Assert.Equal(new PointF(1, 1), rect.Location); });
 
-			Drag(2.25f, 1.75f, 2.65f, 1.85f);
-			Assert.Equal(new RectangleF(1.25f, 1.25f, 1.5f, 0.5f), (RectangleF)rect.Rectangle);
-			UndoRedo(delegate { Assert.Equal(new RectangleF(1.25f, 1.25f, 1, 0.5f), (RectangleF)rect.Rectangle); });
-			Assert.Equal(new RectangleF(1.25f, 1.25f, 1.5f, 0.5f), (RectangleF)rect.Rectangle);
+			Drag(3, 2, 3.4f, 2.1f);
+			Assert.Equal(new RectangleF(1.25f, 1.25f, 2.25f, 0.75f), (RectangleF)rect.Rectangle);
+			UndoRedo(delegate { Assert.Equal(new RectangleF(1.25f, 1.25f, 1.75f, 0.75f), (RectangleF)rect.Rectangle); });
+			Assert.Equal(2.25f, rect.Rectangle.Width);
 		}
 
 		[Fact]
 		public void TextBoxTextAndPartOfRichTextAreEditedInPlace()
 		{
-			TextBox box = (TextBox)Add(new TextBox(_Doc), 1, 1, 1.5f, 0.25f);
+			TextBox box = (TextBox)Add("Text Field", 1, 1);
 			Mouse("OnMouseDown", 1.5f, 1.1f);
 			Call(_Canvas, "OnDoubleClick", EventArgs.Empty);
 			Assert.True(_Editor.IsDiagramObjectEditorVisible);
@@ -181,48 +183,53 @@ namespace Ubiquity.Tests
 			Assert.Equal("Hello", box.Text);
 			UndoRedo(delegate { Assert.Equal("", box.Text); });
 
-			RichTextPanel panel = (RichTextPanel)Add(new RichTextPanel(_Doc), 1, 2, 2, 0.5f);
-			Mouse("OnMouseDown", 1.5f, 2.1f);
+			RichTextPanel panel = (RichTextPanel)Add("Text Panel", 1, 2);
+			Mouse("OnMouseDown", 1.5f, 2.05f);
 			Call(_Canvas, "OnDoubleClick", EventArgs.Empty);
 			ControlledRichTextBox rtb = (ControlledRichTextBox)_Editor.CurrentEditor;
-			Assert.NotEqual(TextEditCapabilities.None, _Editor.TextEditCapabilities & TextEditCapabilities.Bold);
+			Assert.Equal(TextEditCapabilities.Bold, _Client.TextEditCapabilities & TextEditCapabilities.Bold);
 			rtb.Text = "Hello world";
 			rtb.Select(0, 5);
-			_Editor.TextEditController.Bold = true;
+			_Client.TextEditController.Bold = true;
 			_Editor.ClearCurrentEditor();
-			Assert.Contains("\\b", panel.Rtf);
-			Assert.Contains("world", panel.Rtf);
+			Assert.Contains("\\b Hello\\b0", panel.Rtf);
 			UndoRedo(delegate { Assert.DoesNotContain("Hello", panel.Rtf); });
 		}
 
 		[Fact]
 		public void AnnotationShowsItsFootnoteNumber()
 		{
-			RectangularDiagramObject rect = Add(new RectangleObject(_Doc), 2, 2, 1, 1);
-			_Editor.AddAnnotation(rect);
+			RectangularDiagramObject rect = Add("Rectangle", 2, 2);
+			Mouse("OnMouseDown", 2.5f, 2.5f);
+			Mouse("OnMouseUp", 2.5f, 2.5f);
+			Menu("&Object", "Add &Annotation");
 			Assert.NotNull(rect.Annotation);
 			Mouse("OnMouseDown", 5, 5);
 			RectangleF corner = new RectangleF(1.93f, 1.93f, 0.02f, 0.02f);
+			if (_Editor.ShowFootnotes)
+				Menu("&Wireframe", "Show &Footnotes");
 			Assert.False(Drawn(Render(), corner));
-			_Editor.ShowFootnotes = true;
+			Menu("&Wireframe", "Show &Footnotes");
+			Assert.True(_Editor.ShowFootnotes);
 			Assert.True(Drawn(Render(), corner));
-			UndoRedo(delegate { Assert.Null(rect.Annotation); });
+			UndoRedo(delegate { Assert.Null(rect.Annotation); Assert.False(Drawn(Render(), corner)); });
 			Assert.NotNull(rect.Annotation);
 		}
 
 		[Fact]
 		public void GroupSelectsTogetherAndUngroups()
 		{
-			RectangularDiagramObject a = Add(new RectangleObject(_Doc), 1, 1, 1, 1);
-			RectangularDiagramObject b = Add(new RectangleObject(_Doc), 3, 1, 1, 1);
-			Drag(0.5f, 0.5f, 4.5f, 2.5f);
+			RectangularDiagramObject a = Add("Rectangle", 1, 1);
+			RectangularDiagramObject b = Add("Rectangle", 3, 2);
+			Drag(0.5f, 0.5f, 5, 3);
 			Assert.Equal(2, _Editor.SelectedObjects.Count);
-			_Editor.Group();
-			Mouse("OnMouseDown", 5, 5);
+			Menu("&Object", "&Grouping", "&Group");
+			Mouse("OnMouseDown", 6, 6);
 			Mouse("OnMouseDown", 1.5f, 1.5f);
 			Assert.True(_Editor.SelectedObjects.Contains(b));
 			UndoRedo(delegate { Assert.Null(Diagram.ObjectsToGroupId[a]); });
-			_Editor.UnGroup();
+			Mouse("OnMouseUp", 1.5f, 1.5f);
+			Menu("&Object", "&Grouping", "&Ungroup");
 			Assert.Null(Diagram.ObjectsToGroupId[b]);
 			UndoRedo(delegate { Assert.NotNull(Diagram.ObjectsToGroupId[b]); });
 		}
@@ -230,16 +237,16 @@ namespace Ubiquity.Tests
 		[Fact]
 		public void AlignsLeftAndDistributes()
 		{
-			RectangularDiagramObject a = Add(new RectangleObject(_Doc), 1, 1, 1, 0.5f);
-			RectangularDiagramObject b = Add(new RectangleObject(_Doc), 2, 2, 1, 0.5f);
-			RectangularDiagramObject c = Add(new RectangleObject(_Doc), 6, 3, 1, 0.5f);
-			_Editor.SelectObjects(new DiagramObjectCollection(new DiagramObject[] { a, b }));
-			_Editor.AlignSelectedObjects(ObjectAlignment.None, ObjectAlignment.Left);
+			RectangularDiagramObject a = Add("Button", 1, 1);
+			RectangularDiagramObject b = Add("Button", 2, 2);
+			RectangularDiagramObject c = Add("Button", 6, 3);
+			Drag(0.5f, 0.5f, 3.5f, 2.5f);
+			Menu("&Object", "Al&ign", "Align &Left");
 			Assert.Equal(1f, b.Location.X);
 			UndoRedo(delegate { Assert.Equal(2f, b.Location.X); });
 
-			_Editor.SelectObjects(new DiagramObjectCollection(new DiagramObject[] { c, a, b }));
-			_Editor.DistributeSelectedObjects(ObjectDistribution.Horizontally);
+			Drag(0.5f, 0.5f, 7.5f, 3.5f);
+			Menu("&Object", "&Distribute", "Distribute &Horizontally");
 			Assert.Equal(new float[] { 1, 3.5f, 6 }, new float[] { a.Location.X, b.Location.X, c.Location.X });
 			UndoRedo(delegate { Assert.Equal(1f, b.Location.X); });
 		}
@@ -247,10 +254,11 @@ namespace Ubiquity.Tests
 		[Fact]
 		public void BringsToFront()
 		{
-			RectangularDiagramObject a = Add(new RectangleObject(_Doc), 1, 1, 1, 1);
-			Add(new RectangleObject(_Doc), 1.5f, 1.5f, 1, 1);
-			_Editor.SelectObjects(new DiagramObjectCollection(a));
-			_Editor.BringObjectsToFront();
+			RectangularDiagramObject a = Add("Rectangle", 1, 1);
+			Add("Rectangle", 1.5f, 1.5f);
+			Mouse("OnMouseDown", 1.2f, 1.2f);
+			Mouse("OnMouseUp", 1.2f, 1.2f);
+			Menu("&Object", "&Order", "Bring to Fron&t");
 			Assert.Same(a, Diagram.DiagramObjects[1]);
 			UndoRedo(delegate { Assert.Same(a, Diagram.DiagramObjects[0]); });
 		}
@@ -258,47 +266,56 @@ namespace Ubiquity.Tests
 		[Fact]
 		public void CutsAndPastesThroughTheClipboard()
 		{
-			RectangularDiagramObject a = Add(new RectangleObject(_Doc), 1, 1, 1, 1);
+			RectangularDiagramObject a = Add("Rectangle", 1, 1);
 			Mouse("OnMouseDown", 1.5f, 1.5f);
-			_Editor.Cut();
+			_Client.Cut();
 			Assert.Equal(0, Diagram.DiagramObjects.Count);
-			_Editor.Paste();
+			_Client.Paste();
 			Assert.Equal(1, Diagram.DiagramObjects.Count);
 			Assert.NotSame(a, Diagram.DiagramObjects[0]);
 			Assert.Equal(a.Rectangle, Diagram.DiagramObjects[0].Rectangle);
 			UndoRedo(delegate { Assert.Equal(0, Diagram.DiagramObjects.Count); });
-			_Undo.RemoveAt(_Undo.Count - 1);
-			UndoRedo(delegate { Assert.Equal(2, Diagram.DiagramObjects.Count); });
+			_Client.Undo();
+			_Client.Undo();
+			Assert.Same(a, Diagram.DiagramObjects[0]);
 		}
 
 		[Fact]
 		public void MasksReferencesAndTemplates()
 		{
-			Template template = new Template(_Doc);
-			RectangleObject fixedRect = new RectangleObject(_Doc);
-			fixedRect.ResizeBoxes[ResizeBoxPosition.BottomRight].MoveBox(new SizeF(2, 1), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
-			fixedRect.Resize();
+			DesignDocument doc = _Client.Document;
+			Template template = new Template(doc);
+			RectangleObject fixedRect = new RectangleObject(doc);
+			fixedRect.SetSize(new SizeF(2, 1));
 			template.Diagram.DiagramObjects.Add(fixedRect);
-			TemplateLibraryElement element = new TemplateLibraryElement(_Doc);
+			TemplateLibraryElement element = new TemplateLibraryElement(doc);
 			element.ContainedTemplate = template;
-			_Doc.TemplateLibrary.AddElement(element);
+			doc.TemplateLibrary.AddElement(element);
 			Drop(element.DropData, 1, 1);
 			Assert.Same(template, Diagram.ActiveTemplate);
 
-			Reference reference = new Reference(_Doc);
-			reference.Diagram.DiagramObjects.Add(new RectangleObject(_Doc));
+			Reference reference = new Reference(doc);
+			reference.Diagram.DiagramObjects.Add(new RectangleObject(doc));
 			((RectangleObject)reference.Diagram.DiagramObjects[0]).SetSize(new SizeF(1, 1));
-			Diagram.DiagramObjects.Add(new ReferenceDiagramObject(reference, _Doc));
-			((RectangularDiagramObject)Diagram.DiagramObjects[0]).SetSize(new SizeF(1, 1));
-			Diagram.DiagramObjects[0].Move(new SizeF(3, 3));
+			ReferenceLibraryElement referenceElement = new ReferenceLibraryElement(doc);
+			doc.ReferenceLibrary.AddElement(referenceElement);
+			referenceElement.ContainedReference = reference;
+			Drop(referenceElement.DropData, 3, 3);
 
 			RectangleF templateArea = new RectangleF(0.3f, 0.3f, 0.2f, 0.2f), referenceArea = new RectangleF(3.3f, 3.3f, 0.2f, 0.2f);
-			_Editor.MaskTemplates = _Editor.MaskReferences = true;
+			Mouse("OnMouseDown", 6, 6);
+			if (!_Editor.MaskReferences)
+				Menu("&Wireframe", "Mask &References");
+			if (!_Editor.MaskTemplates)
+				Menu("&Wireframe", "Mask &Templates");
 			Bitmap masked = Render();
-			_Editor.MaskTemplates = _Editor.MaskReferences = false;
+			Menu("&Wireframe", "Mask &References");
+			Menu("&Wireframe", "Mask &Templates");
+			Assert.False(_Editor.MaskReferences || _Editor.MaskTemplates);
 			Bitmap plain = Render();
 			Assert.True(Drawn(masked, templateArea) && Drawn(masked, referenceArea));
 			Assert.False(Drawn(plain, templateArea) || Drawn(plain, referenceArea));
+			_Client.Undo();
 			UndoRedo(delegate { Assert.Null(Diagram.ActiveTemplate); });
 		}
 	}

@@ -629,13 +629,15 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 				return;
 			Control c = _CurrentEditor;
 			_CurrentEditor = null;
-			c.Visible = false;
+			// The controller lets go first, so the editor's own measuring while it saves does not
+			// reach the controller, and through it the workspace, as a format change.
 			IControlledEditor controlled = c as IControlledEditor;
 			if (controlled != null)
 			{
 				controlled.CapabilitiesChanged -= new EventHandler(Editor_CapabilitiesChanged);
 				controlled.Controller = null;
 			}
+			c.Visible = false;
 			_Canvas.Controls.Remove(c);
 			OnCurrentEditorChanged(EventArgs.Empty);
 			_Canvas.Invalidate();
