@@ -119,6 +119,17 @@ namespace Quaratia.Ubiquity.DocumentModel
 		}
 
 		/// <summary>
+		/// Whether the diagram takes a template (a page's does; a reference's or template's does not).
+		/// </summary>
+		public bool AllowTemplates
+		{
+			get
+			{
+				return _AllowTemplates;
+			}
+		}
+
+		/// <summary>
 		/// Whether Render numbers the objects of the footnote list.
 		/// </summary>
 		public bool ShowFootnotes

@@ -861,8 +861,8 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 
 		private void Canvas_DragOver(object sender, DragEventArgs e)
 		{
-			bool accepted = _Diagram != null &&
-				(e.Data.GetDataPresent(typeof(DiagramObjectCollection)) || e.Data.GetDataPresent(typeof(Template)));
+			bool accepted = _Diagram != null && (e.Data.GetDataPresent(typeof(DiagramObjectCollection)) ||
+				e.Data.GetDataPresent(typeof(Template)) && _Diagram.AllowTemplates);
 			e.Effect = accepted ? DragDropEffects.Copy : DragDropEffects.None;
 		}
 
@@ -875,7 +875,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			if (_Diagram == null)
 				return;
 			Template template = e.Data.GetData(typeof(Template)) as Template;
-			if (template != null)
+			if (template != null && _Diagram.AllowTemplates)
 			{
 				Edit.DiagramEdit edit = NewEdit(DiagramEditAction.SetTemplate, new DiagramObjectCollection());
 				edit.ActiveTemplate = template;
