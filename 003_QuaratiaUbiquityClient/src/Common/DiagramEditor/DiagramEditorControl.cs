@@ -179,10 +179,34 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			set { _GridSize = value; UbiquityRegistry.GridSize = value; _Canvas.Invalidate(); }
 		}
 
+		/// <summary>
+		/// The workspace turns the controller's format changes into edits of the selected objects,
+		/// so the canvas repaints on each of them.
+		/// </summary>
 		public TextEditController TextEditController
 		{
 			get { return _TextEditController; }
-			set { _TextEditController = value; }
+			set
+			{
+				_TextEditController = value;
+				EventHandler repaint = new EventHandler(Controller_FormatChanged);
+				value.FontFamilyNameChanged += repaint;
+				value.FontSizeChanged += repaint;
+				value.BoldChanged += repaint;
+				value.ItalicChanged += repaint;
+				value.UnderlineChanged += repaint;
+				value.FontColorChanged += repaint;
+				value.FillColorChanged += repaint;
+				value.VerticalAlignmentChanged += repaint;
+				value.HorizontalAlignmentChanged += repaint;
+				value.BorderColorChanged += repaint;
+				value.BorderWidthChanged += repaint;
+			}
+		}
+
+		private void Controller_FormatChanged(object sender, EventArgs e)
+		{
+			_Canvas.Invalidate();
 		}
 
 		/// <summary>
