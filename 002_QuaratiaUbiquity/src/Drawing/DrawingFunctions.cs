@@ -103,37 +103,6 @@ namespace Quaratia.Ubiquity.Drawing
 		}
 
 		/// <summary>
-		/// Maps points between the world, page and device spaces of gfx from its world transform,
-		/// page unit and page scale; libgdiplus (Mono) leaves the device space unimplemented.
-		/// </summary>
-		public static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
-			Matrix m = ToDevice(src, gfx);
-			Matrix back = ToDevice(dest, gfx);
-			back.Invert();
-			m.Multiply(back, MatrixOrder.Append);
-			m.TransformPoints(points);
-		}
-
-		private static Matrix ToDevice(CoordinateSpace space, Graphics gfx) {
-			Matrix m = (space == CoordinateSpace.World) ? gfx.Transform : new Matrix();
-			if (space == CoordinateSpace.Device)
-				return m;
-			float perUnit;
-			switch (gfx.PageUnit) {
-				case GraphicsUnit.Inch: perUnit = 1f; break;
-				case GraphicsUnit.Point: perUnit = 1f / 72; break;
-				case GraphicsUnit.Document: perUnit = 1f / 300; break;
-				case GraphicsUnit.Millimeter: perUnit = 1f / 25.4f; break;
-				default: perUnit = 0; break;
-			}
-			// Display, Pixel and World page units are device pixels on the screen.
-			float sx = (perUnit == 0 ? 1 : perUnit * gfx.DpiX) * gfx.PageScale;
-			float sy = (perUnit == 0 ? 1 : perUnit * gfx.DpiY) * gfx.PageScale;
-			m.Scale(sx, sy, MatrixOrder.Append);
-			return m;
-		}
-
-		/// <summary>
 		/// Transforms a rectangle from src to dest space.
 		/// </summary>
 		/// <param name="dest">The destination space.</param>
@@ -161,7 +130,7 @@ namespace Quaratia.Ubiquity.Drawing
 		/// world to page through gfx.Transform, page to device through PageUnit, PageScale and the
 		/// resolution. libgdiplus, which draws for Mono, does not implement TransformPoints.
 		/// </summary>
-		private static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
+		public static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
 			if (dest == src)
 				return;
 			// build the matrix from the lower space up to the higher one, and invert it to go down
