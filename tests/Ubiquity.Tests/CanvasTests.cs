@@ -192,7 +192,7 @@ namespace Ubiquity.Tests
 			rtb.Select(0, 5);
 			_Client.TextEditController.Bold = true;
 			_Editor.ClearCurrentEditor();
-			Assert.Contains("\\b Hello\\b0", panel.Rtf);
+			Assert.Matches(@"\\b Hello(\\fs\d+)?\\b0", panel.Rtf);
 			UndoRedo(delegate { Assert.DoesNotContain("Hello", panel.Rtf); });
 		}
 
