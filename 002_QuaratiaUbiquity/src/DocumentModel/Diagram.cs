@@ -372,7 +372,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 					DualRectangle r = objs[i].Rectangle;
 					RectangleF box = new RectangleF(r.X - _FOOTNOTE_SIZE / 2, r.Y - _FOOTNOTE_SIZE / 2, _FOOTNOTE_SIZE, _FOOTNOTE_SIZE);
 					gfx.FillRectangle(Brushes.Yellow, box);
-					gfx.DrawString((i + 1).ToString(), font, Brushes.Black, box, format);
+					DrawingFunctions.DrawString(gfx, (i + 1).ToString(), font, Brushes.Black, box, format);
 				}
 			}
 		}

@@ -160,6 +160,58 @@ namespace Quaratia.Ubiquity.Drawing
 		}
 
 		/// <summary>
+		/// Draws text as gfx.DrawString does, but in device pixels with the font scaled to match:
+		/// libgdiplus, which draws for Mono, places and sizes text as if PageUnit were Pixel, and
+		/// draws nothing into a layout rectangle, when it is not. A zero layout size means no limit.
+		/// </summary>
+		public static void DrawString(Graphics gfx, string s, Font font, Brush brush, RectangleF layout, StringFormat format) {
+			float scale;
+			GraphicsState state = ToPixels(gfx, ref font, out scale);
+			gfx.DrawString(s, font, brush, new RectangleF(layout.X * scale, layout.Y * scale, layout.Width * scale, layout.Height * scale), format);
+			font.Dispose();
+			gfx.Restore(state);
+		}
+		/// <summary>
+		/// Measures text as gfx.MeasureString does, in device pixels for the reason given on
+		/// DrawString (libgdiplus returns pixels whatever PageUnit is), and returns world units.
+		/// </summary>
+		public static SizeF MeasureString(Graphics gfx, string s, Font font, int width) {
+			float scale;
+			GraphicsState state = ToPixels(gfx, ref font, out scale);
+			SizeF size = gfx.MeasureString(s, font, new SizeF(width * scale, 0));
+			font.Dispose();
+			gfx.Restore(state);
+			return new SizeF(size.Width / scale, size.Height / scale);
+		}
+		/// <summary>
+		/// Draws a 3D border around a rectangle given in device pixels; libgdiplus would draw it
+		/// in page units.
+		/// </summary>
+		public static void DrawBorder3D(Graphics gfx, Rectangle rect, Border3DStyle style) {
+			GraphicsState state = gfx.Save();
+			gfx.ResetTransform();
+			gfx.PageUnit = GraphicsUnit.Pixel;
+			ControlPaint.DrawBorder3D(gfx, rect, style);
+			gfx.Restore(state);
+		}
+		/// <summary>
+		/// Saves gfx's state and switches it to device pixels, keeping only the rotation and offset
+		/// of the world transform: world coordinates times scale are then where they were. font
+		/// becomes a copy scaled by the world transform and PageScale, which the caller disposes.
+		/// </summary>
+		private static GraphicsState ToPixels(Graphics gfx, ref Font font, out float scale) {
+			PointF[] p = { new PointF(0, 0), new PointF(1, 0), new PointF(0, 1) };
+			TransformPoints(CoordinateSpace.Device, CoordinateSpace.World, p, gfx);
+			scale = CalculateDistance(p[0], p[2]);
+			font = new Font(font.FontFamily, font.Size * scale / UnitsToPixels(gfx.PageUnit, gfx.DpiY), font.Style, font.Unit);
+			GraphicsState state = gfx.Save();
+			gfx.PageUnit = GraphicsUnit.Pixel;
+			gfx.PageScale = 1;
+			gfx.Transform = new Matrix((p[1].X - p[0].X) / scale, (p[1].Y - p[0].Y) / scale, (p[2].X - p[0].X) / scale, (p[2].Y - p[0].Y) / scale, p[0].X, p[0].Y);
+			return state;
+		}
+
+		/// <summary>
 		/// Transforms a size from src to dest space.
 		/// </summary>
 		/// <param name="dest">The destination space.</param>

@@ -160,7 +160,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 			format.Trimming = StringTrimming.Character;
 			
 
-			DualSize charHeight = gfx.MeasureString("a", Font, 1);
+			DualSize charHeight = DrawingFunctions.MeasureString(gfx, "a", Font, 1);
 
 			DualSize editdob3ds = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, 
 				SystemInformation.Border3DSize, gfx
@@ -192,11 +192,11 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 					Brush textColor = SystemBrushes.HighlightText;
 
 					gfx.FillRectangle(selectColor, recttext);
-					gfx.DrawString(so.TextValue, this.Font, textColor, recttext);
+					DrawingFunctions.DrawString(gfx, so.TextValue, this.Font, textColor, recttext, null);
 
 				}
 				else
-					gfx.DrawString(so.TextValue, this.Font, textBrush, recttext);
+					DrawingFunctions.DrawString(gfx, so.TextValue, this.Font, textBrush, recttext, null);
 
 				recttext.Y += charHeight.Height;
 			}

@@ -488,11 +488,11 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
                     logicalThumbRect,
                     gfx);
                 // Set its height to that of the containing box's font's height
-                physicalThumbRect.Height = ((DualSize)gfx.MeasureString("a", this.Font, 1)).Height;
+                physicalThumbRect.Height = ((DualSize)DrawingFunctions.MeasureString(gfx, "a", this.Font, 1)).Height;
                 StringFormat labelStringFormat = new StringFormat();
                 // Text that is too long is cut at a character boundary.
                 labelStringFormat.Trimming = StringTrimming.Character;
-                gfx.DrawString(selection.TextValue,
+                DrawingFunctions.DrawString(gfx, selection.TextValue,
                     this.Font,
                     ForeBrush,
                     physicalThumbRect,

@@ -215,7 +215,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             // height is left out.
             alignFormat.FormatFlags |= StringFormatFlags.LineLimit;
 
-            gfx.DrawString(Text, Font, new SolidBrush(ForeColor), alignedRect, alignFormat);
+            DrawingFunctions.DrawString(gfx, Text, Font, new SolidBrush(ForeColor), alignedRect, alignFormat);
         }
 
         public override DiagramObject Copy(PersistableDocument newDoc)
@@ -274,8 +274,8 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             DualSize stringSize = DualSize.Empty;
             string text = Text;
             
-            if (text.Length > 0 && Wordwrap) stringSize = gfx.MeasureString(text, Font, (int)textBounds.Width);
-            else stringSize = gfx.MeasureString("a", Font, (int)textBounds.Width);
+            if (text.Length > 0 && Wordwrap) stringSize = DrawingFunctions.MeasureString(gfx, text, Font, (int)textBounds.Width);
+            else stringSize = DrawingFunctions.MeasureString(gfx, "a", Font, (int)textBounds.Width);
 
             return stringSize;
         }
@@ -285,8 +285,8 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             DualRectangle textBounds = targetRect;
             DualSize stringSize = DualSize.Empty;
 
-            if (text.Length > 0 && Wordwrap) stringSize = gfx.MeasureString(text, f, (int)textBounds.Width);
-            else stringSize = gfx.MeasureString("a", f, (int)textBounds.Width);
+            if (text.Length > 0 && Wordwrap) stringSize = DrawingFunctions.MeasureString(gfx, text, f, (int)textBounds.Width);
+            else stringSize = DrawingFunctions.MeasureString(gfx, "a", f, (int)textBounds.Width);
 
             // The measured width is replaced by the full target width, so alignment is decided by
             // StringFormat inside the rectangle, not by moving the rectangle.

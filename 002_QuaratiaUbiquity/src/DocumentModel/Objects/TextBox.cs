@@ -70,7 +70,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 			rct.Height++							;
 
 			gfx.FillRectangle( FillBrush, rect );
-			ControlPaint.DrawBorder3D( gfx, rct, Border3DStyle.Sunken );
+			DrawingFunctions.DrawBorder3D( gfx, rct, Border3DStyle.Sunken );
 		}
 
 		public override string TypeName		{ get { return "Quaratia:DiagramObject:TextBox"; } }

@@ -247,7 +247,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 					float x = j * interval;
 					gfx.DrawLine (_LINE_PEN, x, upper, x, lowerRight.Y);
 					if (md.DisplayFormat.Length > 0)
-						gfx.DrawString (x.ToString (md.DisplayFormat), Font, Brushes.Black, x + TextOffset.Width, TextOffset.Height);
+						Quaratia.Ubiquity.Drawing.DrawingFunctions.DrawString (gfx, x.ToString (md.DisplayFormat), Font, Brushes.Black, new RectangleF (x + TextOffset.Width, TextOffset.Height, 0f, 0f), null);
 				}
 			}
 		}
@@ -346,7 +346,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 					if (md.DisplayFormat.Length > 0)
 					{
 						string ss = y.ToString(md.DisplayFormat);
-						SizeF textSize = gfx.MeasureString (ss, Font);
+						SizeF textSize = Quaratia.Ubiquity.Drawing.DrawingFunctions.MeasureString (gfx, ss, Font, 0);
 
 						GraphicsState gs = gfx.Save ();
 
@@ -354,7 +354,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 						// label read upward and end at the tick.
 						gfx.TranslateTransform (0f, y + textSize.Width);
 						gfx.RotateTransform (-90);
-						gfx.DrawString(ss, Font, Brushes.Black, new PointF (0f, 0f));
+						Quaratia.Ubiquity.Drawing.DrawingFunctions.DrawString(gfx, ss, Font, Brushes.Black, new RectangleF (0f, 0f, 0f, 0f), null);
 
 						// Restores the unrotated transform so the next tick is placed correctly.
 						gfx.Restore (gs);
