@@ -48,6 +48,23 @@ namespace Ubiquity.Tests
 		}
 
 		[Fact]
+		public void ButtonLabelIsDrawnInsideTheButton()
+		{
+			DesignDocument doc = CoreSetup.NewDocument();
+			Page home = doc.DepthFirstPageList[0];
+			CoreSetup.Place(new Quaratia.Ubiquity.DocumentModel.Objects.Button(doc), home, 0.5f, 0.5f, 1, 0.3f).Text = "Order";
+
+			// The button covers pixels 48 to 144 across and 48 to 77 down; its border is left out.
+			Bitmap page = (Bitmap) home.Diagram.RenderBitmap(false, true);
+			int dark = 0;
+			for (int x = 52; x < 140; x++)
+				for (int y = 52; y < 73; y++)
+					if (page.GetPixel(x, y).GetBrightness() < 0.3f)
+						dark++;
+			Assert.True(dark > 20, dark + " dark pixels");
+		}
+
+		[Fact]
 		public void PrototypeRenderWritesFramesetSiteTreePagesAndScriptsIntoTheFolder()
 		{
 			DesignDocument doc = CoreSetup.NewDocument();
