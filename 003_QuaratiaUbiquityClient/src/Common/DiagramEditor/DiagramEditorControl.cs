@@ -75,6 +75,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		private ResizeBox _ResizeBox;
 		private int _PasteCount;
 		private Point _LastMouseDown;
+		private static IDataObject _CopiedData;
 
 		public DiagramEditor()
 		{
@@ -178,10 +179,34 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			set { _GridSize = value; UbiquityRegistry.GridSize = value; _Canvas.Invalidate(); }
 		}
 
+		/// <summary>
+		/// The workspace turns the controller's format changes into edits of the selected objects,
+		/// so the canvas repaints on each of them.
+		/// </summary>
 		public TextEditController TextEditController
 		{
 			get { return _TextEditController; }
-			set { _TextEditController = value; }
+			set
+			{
+				_TextEditController = value;
+				EventHandler repaint = new EventHandler(Controller_FormatChanged);
+				value.FontFamilyNameChanged += repaint;
+				value.FontSizeChanged += repaint;
+				value.BoldChanged += repaint;
+				value.ItalicChanged += repaint;
+				value.UnderlineChanged += repaint;
+				value.FontColorChanged += repaint;
+				value.FillColorChanged += repaint;
+				value.VerticalAlignmentChanged += repaint;
+				value.HorizontalAlignmentChanged += repaint;
+				value.BorderColorChanged += repaint;
+				value.BorderWidthChanged += repaint;
+			}
+		}
+
+		private void Controller_FormatChanged(object sender, EventArgs e)
+		{
+			_Canvas.Invalidate();
 		}
 
 		/// <summary>
@@ -368,9 +393,10 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		protected override void OnLayout(LayoutEventArgs e)
 		{
 			base.OnLayout(e);
-			// The top ruler starts above the left ruler, so its zero is moved right by that width.
+			// The top ruler starts above the left ruler, so its zero is moved right by that width;
+			// the ruler applies its start position twice (once more through the canvas position).
 			Graphics gfx = _HRuler.CreateGraphics();
-			_HRuler.StartPosition = -_VRuler.Width / gfx.DpiX;
+			_HRuler.StartPosition = -_VRuler.Width / 2 / gfx.DpiX;
 			gfx.Dispose();
 		}
 
@@ -550,11 +576,11 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 
 			if (mode != DragMode.None && DragFinished != null)
 				DragFinished(this, EventArgs.Empty);
-			if (e.Button == MouseButtons.Right)
-			{
-				DiagramObject hit = _Diagram.DiagramObjects.GetTopObjectAtPoint(ToWorld(e.Location));
-				OnDiagramObjectAction(new DiagramObjectEventArgs(hit, _Canvas.PointToScreen(e.Location), e.Button, MouseAction.Up));
-			}
+			// Raised after every click or drag so the selection's commands follow it; a right
+			// button gets the screen point for its context menu.
+			DiagramObject hit = _Diagram.DiagramObjects.GetTopObjectAtPoint(ToWorld(e.Location));
+			Point at = (e.Button == MouseButtons.Right) ? _Canvas.PointToScreen(e.Location) : e.Location;
+			OnDiagramObjectAction(new DiagramObjectEventArgs(hit, at, e.Button, MouseAction.Up));
 		}
 
 		private void Canvas_DoubleClick(object sender, EventArgs e)
@@ -627,13 +653,15 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 				return;
 			Control c = _CurrentEditor;
 			_CurrentEditor = null;
-			c.Visible = false;
+			// The controller lets go first, so the editor's own measuring while it saves does not
+			// reach the controller, and through it the workspace, as a format change.
 			IControlledEditor controlled = c as IControlledEditor;
 			if (controlled != null)
 			{
 				controlled.CapabilitiesChanged -= new EventHandler(Editor_CapabilitiesChanged);
 				controlled.Controller = null;
 			}
+			c.Visible = false;
 			_Canvas.Controls.Remove(c);
 			OnCurrentEditorChanged(EventArgs.Empty);
 			_Canvas.Invalidate();
@@ -808,7 +836,8 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			if (_Diagram == null || _SelectedObjects.Count == 0)
 				return;
 			Diagram clip = new Diagram(false, _Diagram.ContainingDocument, _SelectedObjects.DeepCopy(_Diagram.ContainingDocument));
-			Clipboard.SetDataObject(clip.GetDataObject());
+			_CopiedData = clip.GetDataObject();
+			Clipboard.SetDataObject(_CopiedData);
 			_PasteCount = 1;
 		}
 
@@ -827,7 +856,17 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		{
 			if (_Diagram == null)
 				return;
-			DiagramObjectCollection clip = Clipboard.GetDataObject().GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
+			DiagramObjectCollection clip;
+			try
+			{
+				clip = Clipboard.GetDataObject().GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
+			}
+			catch (System.Runtime.Serialization.SerializationException)
+			{
+				// Mono's clipboard hands over only serializable data, so objects copied in this
+				// process are read from the data kept at the copy.
+				clip = _CopiedData.GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
+			}
 			if (clip == null)
 				return;
 			SizeF offset = new SizeF(_GridSize.Width * _PasteCount, _GridSize.Height * _PasteCount);
@@ -846,8 +885,8 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 
 		private void Canvas_DragOver(object sender, DragEventArgs e)
 		{
-			bool accepted = _Diagram != null &&
-				(e.Data.GetDataPresent(typeof(DiagramObjectCollection)) || e.Data.GetDataPresent(typeof(Template)));
+			bool accepted = _Diagram != null && (e.Data.GetDataPresent(typeof(DiagramObjectCollection)) ||
+				e.Data.GetDataPresent(typeof(Template)) && _Diagram.AllowTemplates);
 			e.Effect = accepted ? DragDropEffects.Copy : DragDropEffects.None;
 		}
 
@@ -860,7 +899,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			if (_Diagram == null)
 				return;
 			Template template = e.Data.GetData(typeof(Template)) as Template;
-			if (template != null)
+			if (template != null && _Diagram.AllowTemplates)
 			{
 				Edit.DiagramEdit edit = NewEdit(DiagramEditAction.SetTemplate, new DiagramObjectCollection());
 				edit.ActiveTemplate = template;
