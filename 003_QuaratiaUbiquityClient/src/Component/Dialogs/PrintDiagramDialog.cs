@@ -8,14 +8,20 @@ using Quaratia.Ubiquity.DocumentModel;
 namespace Quaratia.Ubiquity.Component.Dialogs
 {
 	/// <summary>
-	/// Shows a diagram on a printed page and prints it. The diagram is drawn at its own size, or
-	/// made smaller to fit within the margins.
+	/// Shows a diagram on a page and prints it. The diagram is drawn at its own size, or made
+	/// smaller to fit within the margins. The preview draws a Letter page with one-inch margins
+	/// itself, as a print preview through the printing system needs an installed printer.
 	/// </summary>
 	public class PrintDiagramDialog : System.Windows.Forms.Form
 	{
 		private Diagram _Diagram;
+		/// <summary>
+		/// In hundredths of an inch, the unit of a printed page.
+		/// </summary>
+		private static readonly Rectangle _PreviewPageBounds = new Rectangle(0, 0, 850, 1100);
+		private static readonly Rectangle _PreviewMarginBounds = new Rectangle(100, 100, 650, 900);
 		private System.Drawing.Printing.PrintDocument DiagramPrintDocument;
-		private System.Windows.Forms.PrintPreviewControl DiagramPreview;
+		private System.Windows.Forms.PictureBox DiagramPreview;
 		private System.Windows.Forms.Panel ButtonPanel;
 		private System.Windows.Forms.Button ButtonOK;
 		private System.Windows.Forms.Button ButtonCancel;
@@ -55,7 +61,7 @@ namespace Quaratia.Ubiquity.Component.Dialogs
 		private void InitializeComponent()
 		{
 			this.DiagramPrintDocument = new System.Drawing.Printing.PrintDocument();
-			this.DiagramPreview = new System.Windows.Forms.PrintPreviewControl();
+			this.DiagramPreview = new System.Windows.Forms.PictureBox();
 			this.ButtonPanel = new System.Windows.Forms.Panel();
 			this.ButtonOK = new System.Windows.Forms.Button();
 			this.ButtonCancel = new System.Windows.Forms.Button();
@@ -69,9 +75,12 @@ namespace Quaratia.Ubiquity.Component.Dialogs
 			// 
 			// DiagramPreview
 			// 
+			this.DiagramPreview.BackColor = System.Drawing.SystemColors.AppWorkspace;
 			this.DiagramPreview.Dock = System.Windows.Forms.DockStyle.Fill;
 			this.DiagramPreview.Name = "DiagramPreview";
+			this.DiagramPreview.SizeMode = System.Windows.Forms.PictureBoxSizeMode.Zoom;
 			this.DiagramPreview.TabIndex = 0;
+			this.DiagramPreview.TabStop = false;
 			// 
 			// ButtonPanel
 			// 
@@ -123,7 +132,7 @@ namespace Quaratia.Ubiquity.Component.Dialogs
 		#endregion
 
 		/// <summary>
-		/// The diagram to print; the preview shows it.
+		/// The diagram to print; setting it draws the preview page.
 		/// </summary>
 		public Diagram Diagram
 		{
@@ -134,23 +143,39 @@ namespace Quaratia.Ubiquity.Component.Dialogs
 			set
 			{
 				_Diagram = value;
-				DiagramPreview.Document = DiagramPrintDocument;
-				DiagramPreview.InvalidatePreview();
+
+				// At 100 dots an inch a pixel is a hundredth of an inch, as on the printed page.
+				Bitmap page = new Bitmap(_PreviewPageBounds.Width, _PreviewPageBounds.Height);
+				page.SetResolution(100, 100);
+				using(Graphics gfx = Graphics.FromImage(page))
+				{
+					gfx.PageUnit = GraphicsUnit.Pixel;
+					gfx.Clear(Color.White);
+					DrawPage(gfx, _PreviewMarginBounds);
+				}
+				DiagramPreview.Image = page;
 			}
 		}
 
 		private void DiagramPrintDocument_PrintPage(object sender, PrintPageEventArgs e)
 		{
-			Image diagramImage = _Diagram.RenderBitmap(true, false);
-			Rectangle margins = e.MarginBounds;
-			// Page units are hundredths of an inch, so the image's own size there follows from its
-			// resolution; a larger one is scaled down, keeping its proportions.
+			DrawPage(e.Graphics, e.MarginBounds);
+			e.HasMorePages = false;
+		}
+
+		/// <summary>
+		/// The page as the canvas shows it, template included, from its top left corner. Page
+		/// units are hundredths of an inch, so the image's own size there follows from its
+		/// resolution; a larger one is scaled down, keeping its proportions.
+		/// </summary>
+		private void DrawPage(Graphics gfx, Rectangle margins)
+		{
+			Image diagramImage = _Diagram.RenderBitmap(false, true);
 			float width = diagramImage.Width * 100f / diagramImage.HorizontalResolution;
 			float height = diagramImage.Height * 100f / diagramImage.VerticalResolution;
 			float scale = System.Math.Min(1f, System.Math.Min(margins.Width / width, margins.Height / height));
-			e.Graphics.DrawImage(diagramImage, margins.Left, margins.Top, width * scale, height * scale);
+			gfx.DrawImage(diagramImage, margins.Left, margins.Top, width * scale, height * scale);
 			diagramImage.Dispose();
-			e.HasMorePages = false;
 		}
 
 		private void ButtonOK_Click(object sender, System.EventArgs e)
