@@ -1,19 +1,53 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
+using Quaratia.Ubiquity;
+using Quaratia.Ubiquity.Client;
+using Quaratia.Ubiquity.Client.Common;
 using Quaratia.Ubiquity.Component.Dialogs;
 using Quaratia.Ubiquity.DocumentModel;
 using Xunit;
+using DiagramEditor = Quaratia.Ubiquity.Client.Common.DiagramEditor.DiagramEditor;
+using WidgetButton = Quaratia.Ubiquity.DocumentModel.Objects.Button;
 
 namespace Ubiquity.Tests
 {
-	public class DialogTests
+	/// <summary>
+	/// The dialogs as their callers open them; each modal dialog is answered from a timer once it
+	/// shows, and message boxes are counted and closed.
+	/// </summary>
+	public class DialogTests : IDisposable
 	{
+		Timer _MessageCloser = new Timer();
+		int _Messages;
+
+		public DialogTests()
+		{
+			ApplicationFiles.Initialize();
+			_MessageCloser.Interval = 50;
+			_MessageCloser.Tick += delegate
+			{
+				foreach (Form form in Application.OpenForms)
+					if (form.GetType().Name == "MessageBoxForm" && form.Visible)
+					{
+						_Messages++;
+						form.Close();
+						return;
+					}
+			};
+			_MessageCloser.Start();
+		}
+
+		public void Dispose()
+		{
+			_MessageCloser.Dispose();
+		}
+
 		/// <summary>
-		/// Answers the next modal dialog of type T once it shows: fill sets its controls, then its
-		/// OK button is clicked.
+		/// Answers the next dialog of type T once it shows: fill sets its controls, then the
+		/// button is clicked.
 		/// </summary>
-		static void Answer<T>(Action<T> fill) where T : Form
+		static void Answer<T>(Action<T> fill, string button = "ButtonOK") where T : Form
 		{
 			Timer timer = new Timer();
 			timer.Interval = 50;
@@ -24,7 +58,7 @@ namespace Ubiquity.Tests
 					{
 						timer.Stop();
 						fill((T)form);
-						Get<Button>(form, "ButtonOK").PerformClick();
+						Get<Button>(form, button).PerformClick();
 						return;
 					}
 			};
@@ -36,23 +70,143 @@ namespace Ubiquity.Tests
 			return (C)parent.Controls.Find(name, true)[0];
 		}
 
-		[Fact]
-		public void GridDialogHandsBackStyleSizeAndSnap()
+		static C Find<C>(Control parent) where C : Control
 		{
-			WireframeEditorGridDialog dialog = new WireframeEditorGridDialog();
-			dialog.GridStyle = GridStyle.Dots;
-			dialog.GridSize = new SizeF(0.125f, 0.125f);
-			dialog.Snap = true;
+			foreach (Control child in parent.Controls)
+			{
+				C found = child as C ?? Find<C>(child);
+				if (found != null)
+					return found;
+			}
+			return null;
+		}
+
+		static void ClickMenu(Form client, string menu, string item)
+		{
+			foreach (ToolStripMenuItem top in client.MainMenuStrip.Items)
+				if (top.Text.Replace("&", "") == menu)
+					foreach (ToolStripItem sub in top.DropDownItems)
+						if (sub.Text.Replace("&", "") == item)
+							sub.PerformClick();
+		}
+
+		static MainForm ShowClient()
+		{
+			MainForm client = Program.CreateClient();
+			client.Show();
+			Application.DoEvents();
+			return client;
+		}
+
+		[Fact]
+		public void CustomSelectListGetsItsOptionsAndAnEmptyFieldNameIsRefused()
+		{
+			DesignDocument doc = new DesignDocument();
+			CustomFieldsDialog fields = new CustomFieldsDialog(doc, "Quaratia::DiagramObject");
+			fields.Show();
+			Get<TextBox>(fields, "FieldNameTextBox").Text = "Colour";
+			Get<ComboBox>(fields, "DataTypeComboBox").SelectedItem = "SelectList";
+			Get<Button>(fields, "AddButton").PerformClick();
+			ListView keys = Get<ListView>(fields, "KeysListView");
+			keys.Items[keys.Items.Count - 1].Selected = true;
+
+			Answer<SelectListEditor>(d => Get<TextBox>(d, "ListTextBox").Text = "Red\r\nGreen\r\n\r\nBlue");
+			Get<Button>(fields, "EditSelectListButton").PerformClick();
+			DocumentPropertyKey key = doc.GetPropertyKey("Quaratia::DiagramObject");
+			Assert.Equal("Red\r\nGreen\r\n\r\nBlue", key.GetPropertySelectListText("Colour"));
+
+			string shown = null;
+			Answer<NameChangeDialog>(d =>
+			{
+				shown = Get<TextBox>(d, "NameTextBox").Text;
+				Get<TextBox>(d, "NameTextBox").Text = "";
+			});
+			Get<Button>(fields, "renameButton").PerformClick();
+			Application.DoEvents();
+			Assert.Equal("Colour", shown);
+			Assert.Equal(1, _Messages);
+			Assert.Contains("Colour", key.KeyNames);
+			fields.Close();
+		}
+
+		[Fact]
+		public void LinkTargetIsEditedToAnotherPage()
+		{
+			DesignDocument doc = new DesignDocument();
+			WidgetButton widget = new WidgetButton(doc);
+			doc.Sitemap.RootPage.Diagram.DiagramObjects.Add(widget);
+			Link link = widget.AddLink();
+			Page[] pages = doc.DepthFirstPageList;
+			LinkEditor editor = new LinkEditor();
+
+			// A link without targets opens the editor on a new one at once.
+			Answer<TargetEditor>(d => Get<ListBox>(d, "PageListBox").SelectedIndex = 2);
+			editor.CurrentLink = link;
+			Assert.Equal("page://" + pages[2].UniqueIdentifier, link.Targets[0].Hyperlink);
+
+			Answer<TargetEditor>(d =>
+			{
+				Assert.Equal(2, Get<ListBox>(d, "PageListBox").SelectedIndex);
+				Get<ListBox>(d, "PageListBox").SelectedIndex = 3;
+				Get<CheckBox>(d, "PageNameCheckBox").Checked = false;
+				Get<TextBox>(d, "TextTextBox").Text = "Next step";
+			});
+			editor.EditTarget();
+			Assert.Single(link.Targets);
+			Assert.Equal(pages[3].Name + ".html", link.Targets[0].HyperlinkDisplay);
+			Assert.Equal("Next step", link.Targets[0].Text);
+		}
+
+		[Fact]
+		public void GridChangesStyleSizeAndSnapForThisAndTheNextRun()
+		{
+			GridStyle style = UbiquityRegistry.GridStyle;
+			SizeF size = UbiquityRegistry.GridSize;
+			bool snap = UbiquityRegistry.SnapToGrid;
+			MainForm client = ShowClient();
 			Answer<WireframeEditorGridDialog>(d =>
 			{
-				Get<ComboBox>(d, "StyleComboBox").SelectedItem = GridStyle.Lines;
-				Get<NumericUpDown>(d, "WidthUpDown").Value = 0.25m;
+				Get<ComboBox>(d, "StyleComboBox").SelectedItem = GridStyle.Dots;
+				Get<NumericUpDown>(d, "WidthUpDown").Value = 0.5m;
+				Get<NumericUpDown>(d, "HeightUpDown").Value = 0.375m;
 				Get<CheckBox>(d, "SnapCheckBox").Checked = false;
 			});
-			Assert.Equal(DialogResult.OK, dialog.ShowDialog());
-			Assert.Equal(GridStyle.Lines, dialog.GridStyle);
-			Assert.Equal(new SizeF(0.25f, 0.125f), dialog.GridSize);
-			Assert.False(dialog.Snap);
+			ClickMenu(client, "Wireframe", "Grid");
+			DiagramEditor editor = Find<DiagramEditor>(client);
+			Assert.Equal(GridStyle.Dots, editor.GridStyle);
+			Assert.Equal(new SizeF(0.5f, 0.375f), editor.GridSize);
+			Assert.False(editor.SnapToGrid);
+			client.Close();
+
+			MainForm next = ShowClient();
+			WireframeEditorGridDialog shown = null;
+			Answer<WireframeEditorGridDialog>(d => shown = d, "ButtonCancel");
+			ClickMenu(next, "Wireframe", "Grid");
+			Assert.Equal(GridStyle.Dots, shown.GridStyle);
+			Assert.Equal(new SizeF(0.5f, 0.375f), shown.GridSize);
+			Assert.False(shown.Snap);
+			next.Close();
+			UbiquityRegistry.GridStyle = style;
+			UbiquityRegistry.GridSize = size;
+			UbiquityRegistry.SnapToGrid = snap;
+		}
+
+		[Fact]
+		public void PrintShowsThePagesDiagram()
+		{
+			MainForm client = ShowClient();
+			WidgetButton widget = new WidgetButton(client.Document);
+			widget.SetSize(new SizeF(2, 0.5f));
+			widget.Move(new SizeF(1, 1));
+			client.Document.Sitemap.RootPage.Diagram.DiagramObjects.Add(widget);
+			Bitmap page = null;
+			Answer<PrintDiagramDialog>(d => page = new Bitmap(Get<PictureBox>(d, "DiagramPreview").Image), "ButtonCancel");
+			ClickMenu(client, "Wireframe", "Print");
+			client.Close();
+			// Hundredths of an inch, inside one-inch margins: the widget spans 2 to 4 inches
+			// across and 2 to 2.5 down the page.
+			Assert.Equal(Color.White.ToArgb(), page.GetPixel(150, 150).ToArgb());
+			Assert.NotEqual(Color.White.ToArgb(), page.GetPixel(300, 225).ToArgb());
 		}
 	}
 }
