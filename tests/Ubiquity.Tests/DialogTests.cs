@@ -1,11 +1,17 @@
 using System;
 using System.Drawing;
+using System.Reflection;
 using System.Windows.Forms;
+using DevExpress.XtraNavBar;
 using Quaratia.Ubiquity;
 using Quaratia.Ubiquity.Client;
 using Quaratia.Ubiquity.Client.Common;
+using Quaratia.Ubiquity.Client.ToolBoxes;
+using Quaratia.Ubiquity.Component;
+using Quaratia.Ubiquity.Component.Commands;
 using Quaratia.Ubiquity.Component.Dialogs;
 using Quaratia.Ubiquity.DocumentModel;
+using Quaratia.Ubiquity.Libraries;
 using Xunit;
 using DiagramEditor = Quaratia.Ubiquity.Client.Common.DiagramEditor.DiagramEditor;
 using WidgetButton = Quaratia.Ubiquity.DocumentModel.Objects.Button;
@@ -98,6 +104,70 @@ namespace Ubiquity.Tests
 			return client;
 		}
 
+		/// <summary>
+		/// Right-clicks the element in the tool box's library and runs the command of its context
+		/// menu as the menu item does.
+		/// </summary>
+		static void RunOnElement(MainForm client, ToolBoxBase box, string element, string command)
+		{
+			client.BringToFront((IToolBox)box);
+			Application.DoEvents();
+			NavBarControl nav = Find<NavBarControl>(box);
+			for (int y = 0; y < nav.Height; y += 2)
+			{
+				NavBarHitInfo hit = nav.CalcHitInfo(new Point(40, y));
+				if (hit.Link != null && hit.Link.Caption == element)
+				{
+					typeof(Control).GetMethod("OnMouseDown", BindingFlags.Instance | BindingFlags.NonPublic)
+						.Invoke(nav, new object[] { new MouseEventArgs(MouseButtons.Right, 1, 40, y, 0) });
+					break;
+				}
+			}
+			CommandInfo info = box.Resources.GetCommandFromName(command).Info;
+			typeof(CommandInfo).GetMethod("Execute", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(info, new object[] { null });
+		}
+
+		[Fact]
+		public void ReferenceAndTemplateAreRenamedAndAnEmptyNameIsRefused()
+		{
+			MainForm client = ShowClient();
+			DesignDocument doc = client.Document;
+			// As the tool boxes' Add makes them
+			Reference reference = new Reference(doc);
+			reference.Name = "Header";
+			ReferenceLibraryElement referenceElement = new ReferenceLibraryElement(doc);
+			referenceElement.ContainedReference = reference;
+			doc.ReferenceLibrary.AddElement(referenceElement);
+			referenceElement.Name = "Header";
+			Template template = new Template(doc);
+			template.Name = "Layout";
+			TemplateLibraryElement templateElement = new TemplateLibraryElement(doc);
+			templateElement.ContainedTemplate = template;
+			doc.TemplateLibrary.AddElement(templateElement);
+			templateElement.Name = "Layout";
+			client.RequestReferenceRefresh();
+			TemplateToolbox templates = Find<TemplateToolbox>(client);
+			Find<LibraryExplorer>(templates).LoadLibrary(doc.TemplateLibrary);
+
+			Answer<NameChangeDialog>(d => Get<TextBox>(d, "NameTextBox").Text = "Page Header");
+			RunOnElement(client, Find<ReferenceToolbox>(client), "Header", "RenameRefLibElement");
+			Assert.Equal("Page Header", referenceElement.Name);
+			Assert.Equal("Page Header", reference.Name);
+
+			string shown = null;
+			Answer<NameChangeDialog>(d =>
+			{
+				shown = Get<TextBox>(d, "NameTextBox").Text;
+				Get<TextBox>(d, "NameTextBox").Text = "";
+			});
+			RunOnElement(client, templates, "Layout", "RenameTempLibElement");
+			Application.DoEvents();
+			Assert.Equal("Layout", shown);
+			Assert.Equal(1, _Messages);
+			Assert.Equal("Layout", template.Name);
+			client.Close();
+		}
+
 		[Fact]
 		public void CustomSelectListGetsItsOptionsAndAnEmptyFieldNameIsRefused()
 		{
@@ -169,22 +239,18 @@ namespace Ubiquity.Tests
 				Get<ComboBox>(d, "StyleComboBox").SelectedItem = GridStyle.Dots;
 				Get<NumericUpDown>(d, "WidthUpDown").Value = 0.5m;
 				Get<NumericUpDown>(d, "HeightUpDown").Value = 0.375m;
-				Get<CheckBox>(d, "SnapCheckBox").Checked = false;
+				Get<CheckBox>(d, "SnapCheckBox").Checked = !snap;
 			});
 			ClickMenu(client, "Wireframe", "Grid");
-			DiagramEditor editor = Find<DiagramEditor>(client);
-			Assert.Equal(GridStyle.Dots, editor.GridStyle);
-			Assert.Equal(new SizeF(0.5f, 0.375f), editor.GridSize);
-			Assert.False(editor.SnapToGrid);
+			DiagramEditor changed = Find<DiagramEditor>(client);
 			client.Close();
-
 			MainForm next = ShowClient();
-			WireframeEditorGridDialog shown = null;
-			Answer<WireframeEditorGridDialog>(d => shown = d, "ButtonCancel");
-			ClickMenu(next, "Wireframe", "Grid");
-			Assert.Equal(GridStyle.Dots, shown.GridStyle);
-			Assert.Equal(new SizeF(0.5f, 0.375f), shown.GridSize);
-			Assert.False(shown.Snap);
+			foreach (DiagramEditor editor in new DiagramEditor[] { changed, Find<DiagramEditor>(next) })
+			{
+				Assert.Equal(GridStyle.Dots, editor.GridStyle);
+				Assert.Equal(new SizeF(0.5f, 0.375f), editor.GridSize);
+				Assert.Equal(!snap, editor.SnapToGrid);
+			}
 			next.Close();
 			UbiquityRegistry.GridStyle = style;
 			UbiquityRegistry.GridSize = size;
