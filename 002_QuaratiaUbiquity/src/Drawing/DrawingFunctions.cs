@@ -157,40 +157,6 @@ namespace Quaratia.Ubiquity.Drawing
 		}
 
 		/// <summary>
-		/// Maps points between the coordinate spaces of gfx, as Graphics.TransformPoints does:
-		/// world to page through gfx.Transform, page to device through PageUnit, PageScale and the
-		/// resolution. libgdiplus, which draws for Mono, does not implement TransformPoints.
-		/// </summary>
-		private static void TransformPoints(CoordinateSpace dest, CoordinateSpace src, PointF[] points, Graphics gfx) {
-			if (dest == src)
-				return;
-			// build the matrix from the lower space up to the higher one, and invert it to go down
-			CoordinateSpace low = (CoordinateSpace)Math.Min((int)dest, (int)src);
-			CoordinateSpace high = (CoordinateSpace)Math.Max((int)dest, (int)src);
-			Matrix m = new Matrix();
-			if (low == CoordinateSpace.World)
-				m.Multiply(gfx.Transform, MatrixOrder.Append);
-			if (high == CoordinateSpace.Device)
-				m.Scale(gfx.PageScale * UnitsToPixels(gfx.PageUnit, gfx.DpiX), gfx.PageScale * UnitsToPixels(gfx.PageUnit, gfx.DpiY), MatrixOrder.Append);
-			if (src == high)
-				m.Invert();
-			m.TransformPoints(points);
-			m.Dispose();
-		}
-		/// <summary>
-		/// The device pixels in one page unit; Display and Pixel units are pixels on screens and bitmaps.
-		/// </summary>
-		private static float UnitsToPixels(GraphicsUnit unit, float dpi) {
-			switch (unit) {
-				case GraphicsUnit.Point: return dpi / 72f;
-				case GraphicsUnit.Inch: return dpi;
-				case GraphicsUnit.Document: return dpi / 300f;
-				case GraphicsUnit.Millimeter: return dpi / 25.4f;
-				default: return 1f;
-			}
-		}
-
-		/// <summary>
 		/// Transforms a size from src to dest space.
 		/// </summary>
 		/// <param name="dest">The destination space.</param>
