@@ -165,7 +165,7 @@ namespace Ubiquity.Tests
 			Assert.Equal("Layout", shown);
 			Assert.Equal(1, _Messages);
 			Assert.Equal("Layout", template.Name);
-			client.Close();
+			client.Dispose();
 		}
 
 		[Fact]
@@ -243,7 +243,7 @@ namespace Ubiquity.Tests
 			});
 			ClickMenu(client, "Wireframe", "Grid");
 			DiagramEditor changed = Find<DiagramEditor>(client);
-			client.Close();
+			client.Dispose();
 			MainForm next = ShowClient();
 			foreach (DiagramEditor editor in new DiagramEditor[] { changed, Find<DiagramEditor>(next) })
 			{
@@ -251,7 +251,7 @@ namespace Ubiquity.Tests
 				Assert.Equal(new SizeF(0.5f, 0.375f), editor.GridSize);
 				Assert.Equal(!snap, editor.SnapToGrid);
 			}
-			next.Close();
+			next.Dispose();
 			UbiquityRegistry.GridStyle = style;
 			UbiquityRegistry.GridSize = size;
 			UbiquityRegistry.SnapToGrid = snap;
@@ -268,7 +268,7 @@ namespace Ubiquity.Tests
 			Bitmap page = null;
 			Answer<PrintDiagramDialog>(d => page = new Bitmap(Get<PictureBox>(d, "DiagramPreview").Image), "ButtonCancel");
 			ClickMenu(client, "Wireframe", "Print");
-			client.Close();
+			client.Dispose();
 			// Hundredths of an inch, inside one-inch margins: the widget spans 2 to 4 inches
 			// across and 2 to 2.5 down the page.
 			Assert.Equal(Color.White.ToArgb(), page.GetPixel(150, 150).ToArgb());
