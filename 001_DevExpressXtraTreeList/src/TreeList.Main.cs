@@ -377,14 +377,16 @@ namespace DevExpress.XtraTreeList {
 				InternalSetFocusedRowIndex(value);
 			}
 		}
+		/// <summary>
+		/// Setting an index ends editing and moves to the nearest column that can be focused,
+		/// so setting the current index again leaves a column that lost CanFocused.
+		/// </summary>
 		[Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
 		public int FocusedCellIndex {
 			get { return focusedCellIndex; }
 			set {
 				if(VisibleColumns.Count == 0) return;
-				value = Math.Max(0, Math.Min(VisibleColumns.Count - 1, value));
-				if(value == focusedCellIndex) return;
-				InternalSetFocusedCellIndex(value);
+				InternalSetFocusedCellIndex(Math.Max(0, Math.Min(VisibleColumns.Count - 1, value)));
 			}
 		}
 		[Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
@@ -419,6 +421,18 @@ namespace DevExpress.XtraTreeList {
 		protected override void OnMouseUp(MouseEventArgs e) {
 			base.OnMouseUp(e);
 			handler.OnMouseUp(e);
+		}
+		protected override void OnDragOver(DragEventArgs e) {
+			base.OnDragOver(e);
+			handler.OnDragOver(e);
+		}
+		protected override void OnDragLeave(EventArgs e) {
+			base.OnDragLeave(e);
+			handler.OnDragLeave();
+		}
+		protected override void OnDragDrop(DragEventArgs e) {
+			base.OnDragDrop(e);
+			handler.OnDragDrop(e);
 		}
 		protected override void OnMouseWheel(MouseEventArgs e) {
 			base.OnMouseWheel(e);

@@ -18,6 +18,7 @@ namespace DevExpress.XtraTreeList.Handler {
 		StateData data;
 		TreeListState state;
 		TreeListColumn pressedColumn;
+		TreeListNode pressedNode;
 		int sizingIndex;
 
 		public TreeListHandler(TreeList treeList) {
@@ -54,6 +55,11 @@ namespace DevExpress.XtraTreeList.Handler {
 			ht.MousePoint = pt;
 			TreeListViewInfo vi = treeList.ViewInfo;
 			ViewRects vr = vi.ViewRects;
+			Form form = treeList.CustomizationForm;
+			if(form != null && form.Visible && form.Bounds.Contains(treeList.PointToScreen(pt))) {
+				ht.HitInfoType = HitInfoType.CustomizationForm;
+				return ht;
+			}
 			if(!vr.Client.Contains(pt)) return ht;
 			if(vr.ColumnPanel.Contains(pt)) {
 				foreach(ColumnInfo ci in vi.ColumnsInfo.Columns) {
@@ -98,6 +104,18 @@ namespace DevExpress.XtraTreeList.Handler {
 				}
 				return ht;
 			}
+			foreach(RowFooterInfo rf in vi.RowsInfo.RowFooters) {
+				if(!rf.FooterRect.Contains(pt)) continue;
+				ht.HitInfoType = HitInfoType.RowFooter;
+				ht.RowFooterInfo = rf;
+				ht.MouseDest = rf.FooterRect;
+				foreach(FooterItem item in rf.FooterItems)
+					if(pt.X >= item.ItemRect.Left && pt.X < item.ItemRect.Right) ht.FooterItem = item;
+				foreach(ColumnInfo ci in vi.ColumnsInfo.Columns)
+					if(ht.FooterItem == null && ci.Column != null && pt.X >= ci.Bounds.Left && pt.X < ci.Bounds.Right)
+						ht.FooterItem = new FooterItem(Rectangle.Empty, string.Empty, ci.Column, SummaryItemType.None);
+				return ht;
+			}
 			if(vr.Rows.Contains(pt)) ht.HitInfoType = HitInfoType.Empty;
 			return ht;
 		}
@@ -132,6 +150,11 @@ namespace DevExpress.XtraTreeList.Handler {
 			data.downHitTest = ht;
 			data.lastDownPoint = pt;
 			switch(ht.HitInfoType) {
+				case HitInfoType.CustomizationForm:
+					if(treeList.CustomizationForm.PressedColumn == null) break;
+					pressedColumn = treeList.CustomizationForm.PressedColumn;
+					state = TreeListState.ColumnDragging;
+					break;
 				case HitInfoType.ColumnEdge:
 					if(e.Button != MouseButtons.Left) break;
 					treeList.CloseEditor();
@@ -152,7 +175,8 @@ namespace DevExpress.XtraTreeList.Handler {
 					treeList.Invalidate(ht.ColumnInfo.Bounds);
 					break;
 				case HitInfoType.SummaryFooter:
-					if(e.Button == MouseButtons.Right && ht.FooterItem != null) ShowFooterMenu(ht.FooterItem.Column, pt);
+				case HitInfoType.RowFooter:
+					if(e.Button == MouseButtons.Right && ht.FooterItem != null) ShowFooterMenu(ht.FooterItem.Column, ht.HitInfoType == HitInfoType.SummaryFooter, pt);
 					break;
 				case HitInfoType.Button:
 					ht.RowInfo.Node.Expanded = !ht.RowInfo.Node.Expanded;
@@ -170,6 +194,7 @@ namespace DevExpress.XtraTreeList.Handler {
 				case HitInfoType.Row:
 				case HitInfoType.RowPreview:
 					SelectNode(ht.RowInfo.Node);
+					PressNode(e, ht.RowInfo.Node);
 					break;
 				case HitInfoType.Cell:
 					SelectNode(ht.RowInfo.Node);
@@ -178,6 +203,7 @@ namespace DevExpress.XtraTreeList.Handler {
 					if(e.Button == MouseButtons.Left && treeList.FocusedColumn == ht.ColumnInfo.Column &&
 						!treeList.IsSetOption(BehaviorOptionsFlags.MouseUpEditorActivation))
 						treeList.ShowEditor();
+					if(treeList.ActiveEditor == null) PressNode(e, ht.RowInfo.Node);
 					break;
 			}
 		}
@@ -191,6 +217,17 @@ namespace DevExpress.XtraTreeList.Handler {
 				data.sizingLineX = e.X;
 				return;
 			}
+			if(state == TreeListState.NodePressed) {
+				Size drag = SystemInformation.DragSize;
+				if(Math.Abs(e.X - data.lastDownPoint.X) > drag.Width / 2 || Math.Abs(e.Y - data.lastDownPoint.Y) > drag.Height / 2) DragNode();
+				return;
+			}
+			if(state == TreeListState.ColumnPressed && Math.Abs(e.X - data.lastDownPoint.X) > 4 && pressedColumn.IsOption(ColumnOptions.CanMoved))
+				state = TreeListState.ColumnDragging;
+			if(state == TreeListState.ColumnDragging) {
+				treeList.Cursor = Cursors.Hand;
+				return;
+			}
 			TreeListHitTest ht = GetHitTest(new Point(e.X, e.Y));
 			treeList.Cursor = ht.HitInfoType == HitInfoType.ColumnEdge ? Cursors.VSplit : Cursors.Default;
 			data.mouseHover.CheckMouseHotTrack(ht);
@@ -198,8 +235,19 @@ namespace DevExpress.XtraTreeList.Handler {
 		public void OnMouseUp(MouseEventArgs e) {
 			TreeListState old = state;
 			if(state != TreeListState.Editing) state = TreeListState.Regular;
+			pressedNode = null;
 			if(old == TreeListState.ColumnSizing) {
 				data.sizingLineX = -1;
+				return;
+			}
+			if(old == TreeListState.ColumnDragging) {
+				TreeListColumn column = pressedColumn;
+				pressedColumn = null;
+				treeList.Cursor = Cursors.Default;
+				// The drag may have started on the customization form, whose list box forwards the
+				// release; the cursor's own position is taken rather than the forwarded one.
+				DropColumn(column, treeList.PointToClient(Control.MousePosition));
+				treeList.RefreshColumnsInfo();
 				return;
 			}
 			if(old == TreeListState.ColumnPressed) {
@@ -217,7 +265,27 @@ namespace DevExpress.XtraTreeList.Handler {
 				if(ht.HitInfoType == HitInfoType.Cell && ht.IsEqual(data.downHitTest)) treeList.ShowEditor();
 			}
 		}
+		/// <summary>
+		/// Dropped on the header panel the column goes between the headers left and right of the
+		/// point; dropped on the customization form it is hidden, if its options allow.
+		/// </summary>
+		void DropColumn(TreeListColumn column, Point pt) {
+			TreeListHitTest ht = GetHitTest(pt);
+			if(treeList.ViewInfo.ViewRects.ColumnPanel.Contains(pt)) {
+				int index = 0;
+				foreach(ColumnInfo ci in treeList.ViewInfo.ColumnsInfo.Columns)
+					if(ci.Type == ColumnInfo.ColumnInfoType.Column && ci.Column != column && ci.Bounds.Left + ci.Bounds.Width / 2 < pt.X) index++;
+				column.VisibleIndex = index;
+			}
+			else if(ht.HitInfoType == HitInfoType.CustomizationForm && column.IsOption(ColumnOptions.CanMovedToCustomizationForm))
+				column.VisibleIndex = -1;
+		}
+		/// <summary>
+		/// An open editor is posted first: moving the focus lays the rows out again, which would
+		/// close it without its value.
+		/// </summary>
 		void FocusNode(TreeListNode node) {
+			if(treeList.ActiveEditor != null && node != treeList.FocusedNode) treeList.CloseEditor();
 			if(treeList.ActiveEditor == null && !treeList.Focused) treeList.Focus();
 			treeList.FocusedNode = node;
 		}
@@ -252,10 +320,116 @@ namespace DevExpress.XtraTreeList.Handler {
 			data.columnMenu.InitMenu(column, treeList);
 			treeList.DoShowTreeListMenu(data.columnMenu, pt);
 		}
-		void ShowFooterMenu(TreeListColumn column, Point pt) {
+		void ShowFooterMenu(TreeListColumn column, bool isFooter, Point pt) {
 			if(data.footerMenu == null) data.footerMenu = new TreeListFooterMenu();
-			data.footerMenu.InitMenu(column, true);
+			data.footerMenu.InitMenu(column, isFooter);
 			treeList.DoShowTreeListMenu(data.footerMenu, pt);
+		}
+		#endregion
+
+		#region node dragging
+		/// <summary>
+		/// A left press on the focused node may start dragging it, when nodes can be dragged.
+		/// </summary>
+		void PressNode(MouseEventArgs e, TreeListNode node) {
+			if(e.Button != MouseButtons.Left || !treeList.IsSetOption(BehaviorOptionsFlags.DragNodes) || treeList.FocusedNode != node) return;
+			pressedNode = node;
+			state = TreeListState.NodePressed;
+		}
+		/// <summary>
+		/// Drags the pressed node, unless a BeforeDragNode handler refuses; a drag dropped
+		/// nowhere is reported as cancelled.
+		/// </summary>
+		void DragNode() {
+			TreeListNode node = pressedNode;
+			pressedNode = null;
+			if(!treeList.InternalGetCanDragNode(node)) {
+				state = TreeListState.Regular;
+				return;
+			}
+			state = TreeListState.NodeDragging;
+			data.dragInfo.Reset();
+			DragDropEffects effect = DragDropEffects.None;
+			try {
+				effect = treeList.DoDragDrop(node, DragDropEffects.Move | DragDropEffects.Copy);
+			}
+			finally {
+				state = TreeListState.Regular;
+				SetDragTarget(null, Point.Empty);
+				data.dragInfo.Reset();
+			}
+			if(effect == DragDropEffects.None) treeList.InternalDragCancelNode();
+		}
+		/// <summary>
+		/// The node dragged over the row under the point, or null when it may not be dropped
+		/// there: on itself, on a node inside it, or from another tree list.
+		/// </summary>
+		RowInfo GetDropRow(DragEventArgs e, out TreeListNode node) {
+			node = e.Data.GetData(typeof(TreeListNode)) as TreeListNode;
+			if(node == null || node.TreeList != treeList) return null;
+			RowInfo ri = GetHitTest(treeList.PointToClient(new Point(e.X, e.Y))).RowInfo;
+			if(ri == null || ri.Node == node || ri.Node.HasAsParent(node)) return null;
+			return ri;
+		}
+		void SetDragTarget(RowInfo ri, Point screenPoint) {
+			if(ri == null) {
+				if(data.dragInfo.RowInfo == null) return;
+				data.dragInfo.RowInfo = null;
+				treeList.InvalidateDragArrow();
+			}
+			else {
+				Point pt = treeList.PointToClient(screenPoint);
+				data.RefreshDragArrow(ri, screenPoint);
+				data.RefreshDragArrow(pt.Y < ri.Bounds.Top + ri.Bounds.Height / 4, screenPoint);
+			}
+			treeList.Painter.dragInfo = data.dragInfo;
+		}
+		/// <summary>
+		/// Ctrl copies when the options allow cloning; the view scrolls near its top and bottom
+		/// edges, and a collapsed target opens with ExpandNodeOnDrag.
+		/// </summary>
+		public void OnDragOver(DragEventArgs e) {
+			TreeListNode node;
+			RowInfo ri = GetDropRow(e, out node);
+			Point pt = treeList.PointToClient(new Point(e.X, e.Y));
+			ViewRects vr = treeList.ViewInfo.ViewRects;
+			if(pt.Y < vr.Rows.Top + 8) treeList.TopVisibleNodeIndex--;
+			else if(pt.Y > vr.Rows.Bottom - 8) treeList.TopVisibleNodeIndex++;
+			if(ri == null) {
+				e.Effect = DragDropEffects.None;
+				SetDragTarget(null, Point.Empty);
+				return;
+			}
+			bool copy = (e.KeyState & 8) != 0 && treeList.IsSetOption(BehaviorOptionsFlags.CanCloneNodesOnDrop);
+			e.Effect = copy ? DragDropEffects.Copy : DragDropEffects.Move;
+			data.dragInfo.LastEffect = e.Effect;
+			if(treeList.IsSetOption(BehaviorOptionsFlags.ExpandNodeOnDrag) && ri.Node.HasChildren && !ri.Node.Expanded) {
+				ri.Node.Expanded = true;
+				ri = treeList.ViewInfo.RowsInfo[ri.Node];
+			}
+			SetDragTarget(ri, new Point(e.X, e.Y));
+		}
+		public void OnDragLeave() {
+			SetDragTarget(null, Point.Empty);
+		}
+		/// <summary>
+		/// Dropped on the upper quarter of a row the node goes before it, among its siblings;
+		/// lower down it becomes the row's last child, and its new parents are expanded.
+		/// </summary>
+		public void OnDragDrop(DragEventArgs e) {
+			TreeListNode node;
+			RowInfo ri = GetDropRow(e, out node);
+			bool before = data.dragInfo.insertBefore;
+			SetDragTarget(null, Point.Empty);
+			if(ri == null) return;
+			TreeListNode target = ri.Node, parent = before ? target.ParentNode : target;
+			bool modify = treeList.IsSetOption(BehaviorOptionsFlags.AutoChangeParent);
+			if(e.Effect == DragDropEffects.Copy) node = treeList.CopyNode(node, parent, true, modify);
+			else if(node.ParentNode != parent) treeList.MoveNode(node, parent, modify);
+			if(node == null) return;
+			if(before) treeList.SetNodeIndex(node, treeList.GetNodeIndex(target) - (node.owner.IndexOf(node) < node.owner.IndexOf(target) ? 1 : 0));
+			treeList.MakeNodeVisible(node);
+			treeList.InternalAfterDragNode(node);
 		}
 		#endregion
 

@@ -357,16 +357,12 @@ namespace DevExpress.XtraEditors {
 			SetValueFromInner(spin.Value);
 		}
 		/// <summary>
-		/// With UseCtrlIncrement, Ctrl+Up and Ctrl+Down step the value and plain arrows are left
-		/// to the container.
+		/// With UseCtrlIncrement the arrows step the value only with Ctrl held; plain arrows are
+		/// left to the container.
 		/// </summary>
 		void OnSpinKeyDown(object sender, KeyEventArgs e) {
-			if(!Properties.UseCtrlIncrement || (e.KeyCode != Keys.Up && e.KeyCode != Keys.Down)) return;
-			if(e.Control) {
-				if(e.KeyCode == Keys.Up) spin.UpButton();
-				else spin.DownButton();
-			}
-			e.Handled = true;
+			if(Properties.UseCtrlIncrement && !e.Control && (e.KeyCode == Keys.Up || e.KeyCode == Keys.Down))
+				e.Handled = true;
 		}
 		protected override void OnPropertiesChanged(object sender, EventArgs e) {
 			spin.ReadOnly = base.Properties.ReadOnly;
@@ -410,6 +406,17 @@ namespace DevExpress.XtraEditors {
 		}
 		void OnComboTextChanged(object sender, EventArgs e) {
 			SetValueFromInner(combo.Text);
+		}
+		/// <summary>
+		/// While the list is open, the arrows, Enter and Escape work the list and are not shown
+		/// to the container.
+		/// </summary>
+		protected override bool ProcessKeyPreview(ref Message m) {
+			if(combo.DroppedDown && m.Msg == 0x100) {
+				Keys key = (Keys)(int)m.WParam & Keys.KeyCode;
+				if(key == Keys.Up || key == Keys.Down || key == Keys.Enter || key == Keys.Escape) return false;
+			}
+			return base.ProcessKeyPreview(ref m);
 		}
 		void OnComboDropDown(object sender, EventArgs e) {
 			Properties.RaiseButtonPressed(this, new ButtonPressedEventArgs(new EditorButton(ButtonPredefines.Combo)));
