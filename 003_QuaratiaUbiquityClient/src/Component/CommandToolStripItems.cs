@@ -21,7 +21,7 @@ namespace Quaratia.Ubiquity.Component
 		{
 			_Command = command;
 			_Info = (ListCommandInfo)command.Info;
-			DropDownStyle = _Info.Style == ListCommandInfoStyle.DropDown ? ComboBoxStyle.DropDown : ComboBoxStyle.DropDownList;
+			DropDownStyle = ComboBoxStyle.DropDown;
 			AutoSize = false;
 			Width = _Info.Width;
 			Items.AddRange(_Info.Items);
@@ -52,7 +52,7 @@ namespace Quaratia.Ubiquity.Component
 		protected override void OnKeyDown(KeyEventArgs e)
 		{
 			base.OnKeyDown(e);
-			if (e.KeyCode == Keys.Enter && _Info.Style == ListCommandInfoStyle.DropDown)
+			if (e.KeyCode == Keys.Enter)
 				_Info.Execute(Text);
 		}
 	}

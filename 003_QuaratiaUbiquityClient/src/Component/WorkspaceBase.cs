@@ -59,10 +59,6 @@ namespace Quaratia.Ubiquity.Component
 			{
 				return _ContextMenu;
 			}
-			set
-			{
-				_ContextMenu = value;
-			}
 		}
 
 		public virtual string Caption
