@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
 using DevExpress.XtraNavBar;
@@ -255,6 +256,43 @@ namespace Ubiquity.Tests
 			UbiquityRegistry.GridStyle = style;
 			UbiquityRegistry.GridSize = size;
 			UbiquityRegistry.SnapToGrid = snap;
+		}
+
+		[Fact]
+		public void GeneratePrototypeWritesIntoTheChosenFolderThenFailsToStartTheBrowser()
+		{
+			// The program's settings as a first run copies them
+			string files = Path.Combine(ApplicationFiles.SettingsPath, "Prototype_Files");
+			string shipped = Path.Combine(Path.GetDirectoryName(typeof(DialogTests).Assembly.Location), "DefaultSettings");
+			foreach (string file in Directory.GetFiles(Path.Combine(shipped, "Prototype_Files"), "*", SearchOption.AllDirectories))
+			{
+				string copy = Path.Combine(files, file.Substring(file.IndexOf("Prototype_Files") + 16));
+				Directory.CreateDirectory(Path.GetDirectoryName(copy));
+				File.Copy(file, copy, true);
+			}
+			string folder = Path.Combine(ApplicationFiles.TemporaryPath, "proto");
+			Directory.CreateDirectory(folder);
+			MainForm client = ShowClient();
+			client.Document.Name = "Shop";
+			Answer<PrototypeDialog>(d =>
+			{
+				Get<TextBox>(d, "FolderTextBox").Text = folder + "/";
+				Get<CheckBox>(d, "AnnotationsCheckBox").Checked = false;
+			});
+			string path = Environment.GetEnvironmentVariable("PATH");
+			Environment.SetEnvironmentVariable("PATH", "/usr/bin:/bin");
+			ClickMenu(client, "Generate", "Prototype");
+			Environment.SetEnvironmentVariable("PATH", path);
+			Application.DoEvents();
+			client.Dispose();
+			Assert.Equal(folder, client.Document.Prototype.DestinationFolder);
+			Assert.False(client.Document.Prototype.ShowAnnotations);
+			Assert.Contains("src=\"Home.html\"", File.ReadAllText(Path.Combine(folder, "Shop_Start.html")));
+			Assert.Contains("Page 3.html", File.ReadAllText(Path.Combine(folder, "SiteTree.html")));
+			Assert.Contains("highlight(\"Home\")", File.ReadAllText(Path.Combine(folder, "Home_files", "ubiquity_script.js")));
+			Assert.True(File.Exists(Path.Combine(folder, "Resources", "plus.gif")));
+			// No browser named iexplore here: the generator's own error message
+			Assert.Equal(1, _Messages);
 		}
 
 		[Fact]
