@@ -107,6 +107,7 @@ namespace Quaratia.Ubiquity.Client.Common
 			this.PageListBox.Name = "PageListBox";
 			this.PageListBox.Size = new System.Drawing.Size(256, 108);
 			this.PageListBox.TabIndex = 1;
+			this.PageListBox.SelectedIndexChanged += new System.EventHandler(this.Radio_CheckedChanged);
 			// 
 			// AddressRadio
 			// 
@@ -248,9 +249,11 @@ namespace Quaratia.Ubiquity.Client.Common
 		{
 			PageListBox.Enabled = PageRadio.Checked;
 			AddressTextBox.Enabled = AddressRadio.Checked;
-			// Only a page has a name to show.
+			// Only a page has a name to show; the box then shows it.
 			PageNameCheckBox.Enabled = PageRadio.Checked;
 			TextTextBox.Enabled = !(PageRadio.Checked && PageNameCheckBox.Checked);
+			if(!TextTextBox.Enabled && PageListBox.SelectedIndex != -1)
+				TextTextBox.Text = _Pages[PageListBox.SelectedIndex].Name;
 		}
 
 		private void Radio_CheckedChanged(object sender, System.EventArgs e)
