@@ -14,6 +14,8 @@ Public Class ReportGeneratorTests
   Private _Steps As Integer
 
   Private Shared Function NewDocument() As DesignDocument
+    ' An existing Libraries folder tells Initialize the default settings were copied before.
+    System.IO.Directory.CreateDirectory(System.IO.Path.Combine(System.Windows.Forms.Application.LocalUserAppDataPath, "Libraries"))
     ApplicationFiles.Initialize()
     Return New DesignDocument()
   End Function

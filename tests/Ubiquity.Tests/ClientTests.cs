@@ -26,6 +26,8 @@ namespace Ubiquity.Tests
 
 		public ClientTests()
 		{
+			// An existing Libraries folder tells Initialize the default settings were copied before.
+			Directory.CreateDirectory(Path.Combine(Application.LocalUserAppDataPath, "Libraries"));
 			ApplicationFiles.Initialize();
 			_Client = Program.CreateClient();
 			_Client.Show();

@@ -30,6 +30,8 @@ namespace Ubiquity.Tests
 
 		public DialogTests()
 		{
+			// An existing Libraries folder tells Initialize the default settings were copied before.
+			Directory.CreateDirectory(Path.Combine(Application.LocalUserAppDataPath, "Libraries"));
 			ApplicationFiles.Initialize();
 			_MessageCloser.Interval = 50;
 			_MessageCloser.Tick += delegate
