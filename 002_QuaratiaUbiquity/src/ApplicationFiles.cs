@@ -45,8 +45,6 @@ namespace Quaratia.Ubiquity
 
 			DirectoryInfo temp = new DirectoryInfo(Path.GetTempPath());
 			DirectoryInfo[] tempDirs = temp.GetDirectories("Ubiquity");
-
-			_TemporaryDirectory = temp.CreateSubdirectory(Guid.NewGuid().ToString());
 		}
 
 		/// <summary>

@@ -110,6 +110,18 @@ namespace Ubiquity.Tests
 		}
 
 		[Fact]
+		public void StartAndQuitLeaveNoTemporaryFolderBehind()
+		{
+			// Main's start and end around the window
+			string[] before = Directory.GetDirectories(Path.GetTempPath());
+			ApplicationFiles.Initialize();
+			ApplicationFiles.Cleanup();
+			string[] after = Directory.GetDirectories(Path.GetTempPath());
+			Assert.Empty(Array.FindAll(after, d => Array.IndexOf(before, d) < 0));
+			ApplicationFiles.Initialize();
+		}
+
+		[Fact]
 		public void LeavingAReferenceKeepsTheToolBoxTheUserChose()
 		{
 			ReferenceToolbox references = ToolBox<ReferenceToolbox>();
