@@ -92,7 +92,10 @@ namespace Quaratia.Ubiquity.Client.Common
                 TargetEditor te = new TargetEditor();
                 te.CurrentTarget = _CurrentTarget;
                 if (te.ShowDialog() != DialogResult.OK && _CurrentLink.Targets.Length > 1)
+                {
                     _CurrentLink.RemoveTarget(_CurrentTarget);
+                    _CurrentTarget = null;
+                }
                 
                 // The list is rebuilt after the dialog so edited text and address show, then the
                 // new target is reselected by reference.
