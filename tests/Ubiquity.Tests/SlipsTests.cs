@@ -122,25 +122,28 @@ namespace Ubiquity.Tests
 		}
 
 		[Fact]
-		public void LeavingAReferenceKeepsTheToolBoxTheUserChose()
+		public void LeavingAReferenceOrTemplateKeepsTheToolBoxTheUserChose()
 		{
-			ReferenceToolbox references = ToolBox<ReferenceToolbox>();
 			LibraryToolbox widgets = ToolBox<LibraryToolbox>();
 			TabControl tabs = (TabControl)widgets.Parent.Parent;
-			_Client.BringToFront(references);
-			Answer<NameChangeDialog>(d => d.Controls.Find("NameTextBox", true)[0].Text = "Header", "ButtonOK");
-			((Button)references.Controls.Find("AddButton", true)[0]).PerformClick();
-			Assert.IsType<Reference>(_Client.OuterObject);
-
-			// The user goes on to the widgets while editing, then clicks Done
-			_Client.BringToFront(widgets);
 			WorkspaceHeader header = null;
 			foreach (Control c in _Client.ActiveWorkspace.Parent.Controls)
 				if (c is WorkspaceHeader)
 					header = (WorkspaceHeader)c;
-			((Button)header.Controls[0].Controls[0]).PerformClick();
-			Assert.IsType<Page>(_Client.OuterObject);
-			Assert.Same(widgets.Parent, tabs.SelectedTab);
+			foreach (ToolBoxBase box in new ToolBoxBase[] { ToolBox<ReferenceToolbox>(), ToolBox<TemplateToolbox>() })
+			{
+				_Client.BringToFront((IToolBox)box);
+				Answer<NameChangeDialog>(d => d.Controls.Find("NameTextBox", true)[0].Text = "Header", "ButtonOK");
+				((Button)box.Controls.Find("AddButton", true)[0]).PerformClick();
+				Assert.IsAssignableFrom<PageFragment>(_Client.OuterObject);
+				Assert.IsNotType<Page>(_Client.OuterObject);
+
+				// The user goes on to the widgets while editing, then clicks Done
+				_Client.BringToFront(widgets);
+				((Button)header.Controls[0].Controls[0]).PerformClick();
+				Assert.IsType<Page>(_Client.OuterObject);
+				Assert.Same(widgets.Parent, tabs.SelectedTab);
+			}
 		}
 
 		[Fact]
