@@ -15,7 +15,6 @@ using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.DocumentModel.Objects;
 using Xunit;
 using Button = System.Windows.Forms.Button;
-using TextBox = System.Windows.Forms.TextBox;
 
 namespace Ubiquity.Tests
 {
@@ -84,11 +83,11 @@ namespace Ubiquity.Tests
 			((ToolStripMenuItem)_Client.MainMenuStrip.Items[0]).HideDropDown();
 		}
 
-		void Click(float x, float y, MouseButtons button)
+		void Click(float x, float y)
 		{
 			Point p = new Point((int)(x * 96), (int)(y * 96));
 			foreach (string method in new string[] { "OnMouseDown", "OnMouseUp" })
-				typeof(Control).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(_Canvas, new object[] { new MouseEventArgs(button, 1, p.X, p.Y, 0) });
+				typeof(Control).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(_Canvas, new object[] { new MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0) });
 		}
 
 		RectangularDiagramObject Add(string widget, float x, float y)
@@ -99,7 +98,6 @@ namespace Ubiquity.Tests
 			Diagram d = _Editor.Diagram;
 			return (RectangularDiagramObject)d.DiagramObjects[d.DiagramObjects.Count - 1];
 		}
-
 
 		T ToolBox<T>()
 		{
@@ -150,7 +148,7 @@ namespace Ubiquity.Tests
 		public void CancelledTargetIsNotLeftInTheLink()
 		{
 			RectangularDiagramObject rect = Add("Rectangle", 2, 2);
-			Click(2.5f, 2.5f, MouseButtons.Left);
+			Click(2.5f, 2.5f);
 			// A new link opens the target dialog at once; cancelled, the link keeps its one target
 			Answer<TargetEditor>(d => { }, "ButtonCancel");
 			Menu("&Object", "Add &Link");
