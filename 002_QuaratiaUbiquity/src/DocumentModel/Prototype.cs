@@ -260,8 +260,9 @@ namespace Quaratia.Ubiquity.DocumentModel
 				Page page = _Document.Sitemap.GetPage(node);
 				HtmlRenderingContext hrc = new HtmlRenderingContext();
 				hrc.RichTextAsImage = _RichTextAsImage;
-				// Each page gets its own "<page>_files" folder for its script and images.
-				string pageFolderPath = _DestinationFolder + "/" + page.Name + "_files";
+				// Each page gets its own "<page>_files" folder for its script and images. The path
+				// is joined with "/" only, as Image.Save hands it to GDI+ unmapped.
+				string pageFolderPath = _DestinationFolder.Replace('\\', '/') + "/" + page.Name + "_files";
 
 				if(! Directory.Exists(pageFolderPath))
 					Directory.CreateDirectory(pageFolderPath);
@@ -361,9 +362,9 @@ namespace Quaratia.Ubiquity.DocumentModel
 							// In-memory bitmaps and images without an extension are saved as PNG.
 							// Other images keep their own format and extension.
 							if(imgBox.DisplayedImage.RawFormat.Equals(ImageFormat.MemoryBmp) || imgBox.ImageFileExtension.Length == 0)
-								imgBox.DisplayedImage.Save(pageFolderPath + "\\" + hrc.GetScriptObjectId(parent, dObj) + ".png", ImageFormat.Png);
+								imgBox.DisplayedImage.Save(pageFolderPath + "/" + hrc.GetScriptObjectId(parent, dObj) + ".png", ImageFormat.Png);
 							else
-								imgBox.DisplayedImage.Save(pageFolderPath + "\\" + hrc.GetScriptObjectId(parent, dObj) + imgBox.ImageFileExtension, imgBox.DisplayedImage.RawFormat);
+								imgBox.DisplayedImage.Save(pageFolderPath + "/" + hrc.GetScriptObjectId(parent, dObj) + imgBox.ImageFileExtension, imgBox.DisplayedImage.RawFormat);
 						}
 						catch
 						{
@@ -379,7 +380,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 						Image img = chunkDiagram.RenderBitmap(true, false);
 						try
 						{
-							img.Save(pageFolderPath + "\\" + hrc.GetScriptObjectId(parent, dObj) + ".png", ImageFormat.Png);
+							img.Save(pageFolderPath + "/" + hrc.GetScriptObjectId(parent, dObj) + ".png", ImageFormat.Png);
 						}
 						catch {}
 					}
