@@ -110,5 +110,14 @@ namespace Ubiquity.Tests
 			Assert.Single(images);
 			Assert.Contains("src=\"Home_files\\" + Path.GetFileName(images[0]) + "\"", File.ReadAllText(Path.Combine(folder, "Home.html")));
 		}
+
+		[Fact]
+		public void SpecificationRefusesABareFileName()
+		{
+			Answer<ReportDialog>(d => SetText(d, "PathTextBox", "Site.doc"));
+			ClickMenu("Generate", "Specification");
+
+			Assert.Equal(new[] { "The destination path is not valid.\nPlease try again." }, _Messages);
+		}
 	}
 }

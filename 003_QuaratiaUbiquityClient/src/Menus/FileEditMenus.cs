@@ -591,7 +591,7 @@ namespace Quaratia.Ubiquity.Client.Menus
 				{
 					// Reached for a bare file name such as "Site.doc", or a path whose only
 					// backslash is its first character.
-					MessageBox.Show("The destination path is not invalid.\nPlease try again.");
+					MessageBox.Show("The destination path is not valid.\nPlease try again.");
 					return;
 				}
 
