@@ -543,7 +543,7 @@ Public Class ReportGenerator
       For Each el In docObjArray
         i = i + 1
         footnote = el.Annotation
-        If el.HasLinks(True) Then link = el.GetEditingLink()
+        If el.HasLinks(True) Then link = el.GetEditingLink() Else link = Nothing
         For Each col In columns
           range.Style = "TableCellText"
           If col = "Footnote" Then

@@ -95,4 +95,19 @@ Public Class ReportGeneratorTests
     Assert.Equal(10, _Steps)
   End Sub
 
+  <Fact>
+  Public Sub RowWithoutLinkShowsNoLinkAfterALinkedRow()
+    Dim doc As DesignDocument = NewDocument()
+    Dim home As Page = doc.DepthFirstPageList(0)
+    For Each linked As Boolean In New Boolean() {True, False}
+      Dim button As New Objects.Button(doc)
+      home.Diagram.DiagramObjects.Add(button)
+      doc.Annotate(button)
+      If linked Then button.AddLink().AddTarget().Text = "Help"
+    Next
+    home.Diagram.UpdateAnnLinkList()
+
+    Assert.Equal(1, Regex.Matches(Render(doc), "Help links to").Count)
+  End Sub
+
 End Class
