@@ -1,8 +1,11 @@
 // Stand-in for Microsoft Word: the Application object that CreateObject("Word.Application") returns,
 // its Documents and the list galleries with their list templates and levels.
 using System.Collections.Generic;
+using System.IO;
+using System.Net;
 using System.Runtime.CompilerServices;
 using System.Runtime.InteropServices;
+using System.Text.RegularExpressions;
 
 namespace Word
 {
@@ -39,11 +42,24 @@ namespace Word
 			return new Document(_Application);
 		}
 
-		// The stand-in cannot read Word files: an opened document holds one paragraph naming the file.
+		// Reads the file's text, not its styles, pictures or tables: HTML as this stand-in saves
+		// documents, a paragraph for each block element, or plain text, a paragraph for each line.
 		public Document Open(string FileName)
 		{
 			Document document = new Document(_Application);
-			document.Content.InsertAfter("[" + System.IO.Path.GetFileName(FileName) + ": a Word file, which the stand-in for Word does not read]");
+			string text = File.ReadAllText(FileName);
+			bool html = Regex.IsMatch(text, "(?i)<html");
+			if (html)
+			{
+				text = Regex.Replace(Regex.Replace(text, "(?is)^.*<body[^>]*>|</body>.*$", ""), @"\s+", " ");
+				text = Regex.Replace(text, @"(?i)<(/?(p|h[1-6]|li|div|tr|td)|br)\b[^>]*>", "\n");
+				text = WebUtility.HtmlDecode(Regex.Replace(text, "<[^>]*>", ""));
+			}
+			List<string> paragraphs = new List<string>();
+			foreach (string line in Regex.Split(text.TrimEnd('\r', '\n'), "\r\n|\r|\n"))
+				if (!html || line.Trim().Length > 0)
+					paragraphs.Add(html ? line.Trim() : line);
+			document.Content.InsertAfter(string.Join("\r", paragraphs));
 			return document;
 		}
 	}

@@ -110,4 +110,17 @@ Public Class ReportGeneratorTests
     Assert.Equal(1, Regex.Matches(Render(doc), "Help links to").Count)
   End Sub
 
+  <Fact>
+  Public Sub PrefaceAndPostscriptTextsAreInTheReport()
+    Dim doc As DesignDocument = NewDocument()
+    File.WriteAllText(doc.Report.PrefaceDocPath, "<html><head><title>x</title></head><body><h1>Aims</h1><p>Scope &amp; terms</p></body></html>")
+    File.WriteAllText(doc.Report.PostscriptDocPath, "Thanks to all" & vbLf & "The team" & vbLf)
+
+    Dim text As String = Render(doc)
+
+    For Each paragraph As String In New String() {"Aims", "Scope &amp; terms", "Thanks to all", "The team"}
+      Assert.Contains(">" & paragraph & "</p>", text)
+    Next
+  End Sub
+
 End Class
