@@ -95,4 +95,32 @@ Public Class ReportGeneratorTests
     Assert.Equal(10, _Steps)
   End Sub
 
+  <Fact>
+  Public Sub RowWithoutLinkShowsNoLinkAfterALinkedRow()
+    Dim doc As DesignDocument = NewDocument()
+    Dim home As Page = doc.DepthFirstPageList(0)
+    For Each linked As Boolean In New Boolean() {True, False}
+      Dim button As New Objects.Button(doc)
+      home.Diagram.DiagramObjects.Add(button)
+      doc.Annotate(button)
+      If linked Then button.AddLink().AddTarget().Text = "Help"
+    Next
+    home.Diagram.UpdateAnnLinkList()
+
+    Assert.Equal(1, Regex.Matches(Render(doc), "Help links to").Count)
+  End Sub
+
+  <Fact>
+  Public Sub PrefaceAndPostscriptTextsAreInTheReport()
+    Dim doc As DesignDocument = NewDocument()
+    File.WriteAllText(doc.Report.PrefaceDocPath, "<html><head><title>x</title></head><body><h1>Aims</h1><p>Scope &amp; terms</p></body></html>")
+    File.WriteAllText(doc.Report.PostscriptDocPath, "Thanks to all" & vbLf & "The team" & vbLf)
+
+    Dim text As String = Render(doc)
+
+    For Each paragraph As String In New String() {"Aims", "Scope &amp; terms", "Thanks to all", "The team"}
+      Assert.Contains(">" & paragraph & "</p>", text)
+    Next
+  End Sub
+
 End Class
