@@ -1247,6 +1247,11 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 				textEditCapabilities = (TextEditCapabilities)0;
 			SetTextProperties(properties, textEditCapabilities);
 			Client.TextEditCapabilities = textEditCapabilities;
+			// A drop, a paste or Select All changes the selection without a mouse action, so the
+			// current object and the commands follow the selection here as well.
+			if (!selecteds.Contains(_CurrentDiagramObject))
+				_CurrentDiagramObject = (selecteds.Count == 1) ? selecteds[0] : null;
+			UpdateObjectsCommands();
 			// This keeps the collection instance the editor returned. It does not take a snapshot
 			// of it.
 			_OldSelection = selecteds;
