@@ -1,16 +1,20 @@
 using System;
+using System.Collections;
 using System.Drawing;
 using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
 using Quaratia.Ubiquity;
 using Quaratia.Ubiquity.Client;
+using Quaratia.Ubiquity.Client.Common;
 using Quaratia.Ubiquity.Client.Common.DiagramEditor;
+using Quaratia.Ubiquity.Client.ToolBoxes;
 using Quaratia.Ubiquity.Client.Workspaces;
 using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.DocumentModel.Objects;
 using Xunit;
 using Button = System.Windows.Forms.Button;
+using ListBox = System.Windows.Forms.ListBox;
 
 namespace Ubiquity.Tests
 {
@@ -43,6 +47,24 @@ namespace Ubiquity.Tests
 		public void Dispose()
 		{
 			_Client.Dispose();
+		}
+
+		static void Answer<T>(Action<T> fill, string button) where T : Form
+		{
+			Timer timer = new Timer();
+			timer.Interval = 50;
+			timer.Tick += delegate
+			{
+				foreach (Form form in new ArrayList(Application.OpenForms))
+					if (form is T && form.Visible)
+					{
+						timer.Stop();
+						fill((T)form);
+						((Button)form.Controls.Find(button, true)[0]).PerformClick();
+						return;
+					}
+			};
+			timer.Start();
 		}
 
 		void Menu(params string[] path)
@@ -94,6 +116,38 @@ namespace Ubiquity.Tests
 			Assert.Equal(2, _Editor.Diagram.DiagramObjects.Count);
 			Menu("&Edit", "&Delete");
 			Assert.Single(_Editor.Diagram.DiagramObjects);
+		}
+
+		[Fact]
+		public void FootnotesFollowMovesLinksAndLabels()
+		{
+			RectangularDiagramObject a = Add("Rectangle", 1, 1);
+			Click(1.5f, 1.5f);
+			Menu("&Object", "Add &Annotation");
+			Add("Rectangle", 3, 1);
+			Click(3.5f, 1.5f);
+			// A new link opens the target dialog at once; a page is picked there
+			Answer<TargetEditor>(d => ((ListBox)d.Controls.Find("PageListBox", true)[0]).SelectedIndex = 0, "ButtonOK");
+			Menu("&Object", "Add &Link");
+			AnnLinkListToolbox box = null;
+			foreach (object t in _Client.ToolBoxes)
+				if (t is AnnLinkListToolbox)
+					box = (AnnLinkListToolbox)t;
+			_Client.BringToFront(box);
+			ListView list = (ListView)box.Controls.Find("AnnLinkListView", true)[0];
+			Assert.Equal(2, list.Items.Count);
+			Assert.Equal("Home", list.Items[1].SubItems[2].Text);
+
+			a.Annotation.Label = "Order";
+			Assert.Equal("Order", list.Items[0].SubItems[1].Text);
+
+			// The canvas repaints its footnote numbers after a move in the list
+			bool repainted = false;
+			_Canvas.Invalidated += delegate { repainted = true; };
+			list.Items[0].Selected = true;
+			((Button)box.Controls.Find("MoveDownButton", true)[0]).PerformClick();
+			Assert.Same(a, _Editor.Diagram.AnnLinkListArray[1]);
+			Assert.True(repainted);
 		}
 	}
 }

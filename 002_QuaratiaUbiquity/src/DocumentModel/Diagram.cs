@@ -170,6 +170,11 @@ namespace Quaratia.Ubiquity.DocumentModel
 			_DiagramObjects.Removed -= new CollectionChangedEventHandler(DiagramObjects_Removed);
 			_DiagramObjects.Inserted += new CollectionChangedEventHandler(DiagramObjects_Inserted);
 			_DiagramObjects.Removed += new CollectionChangedEventHandler(DiagramObjects_Removed);
+			foreach (DiagramObject obj in _DiagramObjects)
+			{
+				obj.FirstTargetChanged -= new EventHandler(DiagramObject_FirstTargetChanged);
+				obj.FirstTargetChanged += new EventHandler(DiagramObject_FirstTargetChanged);
+			}
 		}
 
 		/// <summary>
@@ -187,6 +192,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 		private void DiagramObjects_Inserted(object sender, CollectionChangedEventArgs e)
 		{
 			((DiagramObject) e.Value).SetContainer(this);
+			((DiagramObject) e.Value).FirstTargetChanged += new EventHandler(DiagramObject_FirstTargetChanged);
 			UpdateAnnLinkList();
 		}
 
@@ -199,6 +205,16 @@ namespace Quaratia.Ubiquity.DocumentModel
 			DiagramObject obj = (DiagramObject) e.Value;
 			if (obj.ContainingDiagram == this && !_DiagramObjects.Contains(obj))
 				obj.SetContainer(null);
+			obj.FirstTargetChanged -= new EventHandler(DiagramObject_FirstTargetChanged);
+			UpdateAnnLinkList();
+		}
+
+		/// <summary>
+		/// A first link target added, removed or renamed gives or takes a footnote, or changes the
+		/// list's Link column.
+		/// </summary>
+		private void DiagramObject_FirstTargetChanged(object sender, EventArgs e)
+		{
 			UpdateAnnLinkList();
 		}
 

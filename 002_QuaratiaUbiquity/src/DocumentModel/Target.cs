@@ -56,7 +56,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 		#region Properties
 
 		#region Hyperlink
-		public string Hyperlink { get { return _Hyperlink; } set { _Hyperlink = value; } }
+		public string Hyperlink { get { return _Hyperlink; } set { _Hyperlink = value; OnTextChanged(EventArgs.Empty); } }
 		private bool TargetIsPage
 		{
 			get
@@ -97,9 +97,10 @@ namespace Quaratia.Ubiquity.DocumentModel
 		#endregion // Hyperlink
 		#region Text
 		/// <summary>
-		/// An empty text always falls back to the page name, whatever the flag says.
+		/// An empty text always falls back to the page name, whatever the flag says. Text follows
+		/// the hyperlink and this flag, so setting either raises TextChanged as well.
 		/// </summary>
-		public bool TextIsPageName { get { return _TextIsPageName || _Text.Length == 0; } set { _TextIsPageName = value; } }
+		public bool TextIsPageName { get { return _TextIsPageName || _Text.Length == 0; } set { _TextIsPageName = value; OnTextChanged(EventArgs.Empty); } }
 		public string Text
 		{
 			get

@@ -126,14 +126,39 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 			set
 			{
 				ClearCurrentEditor();
+				if (_Diagram != null)
+				{
+					_Diagram.AnnLinkListUpdated -= new EventHandler(Diagram_AnnLinkListUpdated);
+					_Diagram.ContainingDocument.AnnotationLabelChanged -= new AnnotationEventHandler(Document_AnnotationLabelChanged);
+				}
 				_Diagram = value;
 				_SelectedObjects = new DiagramObjectCollection();
 				if (_Diagram != null)
+				{
 					_Diagram.ShowFootnotes = _ShowFootnotes;
+					_Diagram.AnnLinkListUpdated += new EventHandler(Diagram_AnnLinkListUpdated);
+					_Diagram.ContainingDocument.AnnotationLabelChanged += new AnnotationEventHandler(Document_AnnotationLabelChanged);
+				}
 				UpdateCanvasSize();
 				_Canvas.Invalidate();
 				OnSelectionChanged(EventArgs.Empty);
 			}
+		}
+
+		/// <summary>
+		/// The footnote numbers follow the list's order, so a reordered list repaints the canvas.
+		/// </summary>
+		private void Diagram_AnnLinkListUpdated(object sender, EventArgs e)
+		{
+			_Canvas.Invalidate();
+		}
+
+		/// <summary>
+		/// The footnote list shows each annotation's label, so a new label refreshes it.
+		/// </summary>
+		private void Document_AnnotationLabelChanged(object sender, AnnotationEventArgs e)
+		{
+			_Diagram.UpdateAnnLinkList();
 		}
 
 		public bool ShowFootnotes
