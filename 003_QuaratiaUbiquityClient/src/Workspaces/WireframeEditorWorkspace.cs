@@ -511,7 +511,7 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 				{
 					Page page = (Page)Client.OuterObject;
 					captionStr = "Page: " + page.Name;
-					if (page.Diagram.ActiveTemplate != null && page.Diagram.ActiveTemplate.Name.Length > 0)
+					if (page.Diagram.ActiveTemplate != null && !String.IsNullOrEmpty(page.Diagram.ActiveTemplate.Name))
 						captionStr += "          Applied Template: " + page.Diagram.ActiveTemplate.Name;
 					else
 						captionStr += "          Applied Template: None";
