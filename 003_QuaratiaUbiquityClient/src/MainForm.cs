@@ -87,6 +87,11 @@ namespace Quaratia.Ubiquity.Client
 			_RightTabs.Dock = DockStyle.Right;
 			_LeftTabs.ImageList = ImageListContainer.ToolboxImageList;
 			_RightTabs.ImageList = ImageListContainer.ToolboxImageList;
+			// Every tool box's tab shows, in rows; Mono leaves the tab that overflows a row in that
+			// row, so each row is fitted to the width.
+			_LeftTabs.Multiline = _RightTabs.Multiline = true;
+			_LeftTabs.SizeMode = _RightTabs.SizeMode = TabSizeMode.FillToRight;
+			_LeftTabs.Padding = _RightTabs.Padding = new Point(2, 3);
 			_LeftSplitter.Dock = DockStyle.Left;
 			_RightSplitter.Dock = DockStyle.Right;
 			_ToolBarPanel.Dock = DockStyle.Top;

@@ -57,5 +57,17 @@ namespace Ubiquity.Tests
 			Assert.EndsWith("Applied Template: None", _Client.ActiveWorkspace.Caption);
 			Assert.Null(doc.TemplateInUse(header));
 		}
+
+		[Fact]
+		public void EveryToolBoxTabShowsWithoutScrolling()
+		{
+			foreach (Control c in _Client.Controls)
+				if (c is TabControl)
+				{
+					TabControl tabs = (TabControl)c;
+					for (int i = 0; i < tabs.TabCount; i++)
+						Assert.True(tabs.GetTabRect(i).Right <= tabs.ClientSize.Width, tabs.TabPages[i].Text);
+				}
+		}
 	}
 }
