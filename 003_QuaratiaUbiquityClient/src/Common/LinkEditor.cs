@@ -85,17 +85,13 @@ namespace Quaratia.Ubiquity.Client.Common
         {
             if (_CurrentLink != null)
             {
-                // The target is added to the link before the dialog opens, which edits it; a
-                // cancelled dialog takes it out again unless the link would be left without one.
+                // The target is added to the link before the dialog opens, so it stays in the link
+                // even if the dialog is closed without changes.
                 _CurrentTarget = _CurrentLink.AddTarget();
 
                 TargetEditor te = new TargetEditor();
                 te.CurrentTarget = _CurrentTarget;
-                if (te.ShowDialog() != DialogResult.OK && _CurrentLink.Targets.Length > 1)
-                {
-                    _CurrentLink.RemoveTarget(_CurrentTarget);
-                    _CurrentTarget = null;
-                }
+                te.ShowDialog();
                 
                 // The list is rebuilt after the dialog so edited text and address show, then the
                 // new target is reselected by reference.

@@ -104,6 +104,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 		{
 			this.Client.DocumentChanged+=new EventHandler(Client_DocumentChanged);
 			this.Client.OuterObjectChanged += new EventHandler(Client_OuterObjectChanged);
+			this.Client.BeforeOuterObjectChanged+=new EventHandler(Client_BeforeOuterObjectChanged);
 			this.Client.ReferenceRefreshRequested+=new EventHandler(Client_ReferenceRefreshRequested);
 
 			// Bind the data
@@ -118,12 +119,19 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 		}
 
 
-		public void Client_OuterObjectChanged(object sender, EventArgs e)
+		/// <summary>
+		/// Runs before the outer object changes, so this panel comes to the front when a reference
+		/// is about to be edited.
+		/// </summary>
+		public void Client_BeforeOuterObjectChanged(object sender, EventArgs e)
 		{
 			// Switch to this view, if we are changing to a Reference
 			if (Client.OuterObject is Reference)
 				Client.BringToFront(this);
+		}
 
+		public void Client_OuterObjectChanged(object sender, EventArgs e)
+		{
 			// The library is disabled while a reference is the outer object, so the element being
 			// edited cannot be changed or deleted.
 			_LibraryExplorer.Enabled = !(Client.OuterObject is Reference);

@@ -123,6 +123,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 		{
 			this.Client.DocumentChanged += new EventHandler(Client_DocumentChanged);
 			this.Client.OuterObjectChanged += new EventHandler(Client_OuterObjectChanged);
+			this.Client.BeforeOuterObjectChanged += new EventHandler(Client_BeforeOuterObjectChanged);
 
 			// Client.Document is first reachable here, so the library is loaded on binding rather
 			// than in the constructor.
@@ -136,11 +137,16 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 			_LibraryExplorer.LoadLibrary(Client.Document.TemplateLibrary);
 		}
 
-		public void Client_OuterObjectChanged(object sender, EventArgs e)
+		public void Client_BeforeOuterObjectChanged(object sender, EventArgs e)
 		{
-			// Brings this panel forward when a template is about to be edited.
+			// Brings this panel forward when the object about to be replaced is a template,
+			// checked before OuterObject changes.
 			if (Client.OuterObject is Template)
 				Client.BringToFront(this);
+		}
+
+		public void Client_OuterObjectChanged(object sender, EventArgs e)
+		{
 			// The explorer is usable only while a page is the outer object, and its toolbar is
 			// hidden in dialog workspaces.
 			_LibraryExplorer.Enabled= Client.OuterObject is Page;
