@@ -766,8 +766,8 @@ namespace Quaratia.Ubiquity.Client.Common
 
 		private void pageListTreeView_AfterLabelEdit(object sender, System.Windows.Forms.NodeLabelEditEventArgs e)
 		{
-			// A null label means the edit was cancelled, and an empty label is ignored. In both
-			// cases the old text stays, because CancelEdit is not set.
+			// A null label means the edit was cancelled, and an empty label is refused by setting
+			// CancelEdit. In both cases the old text stays.
 			if (e.Label != null && e.Label.Length > 0)
 			{
 				// The uniqueness check runs before the character check, so a name that is already
