@@ -28,16 +28,13 @@ namespace DevExpress.LookAndFeel {
 	/// StyleChanged is raised on every change.
 	/// </summary>
 	public class UserLookAndFeel {
-		static UserLookAndFeel defaultLookAndFeel = new UserLookAndFeel(null);
+		static UserLookAndFeel defaultLookAndFeel = new UserLookAndFeel();
 		static BaseLookAndFeelPainters flatPainters = new BaseLookAndFeelPainters(new BorderPainter());
 		static BaseLookAndFeelPainters style3DPainters = new BaseLookAndFeelPainters(new Border3DPainter());
-		object ownerControl;
 		bool useDefaultLookAndFeel = true, useWindowsXPTheme = false;
 		LookAndFeelStyle style = LookAndFeelStyle.Flat;
 
-		public UserLookAndFeel(object ownerControl) { this.ownerControl = ownerControl; }
 		public static UserLookAndFeel Default { get { return defaultLookAndFeel; } }
-		public object OwnerControl { get { return ownerControl; } }
 		public event EventHandler StyleChanged;
 
 		public bool UseDefaultLookAndFeel {

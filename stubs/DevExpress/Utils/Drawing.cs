@@ -131,7 +131,6 @@ namespace DevExpress.Utils.Drawing {
 			StyleObjectInfoArgs se = e as StyleObjectInfoArgs;
 			face = se == null ? SystemColors.Control : se.BackColor;
 		}
-		public Brush Face { get { return new SolidBrush(face); } }
 		public Brush Light { get { return new SolidBrush(ControlPaint.Light(face)); } }
 		public Brush LightLight { get { return new SolidBrush(ControlPaint.LightLight(face)); } }
 		public Brush Dark { get { return new SolidBrush(ControlPaint.Dark(face)); } }

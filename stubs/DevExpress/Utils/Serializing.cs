@@ -30,14 +30,12 @@ namespace DevExpress.Utils.Serializing {
 	}
 
 	public class XtraItemEventArgs : EventArgs {
-		object rootObject, collection;
+		object collection;
 		XtraPropertyInfo item;
 		public XtraItemEventArgs(object rootObject, object collection, XtraPropertyInfo item) {
-			this.rootObject = rootObject;
 			this.collection = collection;
 			this.item = item;
 		}
-		public object RootObject { get { return rootObject; } }
 		public object Collection { get { return collection; } }
 		public XtraPropertyInfo Item { get { return item; } }
 	}

@@ -28,7 +28,7 @@ namespace DevExpress.Utils {
 	/// from the parent style (RealParent, or the style named ParentStyleName in the same table).
 	/// </summary>
 	public class ViewStyle {
-		string styleName = "", boundProperty = "", parentStyleName = "";
+		string styleName = "", parentStyleName = "";
 		Font font;
 		Color backColor = SystemColors.Window, foreColor = SystemColors.WindowText;
 		HorzAlignment hAlignment = HorzAlignment.Default;
@@ -47,7 +47,6 @@ namespace DevExpress.Utils {
 			bool enabled, bool wordWrap, bool ellipsis, HorzAlignment hAlignment, VertAlignment vAlignment,
 			Image backgroundImage, Color backColor, Color foreColor) {
 			this.styleName = styleName;
-			this.boundProperty = boundProperty;
 			this.font = font;
 			this.parentStyleName = parentName == null ? "" : parentName;
 			this.options = enabled ? options : options & ~StyleOptions.StyleEnabled;
@@ -70,7 +69,6 @@ namespace DevExpress.Utils {
 
 		[XtraSerializableProperty]
 		public string StyleName { get { return styleName; } set { styleName = value; } }
-		public string BoundProperty { get { return boundProperty; } }
 		[XtraSerializableProperty]
 		public string ParentStyleName {
 			get { return parentStyleName; }
@@ -233,8 +231,6 @@ namespace DevExpress.Utils {
 			this.backColor2 = backColor2;
 			this.gradientMode = gradientMode;
 		}
-		public Color BackColor2 { get { return backColor2; } set { backColor2 = value; OnChanged(); } }
-		public LinearGradientMode GradientMode { get { return gradientMode; } set { gradientMode = value; OnChanged(); } }
 		/// <summary>
 		/// Fills with the gradient when a second colour is set, otherwise with the back colour.
 		/// </summary>
@@ -284,11 +280,6 @@ namespace DevExpress.Utils {
 			style.owner = this;
 			base[name] = style;
 			if(StyleAdded != null) StyleAdded(style, EventArgs.Empty);
-		}
-		public bool IsNeedSerialize(ViewStyle style) {
-			CheckIsNeedSerializeStyleEventArgs e = new CheckIsNeedSerializeStyleEventArgs(style);
-			if(CheckIsNeedSerialize != null) CheckIsNeedSerialize(this, e);
-			return e.NeedSerialize;
 		}
 	}
 }

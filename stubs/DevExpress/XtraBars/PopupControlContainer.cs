@@ -21,9 +21,6 @@ namespace DevExpress.XtraBars {
 		PopupForm form;
 		Control oldParent;
 
-		public event EventHandler Popup;
-		public event EventHandler CloseUp;
-
 		public PopupControlContainer() {
 			BorderStyle = BorderStyle.FixedSingle;
 			Visible = false;
@@ -44,7 +41,6 @@ namespace DevExpress.XtraBars {
 			Visible = true;
 			form.Show();
 			Application.AddMessageFilter(this);
-			if(Popup != null) Popup(this, EventArgs.Empty);
 		}
 		public void HidePopup() {
 			if(!IsPopupOpen) return;
@@ -53,7 +49,6 @@ namespace DevExpress.XtraBars {
 			Visible = false;
 			form.Controls.Remove(this);
 			if(oldParent != null && !oldParent.IsDisposed) oldParent.Controls.Add(this);
-			if(CloseUp != null) CloseUp(this, EventArgs.Empty);
 		}
 
 		const int WM_KEYDOWN = 0x100, WM_LBUTTONDOWN = 0x201, WM_RBUTTONDOWN = 0x204, WM_MBUTTONDOWN = 0x207,

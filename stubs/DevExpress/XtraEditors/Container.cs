@@ -47,7 +47,7 @@ namespace DevExpress.XtraEditors.Container {
 		bool initialized = false;
 
 		public EditorContainer() {
-			lookAndFeel = new UserLookAndFeel(this);
+			lookAndFeel = new UserLookAndFeel();
 			SetStyle(ControlStyles.UserPaint | ControlStyles.AllPaintingInWmPaint | ControlStyles.DoubleBuffer |
 				ControlStyles.ResizeRedraw | ControlStyles.Selectable, true);
 			ToolTipController = ToolTipController.DefaultController;

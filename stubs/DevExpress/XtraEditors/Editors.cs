@@ -46,7 +46,6 @@ namespace DevExpress.XtraEditors {
 			UpdatePadding();
 			OnPropertiesChanged(properties, EventArgs.Empty);
 		}
-		protected Control InnerControl { get { return inner; } }
 		public RepositoryItem Properties { get { return properties; } }
 
 		public virtual object EditValue {

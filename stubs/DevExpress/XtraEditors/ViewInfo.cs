@@ -15,16 +15,10 @@ namespace DevExpress.XtraEditors.ViewInfo {
 
 	public class EditHitInfo {
 		EditHitTest hitTest;
-		object hitObject;
-		public EditHitInfo(EditHitTest hitTest, object hitObject) {
+		public EditHitInfo(EditHitTest hitTest) {
 			this.hitTest = hitTest;
-			this.hitObject = hitObject;
 		}
 		public EditHitTest HitTest { get { return hitTest; } }
-		/// <summary>
-		/// The EditorButton under the point, for a Button hit.
-		/// </summary>
-		public object HitObject { get { return hitObject; } }
 	}
 
 	/// <summary>
@@ -66,8 +60,8 @@ namespace DevExpress.XtraEditors.ViewInfo {
 			contentRect = bounds;
 		}
 		public virtual EditHitInfo CalcHitInfo(Point p) {
-			if(contentRect.Contains(p)) return new EditHitInfo(EditHitTest.Text, null);
-			return new EditHitInfo(EditHitTest.None, null);
+			if(contentRect.Contains(p)) return new EditHitInfo(EditHitTest.Text);
+			return new EditHitInfo(EditHitTest.None);
 		}
 	}
 
@@ -99,7 +93,7 @@ namespace DevExpress.XtraEditors.ViewInfo {
 		}
 		public override EditHitInfo CalcHitInfo(Point p) {
 			for(int i = 0; i < buttonRects.Count; i++)
-				if(((Rectangle)buttonRects[i]).Contains(p)) return new EditHitInfo(EditHitTest.Button, Item.Buttons[i]);
+				if(((Rectangle)buttonRects[i]).Contains(p)) return new EditHitInfo(EditHitTest.Button);
 			return base.CalcHitInfo(p);
 		}
 	}

@@ -377,15 +377,11 @@ namespace DevExpress.XtraNavBar {
 
 namespace DevExpress.XtraNavBar.ViewInfo {
 	/// <summary>
-	/// Names how a nav bar is drawn.
+	/// How a nav bar is drawn.
 	/// </summary>
-	public class BaseViewInfoRegistrator {
-		public virtual string ViewName { get { return "Base"; } }
-	}
+	public class BaseViewInfoRegistrator { }
 	/// <summary>
 	/// The flat view: plain captions and links on the group background.
 	/// </summary>
-	public class FlatViewInfoRegistrator : BaseViewInfoRegistrator {
-		public override string ViewName { get { return "Flat"; } }
-	}
+	public class FlatViewInfoRegistrator : BaseViewInfoRegistrator { }
 }
