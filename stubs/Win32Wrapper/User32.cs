@@ -21,7 +21,6 @@ namespace Quaratia.Win32Wrapper
 		const uint SPI_GETFONTSMOOTHINGTYPE = 0x200A;
 
 		static bool _FONT_SMOOTHING = true;
-		static int _FONT_SMOOTHING_TYPE = 2; // FE_FONTSMOOTHINGCLEARTYPE
 		static Hashtable _WINDOW_LONGS = new Hashtable();
 
 		/// <summary>
@@ -98,7 +97,8 @@ namespace Quaratia.Win32Wrapper
 			switch (uiAction)
 			{
 				case SPI_GETFONTSMOOTHINGTYPE:
-					pvParam = _FONT_SMOOTHING_TYPE;
+					// ClearType while smoothing is on, as SPI_SETFONTSMOOTHING last left it
+					pvParam = _FONT_SMOOTHING ? 2 : 0; // FE_FONTSMOOTHINGCLEARTYPE
 					return true;
 				case SPI_SETFONTSMOOTHING:
 					_FONT_SMOOTHING = uiParam != 0;
