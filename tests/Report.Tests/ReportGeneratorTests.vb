@@ -1,6 +1,3 @@
-Option Strict Off
-Option Explicit On
-
 Imports System.IO
 Imports System.Text.RegularExpressions
 Imports Quaratia.Ubiquity
