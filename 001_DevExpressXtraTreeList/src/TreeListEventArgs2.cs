@@ -21,22 +21,16 @@ namespace DevExpress.XtraTreeList {
 			set { repositoryItem = value; }
 		}
 	}
-	/// <summary>
-	/// IsSummaryFooter is true for the summary of the root nodes, false for a row footer.
-	/// </summary>
 	public class GetCustomSummaryValueEventArgs : EventArgs {
 		TreeListNodes nodes;
 		TreeListColumn column;
-		bool isSummaryFooter;
 		object customValue;
 		public GetCustomSummaryValueEventArgs(TreeListNodes nodes, TreeListColumn column, bool isSummaryFooter) {
 			this.nodes = nodes;
 			this.column = column;
-			this.isSummaryFooter = isSummaryFooter;
 		}
 		public TreeListNodes Nodes { get { return nodes; } }
 		public TreeListColumn Column { get { return column; } }
-		public bool IsSummaryFooter { get { return isSummaryFooter; } }
 		public object CustomValue {
 			get { return customValue; }
 			set { customValue = value; }
@@ -80,21 +74,18 @@ namespace DevExpress.XtraTreeList {
 		bool isFooter, handled;
 		SummaryItemType summaryType;
 		string summaryFormat;
-		TreeListMenuType menuType;
 		MenuItem menuItem;
 		public TreeListMenuItemClickEventArgs(TreeListColumn column, bool isFooter, SummaryItemType summaryType, string summaryFormat, TreeListMenuType menuType, MenuItem menuItem) {
 			this.column = column;
 			this.isFooter = isFooter;
 			this.summaryType = summaryType;
 			this.summaryFormat = summaryFormat;
-			this.menuType = menuType;
 			this.menuItem = menuItem;
 		}
 		public TreeListColumn Column { get { return column; } set { column = value; } }
 		public bool IsFooter { get { return isFooter; } set { isFooter = value; } }
 		public SummaryItemType SummaryType { get { return summaryType; } set { summaryType = value; } }
 		public string SummaryFormat { get { return summaryFormat; } set { summaryFormat = value; } }
-		public TreeListMenuType MenuType { get { return menuType; } }
 		public MenuItem MenuItem { get { return menuItem; } }
 		public bool Handled { get { return handled; } set { handled = value; } }
 	}

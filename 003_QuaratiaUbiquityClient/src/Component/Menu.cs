@@ -20,13 +20,11 @@ namespace Quaratia.Ubiquity.Component
 	/// </summary>
 	public class Menu : MenuItem
 	{
-		private MenuMergeType _MergeType;
 		private int _MergeOrder;
 		private bool _ShowInMainMenu = true;
 
 		public Menu(string text, MenuItem[] items, MenuMergeType mergeType) : base(text, items)
 		{
-			_MergeType = mergeType;
 		}
 
 		public static Menu CreateMenu(string text, int mergeOrder, string[] names, CommandCollection commands, string[] commandNames, ImageList imageList, int[] icons)
@@ -39,14 +37,6 @@ namespace Quaratia.Ubiquity.Component
 		public static Menu CreateMenu(string text, string[] names, CommandCollection commands, string[] commandNames, ImageList imageList, int[] icons)
 		{
 			return new Menu(text, CreateMenuItems(names, commands, commandNames, imageList, icons), MenuMergeType.Add);
-		}
-
-		public MenuMergeType MergeType
-		{
-			get
-			{
-				return _MergeType;
-			}
 		}
 
 		public int MergeOrder

@@ -596,10 +596,6 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 				_Editor.GridStyle = dialog.GridStyle;
 				_Editor.GridSize = dialog.GridSize;
 				_Editor.SnapToGrid = dialog.Snap;
-				// The canvas starts from these settings in the next run.
-				UbiquityRegistry.GridStyle = dialog.GridStyle;
-				UbiquityRegistry.GridSize = dialog.GridSize;
-				UbiquityRegistry.SnapToGrid = dialog.Snap;
 			}
 		}
 

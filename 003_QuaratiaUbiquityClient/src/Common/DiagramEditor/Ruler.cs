@@ -248,7 +248,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 					float x = j * interval;
 					gfx.DrawLine (_LINE_PEN, x, upper, x, lowerRight.Y);
 					if (md.DisplayFormat.Length > 0)
-						Quaratia.Ubiquity.Drawing.DrawingFunctions.DrawString (gfx, x.ToString (md.DisplayFormat), Font, Brushes.Black, new RectangleF (x + TextOffset.Width, TextOffset.Height, 0f, 0f), null);
+						DrawingFunctions.DrawString (gfx, x.ToString (md.DisplayFormat), Font, Brushes.Black, new RectangleF (x + TextOffset.Width, TextOffset.Height, 0f, 0f), null);
 				}
 			}
 		}
@@ -347,7 +347,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 					if (md.DisplayFormat.Length > 0)
 					{
 						string ss = y.ToString(md.DisplayFormat);
-						SizeF textSize = Quaratia.Ubiquity.Drawing.DrawingFunctions.MeasureString (gfx, ss, Font, 0);
+						SizeF textSize = DrawingFunctions.MeasureString (gfx, ss, Font, 0);
 
 						GraphicsState gs = gfx.Save ();
 
@@ -355,7 +355,7 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 						// label read upward and end at the tick.
 						gfx.TranslateTransform (0f, y + textSize.Width);
 						gfx.RotateTransform (-90);
-						Quaratia.Ubiquity.Drawing.DrawingFunctions.DrawString(gfx, ss, Font, Brushes.Black, new RectangleF (0f, 0f, 0f, 0f), null);
+						DrawingFunctions.DrawString(gfx, ss, Font, Brushes.Black, new RectangleF (0f, 0f, 0f, 0f), null);
 
 						// Restores the unrotated transform so the next tick is placed correctly.
 						gfx.Restore (gs);
