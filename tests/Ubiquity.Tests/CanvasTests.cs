@@ -1,13 +1,9 @@
 using System;
-using System.Collections;
 using System.Drawing;
-using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
 using Quaratia.Ubiquity;
-using Quaratia.Ubiquity.Client;
 using Quaratia.Ubiquity.Client.Common.DiagramEditor;
-using Quaratia.Ubiquity.Client.Workspaces;
 using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.DocumentModel.Objects;
 using Quaratia.Ubiquity.Libraries;
@@ -20,53 +16,20 @@ namespace Ubiquity.Tests
 	/// The wireframe canvas in the program's main window, on the Home page: the mouse is driven
 	/// through the canvas control, commands through the menus, undo and redo through the window.
 	/// </summary>
-	public class CanvasTests : IDisposable
+	public class CanvasTests : ClientFixture
 	{
-		MainForm _Client;
 		DiagramEditor _Editor;
 		Control _Canvas;
 
 		public CanvasTests()
 		{
-			Environment.CurrentDirectory = Path.GetDirectoryName(typeof(MainForm).Assembly.Location);
-			// An existing Libraries folder tells Initialize the default settings were copied before.
-			Directory.CreateDirectory(Path.Combine(Application.LocalUserAppDataPath, "Libraries"));
-			ApplicationFiles.Initialize();
-			_Client = Program.CreateClient();
-			_Client.Show();
-			Application.DoEvents();
-			foreach (object component in _Client.Workspaces)
-				if (component is WireframeEditorWorkspace)
-					_Editor = (DiagramEditor)((Control)component).Controls[0];
+			_Editor = Find<DiagramEditor>(_Client);
 			foreach (Control c in _Editor.Controls)
 				if (c is Panel)
 					_Canvas = c.Controls[0];
 			_Editor.GridSize = new SizeF(0.25f, 0.25f);
 			_Editor.SnapToGrid = true;
 			_Editor.GridStyle = GridStyle.None;
-		}
-
-		public void Dispose()
-		{
-			_Client.Dispose();
-		}
-
-		void Menu(params string[] path)
-		{
-			// Each menu is opened on the way, since a menu fills itself as it opens.
-			ToolStripItemCollection items = _Client.MainMenuStrip.Items;
-			ToolStripMenuItem item = null;
-			foreach (string text in path)
-			{
-				foreach (ToolStripItem candidate in items)
-					if (candidate.Text == text)
-						item = (ToolStripMenuItem)candidate;
-				item.ShowDropDown();
-				items = item.DropDownItems;
-			}
-			Assert.True(item.Enabled, path[path.Length - 1]);
-			item.PerformClick();
-			((ToolStripMenuItem)_Client.MainMenuStrip.Items[0]).HideDropDown();
 		}
 
 		Diagram Diagram { get { return _Editor.Diagram; } }
@@ -269,12 +232,12 @@ namespace Ubiquity.Tests
 			RectangularDiagramObject a = Add("Rectangle", 1, 1);
 			Mouse("OnMouseDown", 1.5f, 1.5f);
 			_Client.Cut();
-			Assert.Equal(0, Diagram.DiagramObjects.Count);
+			Assert.Empty(Diagram.DiagramObjects);
 			_Client.Paste();
-			Assert.Equal(1, Diagram.DiagramObjects.Count);
+			Assert.Single(Diagram.DiagramObjects);
 			Assert.NotSame(a, Diagram.DiagramObjects[0]);
 			Assert.Equal(a.Rectangle, Diagram.DiagramObjects[0].Rectangle);
-			UndoRedo(delegate { Assert.Equal(0, Diagram.DiagramObjects.Count); });
+			UndoRedo(delegate { Assert.Empty(Diagram.DiagramObjects); });
 			_Client.Undo();
 			_Client.Undo();
 			Assert.Same(a, Diagram.DiagramObjects[0]);

@@ -2,15 +2,13 @@ using System;
 using System.Collections;
 using System.Drawing;
 using System.IO;
-using System.Reflection;
 using System.Windows.Forms;
 using Quaratia.Ubiquity;
 using Quaratia.Ubiquity.Client;
-using Quaratia.Ubiquity.Client.Common;
 using Quaratia.Ubiquity.Client.Common.DiagramEditor;
 using Quaratia.Ubiquity.Client.ToolBoxes;
 using Quaratia.Ubiquity.Client.Workspaces;
-using Quaratia.Ubiquity.Component;
+using Quaratia.Ubiquity.Component.Dialogs;
 using Quaratia.Ubiquity.DocumentModel;
 using Xunit;
 
@@ -20,60 +18,19 @@ namespace Ubiquity.Tests
 	/// The program's main window as Main builds it: menus, toolbars, tool boxes, workspaces, the
 	/// page tree with undo, documents and settings.
 	/// </summary>
-	public class ClientTests : IDisposable
+	public class ClientTests : ClientFixture
 	{
-		MainForm _Client;
-
-		public ClientTests()
-		{
-			// An existing Libraries folder tells Initialize the default settings were copied before.
-			Directory.CreateDirectory(Path.Combine(Application.LocalUserAppDataPath, "Libraries"));
-			ApplicationFiles.Initialize();
-			_Client = Program.CreateClient();
-			_Client.Show();
-			Application.DoEvents();
-		}
-
-		public void Dispose()
-		{
-			_Client.Dispose();
-		}
-
-		static C Get<C>(Control parent, string name) where C : Control
-		{
-			return (C)parent.Controls.Find(name, true)[0];
-		}
-
-		/// <summary>
-		/// Answers the next modal window holding a control named name, once it shows.
-		/// </summary>
-		static void Answer(string name, Action<Form> answer)
-		{
-			Timer timer = new Timer();
-			timer.Interval = 50;
-			timer.Tick += delegate
-			{
-				foreach (Form form in new ArrayList(Application.OpenForms))
-					if (form.Visible && form.Modal && (form.Text == name || name.Length > 0 && form.Controls.Find(name, true).Length > 0))
-					{
-						timer.Stop();
-						answer(form);
-					}
-			};
-			timer.Start();
-		}
-
 		/// <summary>
 		/// Answers the next message box with its button of that text.
 		/// </summary>
 		static void AnswerMessage(string button)
 		{
-			Answer("", delegate(Form form)
+			Answer<Form>(delegate(Form form)
 			{
 				foreach (Control control in form.Controls)
 					if (control.Text == button)
 						((Button)control).PerformClick();
-			});
+			}, null);
 		}
 
 		/// <summary>
@@ -94,28 +51,6 @@ namespace Ubiquity.Tests
 			foreach (ToolStripItem item in items)
 				texts.Add(item.Text);
 			return (string[])texts.ToArray(typeof(string));
-		}
-
-		ToolStripMenuItem MenuItem(params string[] path)
-		{
-			ToolStripItemCollection items = _Client.MainMenuStrip.Items;
-			ToolStripMenuItem item = null;
-			foreach (string text in path)
-			{
-				foreach (ToolStripItem candidate in items)
-					if (candidate.Text == text)
-						item = (ToolStripMenuItem)candidate;
-				items = item.DropDownItems;
-			}
-			return item;
-		}
-
-		T Find<T>(ComponentCollection components)
-		{
-			foreach (object component in components)
-				if (component is T)
-					return (T)component;
-			return default(T);
 		}
 
 		/// <summary>
@@ -151,7 +86,7 @@ namespace Ubiquity.Tests
 			_Client.Document.Sitemap.RootPage.Name = "Start";
 			_Client.SaveDocument(path);
 			AnswerMessage("No");
-			MenuItem("&File", "&New").PerformClick();
+			Menu("&File", "&New");
 			Assert.Equal("Home", ((Page)_Client.OuterObject).Name);
 			Assert.Equal("", _Client.CurrentFilePath);
 
@@ -162,14 +97,14 @@ namespace Ubiquity.Tests
 
 			// Exit asks whether to save; Cancel keeps the window open
 			AnswerMessage("Cancel");
-			MenuItem("&File", "E&xit").PerformClick();
+			Menu("&File", "E&xit");
 			Assert.True(_Client.Visible);
 		}
 
 		[Fact]
 		public void PageTreeEditsAreUndoneAndRedone()
 		{
-			PageListToolbox box = Find<PageListToolbox>(_Client.ToolBoxes);
+			PageListToolbox box = Find<PageListToolbox>(_Client);
 			TreeView tree = Get<TreeView>(box, "pageListTreeView");
 			TreeNode home = tree.Nodes[0];
 			string[] buttons = { "AddChildButton", "AddSiblingBeforeButton", "AddSiblingAfterButton", "DownButton", "UpButton", "IndentButton", "OutdentButton", "DeleteButton" };
@@ -210,50 +145,57 @@ namespace Ubiquity.Tests
 		[Fact]
 		public void ViewHidesToolBoxesAndToolbarsAndResetRestoresThem()
 		{
-			PageListToolbox box = Find<PageListToolbox>(_Client.ToolBoxes);
-			MenuItem("&View", "Sitemap").PerformClick();
+			PageListToolbox box = Find<PageListToolbox>(_Client);
+			Menu("&View", "Sitemap");
 			Assert.False(box.BoxVisible);
 			Assert.Null(box.Parent.Parent);
-			MenuItem("&View", "&Toolbars", "Formatting").PerformClick();
+			Menu("&View", "&Toolbars", "Formatting");
 			Control formatting = _Client.Controls.Find("Formatting", true)[0];
 			Assert.False(formatting.Visible);
 
-			MenuItem("&View", "&Reset Windows").PerformClick();
+			Menu("&View", "&Reset Windows");
 			Assert.True(box.BoxVisible);
 			Assert.NotNull(box.Parent.Parent);
 			Assert.True(formatting.Visible);
-			Assert.True(MenuItem("&View", "Sitemap").Checked);
+			// The View menu shows the check as it opens
+			MenuItem("&View").ShowDropDown();
+			bool check = MenuItem("&View", "Sitemap").Checked;
+			MenuItem("&View").HideDropDown();
+			Assert.True(check);
 		}
 
 		[Fact]
-		public void GridSnapAndWindowPositionPersistBetweenRuns()
+		public void GridAndWindowPositionPersistBetweenRuns()
 		{
+			GridStyle style = UbiquityRegistry.GridStyle;
+			SizeF size = UbiquityRegistry.GridSize;
+			bool snap = UbiquityRegistry.SnapToGrid;
 			_Client.WindowState = FormWindowState.Normal;
 			_Client.Bounds = new Rectangle(40, 30, 900, 700);
-			// Wireframe > Grid, answered when the dialog shows
-			Answer("SnapCheckBox", delegate(Form form)
+			Answer<WireframeEditorGridDialog>(d =>
 			{
-				Get<NumericUpDown>(form, "WidthUpDown").Value = 0.25m;
-				Get<CheckBox>(form, "SnapCheckBox").Checked = false;
-				Get<Button>(form, "ButtonOK").PerformClick();
+				Get<ComboBox>(d, "StyleComboBox").SelectedItem = GridStyle.Dots;
+				Get<NumericUpDown>(d, "WidthUpDown").Value = 0.5m;
+				Get<NumericUpDown>(d, "HeightUpDown").Value = 0.375m;
+				Get<CheckBox>(d, "SnapCheckBox").Checked = !snap;
 			});
-			MenuItem("&Wireframe", "&Grid").PerformClick();
+			Menu("&Wireframe", "&Grid");
+			DiagramEditor changed = Find<DiagramEditor>(_Client);
 			AnswerMessage("No");
 			_Client.Close();
 
 			MainForm next = Program.CreateClient();
-			try
+			Assert.Equal(new Rectangle(40, 30, 900, 700), next.Bounds);
+			foreach (DiagramEditor editor in new DiagramEditor[] { changed, Find<DiagramEditor>(next) })
 			{
-				Assert.Equal(new Rectangle(40, 30, 900, 700), next.Bounds);
-				DiagramEditor editor = (DiagramEditor)Find<WireframeEditorWorkspace>(next.Workspaces).Controls[0];
-				Assert.False(editor.SnapToGrid);
-				Assert.Equal(0.25f, editor.GridSize.Width);
+				Assert.Equal(GridStyle.Dots, editor.GridStyle);
+				Assert.Equal(new SizeF(0.5f, 0.375f), editor.GridSize);
+				Assert.Equal(!snap, editor.SnapToGrid);
 			}
-			finally
-			{
-				UbiquityRegistry.SnapToGrid = true;
-				next.Dispose();
-			}
+			next.Dispose();
+			UbiquityRegistry.GridStyle = style;
+			UbiquityRegistry.GridSize = size;
+			UbiquityRegistry.SnapToGrid = snap;
 		}
 	}
 }

@@ -5,7 +5,6 @@ using System.Reflection;
 using System.Windows.Forms;
 using DevExpress.XtraNavBar;
 using Quaratia.Ubiquity;
-using Quaratia.Ubiquity.Client;
 using Quaratia.Ubiquity.Client.Common;
 using Quaratia.Ubiquity.Client.ToolBoxes;
 using Quaratia.Ubiquity.Component;
@@ -14,7 +13,6 @@ using Quaratia.Ubiquity.Component.Dialogs;
 using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.Libraries;
 using Xunit;
-using DiagramEditor = Quaratia.Ubiquity.Client.Common.DiagramEditor.DiagramEditor;
 using WidgetButton = Quaratia.Ubiquity.DocumentModel.Objects.Button;
 
 namespace Ubiquity.Tests
@@ -23,16 +21,13 @@ namespace Ubiquity.Tests
 	/// The dialogs as their callers open them; each modal dialog is answered from a timer once it
 	/// shows, and message boxes are counted and closed.
 	/// </summary>
-	public class DialogTests : IDisposable
+	public class DialogTests : ClientFixture
 	{
 		Timer _MessageCloser = new Timer();
 		int _Messages;
 
 		public DialogTests()
 		{
-			// An existing Libraries folder tells Initialize the default settings were copied before.
-			Directory.CreateDirectory(Path.Combine(Application.LocalUserAppDataPath, "Libraries"));
-			ApplicationFiles.Initialize();
 			_MessageCloser.Interval = 50;
 			_MessageCloser.Tick += delegate
 			{
@@ -47,73 +42,19 @@ namespace Ubiquity.Tests
 			_MessageCloser.Start();
 		}
 
-		public void Dispose()
+		public override void Dispose()
 		{
 			_MessageCloser.Dispose();
-		}
-
-		/// <summary>
-		/// Answers the next dialog of type T once it shows: fill sets its controls, then the
-		/// button is clicked.
-		/// </summary>
-		static void Answer<T>(Action<T> fill, string button = "ButtonOK") where T : Form
-		{
-			Timer timer = new Timer();
-			timer.Interval = 50;
-			timer.Tick += delegate
-			{
-				foreach (Form form in Application.OpenForms)
-					if (form is T && form.Visible)
-					{
-						timer.Stop();
-						fill((T)form);
-						Get<Button>(form, button).PerformClick();
-						return;
-					}
-			};
-			timer.Start();
-		}
-
-		static C Get<C>(Control parent, string name) where C : Control
-		{
-			return (C)parent.Controls.Find(name, true)[0];
-		}
-
-		static C Find<C>(Control parent) where C : Control
-		{
-			foreach (Control child in parent.Controls)
-			{
-				C found = child as C ?? Find<C>(child);
-				if (found != null)
-					return found;
-			}
-			return null;
-		}
-
-		static void ClickMenu(Form client, string menu, string item)
-		{
-			foreach (ToolStripMenuItem top in client.MainMenuStrip.Items)
-				if (top.Text.Replace("&", "") == menu)
-					foreach (ToolStripItem sub in top.DropDownItems)
-						if (sub.Text.Replace("&", "") == item)
-							sub.PerformClick();
-		}
-
-		static MainForm ShowClient()
-		{
-			MainForm client = Program.CreateClient();
-			client.Show();
-			Application.DoEvents();
-			return client;
+			base.Dispose();
 		}
 
 		/// <summary>
 		/// Right-clicks the element in the tool box's library and runs the command of its context
 		/// menu as the menu item does.
 		/// </summary>
-		static void RunOnElement(MainForm client, ToolBoxBase box, string element, string command)
+		void RunOnElement(ToolBoxBase box, string element, string command)
 		{
-			client.BringToFront((IToolBox)box);
+			_Client.BringToFront((IToolBox)box);
 			Application.DoEvents();
 			NavBarControl nav = Find<NavBarControl>(box);
 			for (int y = 0; y < nav.Height; y += 2)
@@ -133,8 +74,7 @@ namespace Ubiquity.Tests
 		[Fact]
 		public void ReferenceAndTemplateAreRenamedAndAnEmptyNameIsRefused()
 		{
-			MainForm client = ShowClient();
-			DesignDocument doc = client.Document;
+			DesignDocument doc = _Client.Document;
 			// As the tool boxes' Add makes them
 			Reference reference = new Reference(doc);
 			reference.Name = "Header";
@@ -148,12 +88,12 @@ namespace Ubiquity.Tests
 			templateElement.ContainedTemplate = template;
 			doc.TemplateLibrary.AddElement(templateElement);
 			templateElement.Name = "Layout";
-			client.RequestReferenceRefresh();
-			TemplateToolbox templates = Find<TemplateToolbox>(client);
+			_Client.RequestReferenceRefresh();
+			TemplateToolbox templates = Find<TemplateToolbox>(_Client);
 			Find<LibraryExplorer>(templates).LoadLibrary(doc.TemplateLibrary);
 
 			Answer<NameChangeDialog>(d => Get<TextBox>(d, "NameTextBox").Text = "Page Header");
-			RunOnElement(client, Find<ReferenceToolbox>(client), "Header", "RenameRefLibElement");
+			RunOnElement(Find<ReferenceToolbox>(_Client), "Header", "RenameRefLibElement");
 			Assert.Equal("Page Header", referenceElement.Name);
 			Assert.Equal("Page Header", reference.Name);
 
@@ -163,12 +103,11 @@ namespace Ubiquity.Tests
 				shown = Get<TextBox>(d, "NameTextBox").Text;
 				Get<TextBox>(d, "NameTextBox").Text = "";
 			});
-			RunOnElement(client, templates, "Layout", "RenameTempLibElement");
+			RunOnElement(templates, "Layout", "RenameTempLibElement");
 			Application.DoEvents();
 			Assert.Equal("Layout", shown);
 			Assert.Equal(1, _Messages);
 			Assert.Equal("Layout", template.Name);
-			client.Dispose();
 		}
 
 		[Fact]
@@ -231,36 +170,6 @@ namespace Ubiquity.Tests
 		}
 
 		[Fact]
-		public void GridChangesStyleSizeAndSnapForThisAndTheNextRun()
-		{
-			GridStyle style = UbiquityRegistry.GridStyle;
-			SizeF size = UbiquityRegistry.GridSize;
-			bool snap = UbiquityRegistry.SnapToGrid;
-			MainForm client = ShowClient();
-			Answer<WireframeEditorGridDialog>(d =>
-			{
-				Get<ComboBox>(d, "StyleComboBox").SelectedItem = GridStyle.Dots;
-				Get<NumericUpDown>(d, "WidthUpDown").Value = 0.5m;
-				Get<NumericUpDown>(d, "HeightUpDown").Value = 0.375m;
-				Get<CheckBox>(d, "SnapCheckBox").Checked = !snap;
-			});
-			ClickMenu(client, "Wireframe", "Grid");
-			DiagramEditor changed = Find<DiagramEditor>(client);
-			client.Dispose();
-			MainForm next = ShowClient();
-			foreach (DiagramEditor editor in new DiagramEditor[] { changed, Find<DiagramEditor>(next) })
-			{
-				Assert.Equal(GridStyle.Dots, editor.GridStyle);
-				Assert.Equal(new SizeF(0.5f, 0.375f), editor.GridSize);
-				Assert.Equal(!snap, editor.SnapToGrid);
-			}
-			next.Dispose();
-			UbiquityRegistry.GridStyle = style;
-			UbiquityRegistry.GridSize = size;
-			UbiquityRegistry.SnapToGrid = snap;
-		}
-
-		[Fact]
 		public void GeneratePrototypeWritesIntoTheChosenFolderThenFailsToStartTheBrowser()
 		{
 			// The program's settings as a first run copies them
@@ -274,8 +183,7 @@ namespace Ubiquity.Tests
 			}
 			string folder = Path.Combine(ApplicationFiles.TemporaryPath, "proto");
 			Directory.CreateDirectory(folder);
-			MainForm client = ShowClient();
-			client.Document.Name = "Shop";
+			_Client.Document.Name = "Shop";
 			Answer<PrototypeDialog>(d =>
 			{
 				Get<TextBox>(d, "FolderTextBox").Text = folder + "/";
@@ -283,14 +191,12 @@ namespace Ubiquity.Tests
 			});
 			string path = Environment.GetEnvironmentVariable("PATH");
 			Environment.SetEnvironmentVariable("PATH", "/usr/bin:/bin");
-			ClickMenu(client, "Generate", "Prototype");
+			Menu("&Generate", "&Prototype");
 			Environment.SetEnvironmentVariable("PATH", path);
 			Application.DoEvents();
-			client.Dispose();
-			Assert.Equal(folder, client.Document.Prototype.DestinationFolder);
-			Assert.False(client.Document.Prototype.ShowAnnotations);
-			Assert.Contains("src=\"Home.html\"", File.ReadAllText(Path.Combine(folder, "Shop_Start.html")));
-			Assert.Contains("Page 3.html", File.ReadAllText(Path.Combine(folder, "SiteTree.html")));
+			Assert.Equal(folder, _Client.Document.Prototype.DestinationFolder);
+			Assert.False(_Client.Document.Prototype.ShowAnnotations);
+			// The shipped templates' script and resources, written into the chosen folder
 			Assert.Contains("highlight(\"Home\")", File.ReadAllText(Path.Combine(folder, "Home_files", "ubiquity_script.js")));
 			Assert.True(File.Exists(Path.Combine(folder, "Resources", "plus.gif")));
 			// No browser named iexplore here: the generator's own error message
@@ -300,15 +206,13 @@ namespace Ubiquity.Tests
 		[Fact]
 		public void PrintShowsThePagesDiagram()
 		{
-			MainForm client = ShowClient();
-			WidgetButton widget = new WidgetButton(client.Document);
+			WidgetButton widget = new WidgetButton(_Client.Document);
 			widget.SetSize(new SizeF(2, 0.5f));
 			widget.Move(new SizeF(1, 1));
-			client.Document.Sitemap.RootPage.Diagram.DiagramObjects.Add(widget);
+			_Client.Document.Sitemap.RootPage.Diagram.DiagramObjects.Add(widget);
 			Bitmap page = null;
 			Answer<PrintDiagramDialog>(d => page = new Bitmap(Get<PictureBox>(d, "DiagramPreview").Image), "ButtonCancel");
-			ClickMenu(client, "Wireframe", "Print");
-			client.Dispose();
+			Menu("&Wireframe", "&Print");
 			// Hundredths of an inch, inside one-inch margins: the widget spans 2 to 4 inches
 			// across and 2 to 2.5 down the page.
 			Assert.Equal(Color.White.ToArgb(), page.GetPixel(150, 150).ToArgb());

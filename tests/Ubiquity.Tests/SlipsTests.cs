@@ -1,8 +1,6 @@
 using System;
 using System.IO;
-using System.Windows.Forms;
 using Quaratia.Ubiquity;
-using Quaratia.Ubiquity.Client;
 using Xunit;
 
 namespace Ubiquity.Tests
@@ -10,25 +8,8 @@ namespace Ubiquity.Tests
 	/// <summary>
 	/// Slips that compiled but gave wrong results, seen through the program's main window.
 	/// </summary>
-	public class SlipsTests : IDisposable
+	public class SlipsTests : ClientFixture
 	{
-		MainForm _Client;
-
-		public SlipsTests()
-		{
-			Environment.CurrentDirectory = Path.GetDirectoryName(typeof(MainForm).Assembly.Location);
-			Directory.CreateDirectory(Path.Combine(Application.LocalUserAppDataPath, "Libraries"));
-			ApplicationFiles.Initialize();
-			_Client = Program.CreateClient();
-			_Client.Show();
-			Application.DoEvents();
-		}
-
-		public void Dispose()
-		{
-			_Client.Dispose();
-		}
-
 		[Fact]
 		public void StartAndQuitLeaveNoTemporaryFolderBehind()
 		{
