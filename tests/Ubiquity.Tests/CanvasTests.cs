@@ -3,11 +3,15 @@ using System.Drawing;
 using System.Reflection;
 using System.Windows.Forms;
 using Quaratia.Ubiquity;
+using Quaratia.Ubiquity.Client.Common;
 using Quaratia.Ubiquity.Client.Common.DiagramEditor;
+using Quaratia.Ubiquity.Client.ToolBoxes;
 using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.DocumentModel.Objects;
 using Quaratia.Ubiquity.Libraries;
 using Xunit;
+using Button = System.Windows.Forms.Button;
+using ListBox = System.Windows.Forms.ListBox;
 using TextBox = Quaratia.Ubiquity.DocumentModel.Objects.TextBox;
 
 namespace Ubiquity.Tests
@@ -59,6 +63,12 @@ namespace Ubiquity.Tests
 			Mouse("OnMouseDown", x1, y1);
 			Mouse("OnMouseMove", x2, y2);
 			Mouse("OnMouseUp", x2, y2);
+		}
+
+		void Click(float x, float y)
+		{
+			Mouse("OnMouseDown", x, y);
+			Mouse("OnMouseUp", x, y);
 		}
 
 		void Drop(IDataObject data, float x, float y)
@@ -280,6 +290,69 @@ namespace Ubiquity.Tests
 			Assert.False(Drawn(plain, templateArea) || Drawn(plain, referenceArea));
 			_Client.Undo();
 			UndoRedo(delegate { Assert.Null(Diagram.ActiveTemplate); });
+		}
+
+		[Fact]
+		public void CommandsFollowTheSelectionAfterDropSelectAllAndPaste()
+		{
+			// A dropped widget is selected: Add Annotation applies to it without a click
+			RectangularDiagramObject rect = Add("Rectangle", 2, 2);
+			Menu("&Object", "Add &Annotation");
+			Assert.NotNull(rect.Annotation);
+
+			Click(6, 6);
+			Menu("&Edit", "Select &All");
+			Menu("&Edit", "&Copy");
+			Click(6, 6);
+			Menu("&Edit", "&Paste");
+			Assert.Equal(2, Diagram.DiagramObjects.Count);
+			Menu("&Edit", "&Delete");
+			Assert.Single(Diagram.DiagramObjects);
+		}
+
+		[Fact]
+		public void FootnotesFollowMovesLinksAndLabels()
+		{
+			RectangularDiagramObject a = Add("Rectangle", 1, 1);
+			Click(1.5f, 1.5f);
+			Menu("&Object", "Add &Annotation");
+			Add("Rectangle", 3, 1);
+			Click(3.5f, 1.5f);
+			// A new link opens the target dialog at once; a page is picked there
+			Answer<TargetEditor>(d => Get<ListBox>(d, "PageListBox").SelectedIndex = 0);
+			Menu("&Object", "Add &Link");
+			AnnLinkListToolbox box = Find<AnnLinkListToolbox>(_Client);
+			_Client.BringToFront(box);
+			ListView list = Get<ListView>(box, "AnnLinkListView");
+			Assert.Equal(2, list.Items.Count);
+			Assert.Equal("Home", list.Items[1].SubItems[2].Text);
+
+			a.Annotation.Label = "Order";
+			Assert.Equal("Order", list.Items[0].SubItems[1].Text);
+
+			// The canvas repaints its footnote numbers after a move in the list
+			bool repainted = false;
+			_Canvas.Invalidated += delegate { repainted = true; };
+			list.Items[0].Selected = true;
+			Get<Button>(box, "MoveDownButton").PerformClick();
+			Assert.Same(a, Diagram.AnnLinkListArray[1]);
+			Assert.True(repainted);
+		}
+
+		[Fact]
+		public void BlankTemplateTakesThePagesTemplateOff()
+		{
+			DesignDocument doc = _Client.Document;
+			TemplateLibraryElement header = new TemplateLibraryElement(doc);
+			header.ContainedTemplate = new Template(doc);
+			doc.TemplateLibrary.AddElement(header);
+			header.Name = "Header";
+			Drop(header.DropData, 1, 1);
+			Assert.EndsWith("Applied Template: Header", _Client.ActiveWorkspace.Caption);
+
+			Drop(doc.TemplateLibrary.GetLibraryElement("Blank Template").DropData, 1, 1);
+			Assert.EndsWith("Applied Template: None", _Client.ActiveWorkspace.Caption);
+			Assert.Null(doc.TemplateInUse(header));
 		}
 	}
 }

@@ -77,6 +77,10 @@ namespace Ubiquity.Tests
 			Assert.IsType<WireframeEditorWorkspace>(_Client.ActiveWorkspace);
 			Assert.Equal("Home", ((Page)_Client.OuterObject).Name);
 			Assert.Equal("Page: Home", _Client.ActiveWorkspace.Caption.Substring(0, 10));
+			// Every tool box's tab shows without scrolling
+			foreach (Control c in _Client.Controls)
+				for (int i = 0; c is TabControl && i < ((TabControl)c).TabCount; i++)
+					Assert.True(((TabControl)c).GetTabRect(i).Right <= c.ClientSize.Width, ((TabControl)c).TabPages[i].Text);
 		}
 
 		[Fact]

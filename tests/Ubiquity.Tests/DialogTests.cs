@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
 using System.Reflection;
@@ -13,6 +14,7 @@ using Quaratia.Ubiquity.Component.Dialogs;
 using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.Libraries;
 using Xunit;
+using ImageBox = Quaratia.Ubiquity.DocumentModel.Objects.ImageBox;
 using WidgetButton = Quaratia.Ubiquity.DocumentModel.Objects.Button;
 
 namespace Ubiquity.Tests
@@ -24,7 +26,7 @@ namespace Ubiquity.Tests
 	public class DialogTests : ClientFixture
 	{
 		Timer _MessageCloser = new Timer();
-		int _Messages;
+		List<string> _Messages = new List<string>();
 
 		public DialogTests()
 		{
@@ -34,7 +36,7 @@ namespace Ubiquity.Tests
 				foreach (Form form in Application.OpenForms)
 					if (form.GetType().Name == "MessageBoxForm" && form.Visible)
 					{
-						_Messages++;
+						_Messages.Add((string)form.GetType().GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(form));
 						form.Close();
 						return;
 					}
@@ -106,7 +108,7 @@ namespace Ubiquity.Tests
 			RunOnElement(templates, "Layout", "RenameTempLibElement");
 			Application.DoEvents();
 			Assert.Equal("Layout", shown);
-			Assert.Equal(1, _Messages);
+			Assert.Single(_Messages);
 			Assert.Equal("Layout", template.Name);
 		}
 
@@ -136,7 +138,7 @@ namespace Ubiquity.Tests
 			Get<Button>(fields, "renameButton").PerformClick();
 			Application.DoEvents();
 			Assert.Equal("Colour", shown);
-			Assert.Equal(1, _Messages);
+			Assert.Single(_Messages);
 			Assert.Contains("Colour", key.KeyNames);
 			fields.Close();
 		}
@@ -184,9 +186,13 @@ namespace Ubiquity.Tests
 			string folder = Path.Combine(ApplicationFiles.TemporaryPath, "proto");
 			Directory.CreateDirectory(folder);
 			_Client.Document.Name = "Shop";
+			ImageBox image = new ImageBox(_Client.Document);
+			image.DisplayedImage = new Bitmap(8, 8);
+			_Client.Document.Sitemap.RootPage.Diagram.DiagramObjects.Add(image);
 			Answer<PrototypeDialog>(d =>
 			{
-				Get<TextBox>(d, "FolderTextBox").Text = folder + "/";
+				// A Windows path, as the dialog's default is
+				Get<TextBox>(d, "FolderTextBox").Text = ApplicationFiles.TemporaryPath + "\\proto\\";
 				Get<CheckBox>(d, "AnnotationsCheckBox").Checked = false;
 			});
 			string path = Environment.GetEnvironmentVariable("PATH");
@@ -194,13 +200,26 @@ namespace Ubiquity.Tests
 			Menu("&Generate", "&Prototype");
 			Environment.SetEnvironmentVariable("PATH", path);
 			Application.DoEvents();
-			Assert.Equal(folder, _Client.Document.Prototype.DestinationFolder);
+			Assert.Equal(ApplicationFiles.TemporaryPath + "\\proto", _Client.Document.Prototype.DestinationFolder);
 			Assert.False(_Client.Document.Prototype.ShowAnnotations);
 			// The shipped templates' script and resources, written into the chosen folder
 			Assert.Contains("highlight(\"Home\")", File.ReadAllText(Path.Combine(folder, "Home_files", "ubiquity_script.js")));
 			Assert.True(File.Exists(Path.Combine(folder, "Resources", "plus.gif")));
+			// The image widget's file, in the page's folder
+			string[] images = Directory.GetFiles(Path.Combine(folder, "Home_files"), "*.png");
+			Assert.Single(images);
+			Assert.Contains("src=\"Home_files\\" + Path.GetFileName(images[0]) + "\"", File.ReadAllText(Path.Combine(folder, "Home.html")));
 			// No browser named iexplore here: the generator's own error message
-			Assert.Equal(1, _Messages);
+			Assert.Single(_Messages);
+		}
+
+		[Fact]
+		public void SpecificationRefusesABareFileName()
+		{
+			Answer<ReportDialog>(d => Get<TextBox>(d, "PathTextBox").Text = "Site.doc");
+			Menu("&Generate", "&Specification");
+			Application.DoEvents();
+			Assert.Equal(new[] { "The destination path is not valid.\nPlease try again." }, _Messages);
 		}
 
 		[Fact]
