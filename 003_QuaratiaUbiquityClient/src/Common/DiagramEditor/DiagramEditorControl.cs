@@ -856,16 +856,20 @@ namespace Quaratia.Ubiquity.Client.Common.DiagramEditor
 		{
 			if (_Diagram == null)
 				return;
-			DiagramObjectCollection clip;
+			DiagramObjectCollection clip = null;
 			try
 			{
-				clip = Clipboard.GetDataObject().GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
+				// Mono's clipboard gives no data object when nothing was copied.
+				IDataObject data = Clipboard.GetDataObject();
+				if (data != null)
+					clip = data.GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
 			}
 			catch (System.Runtime.Serialization.SerializationException)
 			{
 				// Mono's clipboard hands over only serializable data, so objects copied in this
-				// process are read from the data kept at the copy.
-				clip = _CopiedData.GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
+				// process are read from the data kept at the copy, if this editor made one.
+				if (_CopiedData != null)
+					clip = _CopiedData.GetData(typeof(DiagramObjectCollection)) as DiagramObjectCollection;
 			}
 			if (clip == null)
 				return;

@@ -1,0 +1,65 @@
+using System;
+using System.Drawing;
+using System.IO;
+using System.Reflection;
+using System.Windows.Forms;
+using Quaratia.Ubiquity;
+using Quaratia.Ubiquity.Client;
+using Quaratia.Ubiquity.Client.Common.DiagramEditor;
+using Quaratia.Ubiquity.Client.Workspaces;
+using Quaratia.Ubiquity.DocumentModel;
+using Quaratia.Ubiquity.DocumentModel.Objects;
+using Quaratia.Ubiquity.Libraries;
+using Xunit;
+
+namespace Ubiquity.Tests
+{
+	/// <summary>
+	/// Drawing on the Home page's canvas of the program's main window (text, borders, placed
+	/// references), rich-text formatting in place, and pasting.
+	/// </summary>
+	public class DrawingAndPasteTests : IDisposable
+	{
+		MainForm _Client;
+		DiagramEditor _Editor;
+		Control _Canvas;
+
+		public DrawingAndPasteTests()
+		{
+			Environment.CurrentDirectory = Path.GetDirectoryName(typeof(MainForm).Assembly.Location);
+			// An existing Libraries folder tells Initialize the default settings were copied before.
+			Directory.CreateDirectory(Path.Combine(Application.LocalUserAppDataPath, "Libraries"));
+			ApplicationFiles.Initialize();
+			_Client = Program.CreateClient();
+			_Client.Show();
+			Application.DoEvents();
+			foreach (object component in _Client.Workspaces)
+				if (component is WireframeEditorWorkspace)
+					_Editor = (DiagramEditor)((Control)component).Controls[0];
+			foreach (Control c in _Editor.Controls)
+				if (c is Panel)
+					_Canvas = c.Controls[0];
+			_Editor.GridStyle = GridStyle.None;
+		}
+
+		public void Dispose()
+		{
+			// An editor left open would be disposed with the window, yet its shared box is used again.
+			_Editor.ClearCurrentEditor();
+			_Client.Dispose();
+		}
+
+		void Call(Control c, string method, EventArgs e)
+		{
+			typeof(Control).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(c, new object[] { e });
+		}
+
+		[Fact]
+		public void PasteWithNothingCopiedPastesNothing()
+		{
+			Clipboard.Clear();
+			_Client.Paste();
+			Assert.Empty(_Editor.Diagram.DiagramObjects);
+		}
+	}
+}
