@@ -54,12 +54,41 @@ namespace Ubiquity.Tests
 			typeof(Control).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(c, new object[] { e });
 		}
 
+		RectangularDiagramObject Add(ILibraryElement element, float x, float y)
+		{
+			Point p = _Canvas.PointToScreen(new Point((int)(x * 96), (int)(y * 96)));
+			Call(_Canvas, "OnDragDrop", new DragEventArgs(element.DropData, 0, p.X, p.Y, DragDropEffects.All, DragDropEffects.Copy));
+			return (RectangularDiagramObject)_Editor.Diagram.DiagramObjects[_Editor.Diagram.DiagramObjects.Count - 1];
+		}
+
+		RectangularDiagramObject Add(string widget, float x, float y)
+		{
+			return Add(_Client.Document.HtmlLibrary.GetLibraryElement(widget), x, y);
+		}
+
+		Bitmap Render()
+		{
+			Bitmap bmp = new Bitmap(_Canvas.Width, _Canvas.Height);
+			using (Graphics gfx = Graphics.FromImage(bmp))
+				Call(_Canvas, "OnPaint", new PaintEventArgs(gfx, new Rectangle(Point.Empty, bmp.Size)));
+			return bmp;
+		}
+
 		[Fact]
 		public void PasteWithNothingCopiedPastesNothing()
 		{
 			Clipboard.Clear();
 			_Client.Paste();
 			Assert.Empty(_Editor.Diagram.DiagramObjects);
+		}
+
+		[Fact]
+		public void ButtonLeavesTheSharedTextFormatAlone()
+		{
+			Add("Button", 1, 1);
+			Render();
+			Assert.Equal(StringAlignment.Near, StringFormat.GenericTypographic.Alignment);
+			Assert.Equal(StringTrimming.None, StringFormat.GenericTypographic.Trimming);
 		}
 	}
 }

@@ -206,9 +206,9 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             DualRectangle textRect = GetTextRectangle(gfx);
             DualRectangle alignedRect = GetAlignedRectangle(gfx, textRect, Text, Font);
 
-            // GenericTypographic returns a fresh instance on each call, so changing its flags here
-            // does not affect other callers.
-            StringFormat alignFormat = StringFormat.GenericTypographic;
+            // A copy: under Mono GenericTypographic is one shared instance, which other callers
+            // (text boxes, the rich-text layout) would then use with these flags.
+            StringFormat alignFormat = (StringFormat)StringFormat.GenericTypographic.Clone();
             alignFormat.Alignment = HorizontalAlignment;
             alignFormat.Trimming = StringTrimming.Character;
             // LineLimit draws only whole lines, so a line that would be clipped by the rectangle's
