@@ -54,6 +54,11 @@ namespace Ubiquity.Tests
 			typeof(Control).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(c, new object[] { e });
 		}
 
+		void Mouse(string method, float x, float y)
+		{
+			Call(_Canvas, method, new MouseEventArgs(MouseButtons.Left, 1, (int)(x * 96), (int)(y * 96), 0));
+		}
+
 		RectangularDiagramObject Add(ILibraryElement element, float x, float y)
 		{
 			Point p = _Canvas.PointToScreen(new Point((int)(x * 96), (int)(y * 96)));
@@ -74,6 +79,16 @@ namespace Ubiquity.Tests
 			return bmp;
 		}
 
+		static int DarkPixels(Bitmap bmp, Rectangle r)
+		{
+			int dark = 0;
+			for (int x = r.Left; x < r.Right; x++)
+				for (int y = r.Top; y < r.Bottom; y++)
+					if (bmp.GetPixel(x, y).GetBrightness() < 0.3f)
+						dark++;
+			return dark;
+		}
+
 		[Fact]
 		public void PasteWithNothingCopiedPastesNothing()
 		{
@@ -89,6 +104,18 @@ namespace Ubiquity.Tests
 			Render();
 			Assert.Equal(StringAlignment.Near, StringFormat.GenericTypographic.Alignment);
 			Assert.Equal(StringTrimming.None, StringFormat.GenericTypographic.Trimming);
+		}
+
+		[Fact]
+		public void BorderWidthInPointsDrawsAsWide()
+		{
+			Add("Rectangle", 1, 1);
+			Mouse("OnMouseDown", 1.5f, 1.2f);
+			Mouse("OnMouseUp", 1.5f, 1.2f);
+			_Client.TextEditController.BorderWidth = 3;
+			Mouse("OnMouseDown", 5, 5);
+			// 3 points at 96 dpi are 4 pixels, along the left edge at x = 1 in.
+			Assert.Equal(4, DarkPixels(Render(), new Rectangle(90, 130, 12, 1)));
 		}
 	}
 }

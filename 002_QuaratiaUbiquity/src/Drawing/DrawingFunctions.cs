@@ -195,6 +195,24 @@ namespace Quaratia.Ubiquity.Drawing
 			gfx.Restore(state);
 		}
 		/// <summary>
+		/// Draws a rectangle's outline as gfx.DrawRectangle does, but in device pixels with the
+		/// pen's width scaled to match: libgdiplus draws a pen narrower than one unit one pixel
+		/// wide whatever PageUnit is, so widths in inches would all come out as one pixel.
+		/// </summary>
+		public static void DrawRectangle(Graphics gfx, Pen pen, RectangleF rect) {
+			PointF[] p = { rect.Location, new PointF(rect.Right, rect.Bottom), new PointF(rect.X + pen.Width, rect.Y) };
+			TransformPoints(CoordinateSpace.Device, CoordinateSpace.World, p, gfx);
+			GraphicsState state = gfx.Save();
+			gfx.ResetTransform();
+			gfx.PageUnit = GraphicsUnit.Pixel;
+			gfx.PageScale = 1;
+			using (Pen devicePen = (Pen)pen.Clone()) {
+				devicePen.Width = p[2].X - p[0].X;
+				gfx.DrawRectangle(devicePen, p[0].X, p[0].Y, p[1].X - p[0].X, p[1].Y - p[0].Y);
+			}
+			gfx.Restore(state);
+		}
+		/// <summary>
 		/// Saves gfx's state and switches it to device pixels, keeping only the rotation and offset
 		/// of the world transform: world coordinates times scale are then where they were. font
 		/// becomes a copy scaled by the world transform and PageScale, which the caller disposes.

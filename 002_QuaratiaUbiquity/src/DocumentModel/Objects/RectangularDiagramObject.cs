@@ -288,7 +288,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             }
             else p = new Pen(BorderColor,0);
 
-            gfx.DrawRectangle(p, rect.X, rect.Y, rect.Width, rect.Height);
+            DrawingFunctions.DrawRectangle(gfx, p, rect);
             p.Dispose();
         }
 
