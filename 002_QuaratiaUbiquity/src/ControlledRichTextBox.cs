@@ -88,8 +88,12 @@ namespace Quaratia.Ubiquity
 				
 				this.Controller.FillColor = this.FillColor;
 				// SelectionAlignment is a HorizontalAlignment, while the controller uses
-				// StringAlignment.
-				this.Controller.HorizontalAlignment = GetAlignment(this.SelectionAlignment);
+				// StringAlignment. Mono's SelectionAlignment throws on the wrapped lines of the
+				// first paragraph (it walks back past the first line), so there the alignment
+				// shown is kept.
+				int firstBreak = this.Text.IndexOf('\n');
+				if (this.GetLineFromCharIndex(this.SelectionStart) == 0 || firstBreak >= 0 && firstBreak < this.SelectionStart)
+					this.Controller.HorizontalAlignment = GetAlignment(this.SelectionAlignment);
 				
 				this.Controller.FontColor = this.SelectionColor;
 			}

@@ -117,5 +117,20 @@ namespace Ubiquity.Tests
 			// 3 points at 96 dpi are 4 pixels, along the left edge at x = 1 in.
 			Assert.Equal(4, DarkPixels(Render(), new Rectangle(90, 130, 12, 1)));
 		}
+
+		[Fact]
+		public void BoldThatWrapsTheWordOntoTheNextLineDoesNotThrow()
+		{
+			Add("Text Panel", 1, 2);
+			Mouse("OnMouseDown", 1.5f, 2.05f);
+			Call(_Canvas, "OnDoubleClick", EventArgs.Empty);
+			ControlledRichTextBox rtb = (ControlledRichTextBox)_Editor.CurrentEditor;
+			rtb.Text = "Big Sale today and more words";
+			rtb.Select(19, 4);
+			Assert.Equal(0, rtb.GetLineFromCharIndex(19));
+			_Client.TextEditController.Bold = true;
+			Assert.Equal(1, rtb.GetLineFromCharIndex(19));
+			Assert.Matches(@"\\b more(\\fs\d+)?\\b0", rtb.Rtf);
+		}
 	}
 }
