@@ -11,6 +11,7 @@ using Quaratia.Ubiquity.DocumentModel;
 using Quaratia.Ubiquity.DocumentModel.Objects;
 using Quaratia.Ubiquity.Libraries;
 using Xunit;
+using Button = Quaratia.Ubiquity.DocumentModel.Objects.Button;
 
 namespace Ubiquity.Tests
 {
@@ -131,6 +132,22 @@ namespace Ubiquity.Tests
 			_Client.TextEditController.Bold = true;
 			Assert.Equal(1, rtb.GetLineFromCharIndex(19));
 			Assert.Matches(@"\\b more(\\fs\d+)?\\b0", rtb.Rtf);
+		}
+
+		[Fact]
+		public void PlacedReferenceDrawsItsButtonLabel()
+		{
+			DesignDocument doc = _Client.Document;
+			Reference reference = new Reference(doc);
+			Button button = new Button(doc);
+			button.Text = "Send";
+			button.SetSize(new SizeF(1, 0.3f));
+			reference.Diagram.DiagramObjects.Add(button);
+			ReferenceLibraryElement element = new ReferenceLibraryElement(doc);
+			doc.ReferenceLibrary.AddElement(element);
+			element.ContainedReference = reference;
+			Add(element, 2, 2);
+			Assert.True(DarkPixels(Render(), new Rectangle(200, 196, 80, 22)) > 10);
 		}
 	}
 }

@@ -216,16 +216,22 @@ namespace Quaratia.Ubiquity.Drawing
 		/// Saves gfx's state and switches it to device pixels, keeping only the rotation and offset
 		/// of the world transform: world coordinates times scale are then where they were. font
 		/// becomes a copy scaled by the world transform and PageScale, which the caller disposes.
+		/// The clip is set again in the new units: libgdiplus lays it out anew in the page unit
+		/// of the moment when the transform is set, so a clip set in inches (a placed
+		/// reference's) would shrink to as many pixels and hide the text.
 		/// </summary>
 		private static GraphicsState ToPixels(Graphics gfx, ref Font font, out float scale) {
 			PointF[] p = { new PointF(0, 0), new PointF(1, 0), new PointF(0, 1) };
 			TransformPoints(CoordinateSpace.Device, CoordinateSpace.World, p, gfx);
 			scale = CalculateDistance(p[0], p[2]);
 			font = new Font(font.FontFamily, font.Size * scale / UnitsToPixels(gfx.PageUnit, gfx.DpiY), font.Style, font.Unit);
+			Region clip = gfx.Clip;
+			clip.Transform(new Matrix(scale, 0, 0, scale, 0, 0));
 			GraphicsState state = gfx.Save();
 			gfx.PageUnit = GraphicsUnit.Pixel;
 			gfx.PageScale = 1;
 			gfx.Transform = new Matrix((p[1].X - p[0].X) / scale, (p[1].Y - p[0].Y) / scale, (p[2].X - p[0].X) / scale, (p[2].Y - p[0].Y) / scale, p[0].X, p[0].Y);
+			gfx.Clip = clip;
 			return state;
 		}
 
