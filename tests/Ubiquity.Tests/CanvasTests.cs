@@ -13,6 +13,7 @@ using Xunit;
 using Button = System.Windows.Forms.Button;
 using ListBox = System.Windows.Forms.ListBox;
 using TextBox = Quaratia.Ubiquity.DocumentModel.Objects.TextBox;
+using WidgetButton = Quaratia.Ubiquity.DocumentModel.Objects.Button;
 
 namespace Ubiquity.Tests
 {
@@ -34,6 +35,13 @@ namespace Ubiquity.Tests
 			_Editor.GridSize = new SizeF(0.25f, 0.25f);
 			_Editor.SnapToGrid = true;
 			_Editor.GridStyle = GridStyle.None;
+		}
+
+		public override void Dispose()
+		{
+			// An editor left open would be disposed with the window, yet its shared box is used again.
+			_Editor.ClearCurrentEditor();
+			base.Dispose();
 		}
 
 		Diagram Diagram { get { return _Editor.Diagram; } }
@@ -103,6 +111,16 @@ namespace Ubiquity.Tests
 					if (bmp.GetPixel(x, y).ToArgb() != Color.White.ToArgb())
 						return true;
 			return false;
+		}
+
+		static int DarkPixels(Bitmap bmp, Rectangle r)
+		{
+			int dark = 0;
+			for (int x = r.Left; x < r.Right; x++)
+				for (int y = r.Top; y < r.Bottom; y++)
+					if (bmp.GetPixel(x, y).GetBrightness() < 0.3f)
+						dark++;
+			return dark;
 		}
 
 		[Fact]
@@ -353,6 +371,65 @@ namespace Ubiquity.Tests
 			Drop(doc.TemplateLibrary.GetLibraryElement("Blank Template").DropData, 1, 1);
 			Assert.EndsWith("Applied Template: None", _Client.ActiveWorkspace.Caption);
 			Assert.Null(doc.TemplateInUse(header));
+		}
+
+		[Fact]
+		public void PasteWithNothingCopiedPastesNothing()
+		{
+			Clipboard.Clear();
+			_Client.Paste();
+			Assert.Empty(Diagram.DiagramObjects);
+		}
+
+		[Fact]
+		public void ButtonLeavesTheSharedTextFormatAlone()
+		{
+			Add("Button", 1, 1);
+			Render();
+			Assert.Equal(StringAlignment.Near, StringFormat.GenericTypographic.Alignment);
+			Assert.Equal(StringTrimming.None, StringFormat.GenericTypographic.Trimming);
+		}
+
+		[Fact]
+		public void BorderWidthInPointsDrawsAsWide()
+		{
+			Add("Rectangle", 1, 1);
+			Click(1.5f, 1.2f);
+			_Client.TextEditController.BorderWidth = 3;
+			Mouse("OnMouseDown", 5, 5);
+			// 3 points at 96 dpi are 4 pixels, along the left edge at x = 1 in.
+			Assert.Equal(4, DarkPixels(Render(), new Rectangle(90, 130, 12, 1)));
+		}
+
+		[Fact]
+		public void BoldThatWrapsTheWordOntoTheNextLineDoesNotThrow()
+		{
+			Add("Text Panel", 1, 2);
+			Mouse("OnMouseDown", 1.5f, 2.05f);
+			Call(_Canvas, "OnDoubleClick", EventArgs.Empty);
+			ControlledRichTextBox rtb = (ControlledRichTextBox)_Editor.CurrentEditor;
+			rtb.Text = "Big Sale today and more words";
+			rtb.Select(19, 4);
+			Assert.Equal(0, rtb.GetLineFromCharIndex(19));
+			_Client.TextEditController.Bold = true;
+			Assert.Equal(1, rtb.GetLineFromCharIndex(19));
+			Assert.Matches(@"\\b more(\\fs\d+)?\\b0", rtb.Rtf);
+		}
+
+		[Fact]
+		public void PlacedReferenceDrawsItsButtonLabel()
+		{
+			DesignDocument doc = _Client.Document;
+			Reference reference = new Reference(doc);
+			WidgetButton button = new WidgetButton(doc);
+			button.Text = "Send";
+			button.SetSize(new SizeF(1, 0.3f));
+			reference.Diagram.DiagramObjects.Add(button);
+			ReferenceLibraryElement element = new ReferenceLibraryElement(doc);
+			doc.ReferenceLibrary.AddElement(element);
+			element.ContainedReference = reference;
+			Drop(element.DropData, 2, 2);
+			Assert.True(DarkPixels(Render(), new Rectangle(200, 196, 80, 22)) > 10);
 		}
 	}
 }
