@@ -13,6 +13,7 @@ namespace Quaratia.Ubiquity
 	public class ControlledRichTextBox : EnhancedRichTextBox, IControlledEditor
 	{
 		TextEditController _Controller;
+		bool _MovingToFirstLine;
 		public event EventHandler CapabilitiesChanged = null;
 
 		public ControlledRichTextBox()
@@ -77,7 +78,7 @@ namespace Quaratia.Ubiquity
 		{
 			// Each controller property set here may call back into the handlers below; those write
 			// to the selection only when the value differs.
-			if (this.Controller != null)
+			if (this.Controller != null && !_MovingToFirstLine)
 			{
 				this.Controller.BulletedList = this.SelectionBullet;
 				this.Controller.FontFamilyName = this.SelectionFontFamilyName;
@@ -88,11 +89,8 @@ namespace Quaratia.Ubiquity
 				
 				this.Controller.FillColor = this.FillColor;
 				// SelectionAlignment is a HorizontalAlignment, while the controller uses
-				// StringAlignment. Mono's SelectionAlignment throws on the wrapped lines of the
-				// first paragraph (it walks back past the first line), so there the alignment
-				// shown is kept.
-				int firstBreak = this.Text.IndexOf('\n');
-				if (this.GetLineFromCharIndex(this.SelectionStart) == 0 || firstBreak >= 0 && firstBreak < this.SelectionStart)
+				// StringAlignment. On a wrapped line of the first paragraph the alignment shown is kept.
+				if (!this.StartsOnWrappedFirstParagraphLine())
 					this.Controller.HorizontalAlignment = GetAlignment(this.SelectionAlignment);
 				
 				this.Controller.FontColor = this.SelectionColor;
@@ -217,11 +215,31 @@ namespace Quaratia.Ubiquity
 			this.FillColor = this.Controller.FillColor;
 		}
 
+		/// <summary>
+		/// Mono's SelectionAlignment throws, read or set, when the selection starts on a wrapped
+		/// line of the first paragraph (it walks back past the first line).
+		/// </summary>
+		bool StartsOnWrappedFirstParagraphLine()
+		{
+			int firstBreak = this.Text.IndexOf('\n');
+			return this.GetLineFromCharIndex(this.SelectionStart) > 0 && (firstBreak < 0 || firstBreak >= this.SelectionStart);
+		}
+
 		private void Controller_HorizontalAlignmentChanged(object sender, EventArgs e)
 		{
+			// Alignment belongs to the paragraph, so on a wrapped line of the first paragraph it is
+			// read and set from the first line, and the selection is put back; the move pushes nothing.
+			int start = this.SelectionStart, length = this.SelectionLength;
+			bool wrapped = this.StartsOnWrappedFirstParagraphLine();
+			_MovingToFirstLine = wrapped;
+			if (wrapped)
+				this.Select(0, start + length);
 			// Compares first, so an unchanged alignment is not set again.
 			if (this.GetAlignment(this.SelectionAlignment) != this.Controller.HorizontalAlignment)
 				this.SelectionAlignment = this.GetAlignment(this.Controller.HorizontalAlignment);
+			if (wrapped)
+				this.Select(start, length);
+			_MovingToFirstLine = false;
 		}
 
 		/// <summary>

@@ -402,7 +402,7 @@ namespace Ubiquity.Tests
 		}
 
 		[Fact]
-		public void BoldThatWrapsTheWordOntoTheNextLineDoesNotThrow()
+		public void BoldAndAlignOnAWrappedLineOfTheFirstParagraphDoNotThrow()
 		{
 			Add("Text Panel", 1, 2);
 			Mouse("OnMouseDown", 1.5f, 2.05f);
@@ -414,6 +414,13 @@ namespace Ubiquity.Tests
 			_Client.TextEditController.Bold = true;
 			Assert.Equal(1, rtb.GetLineFromCharIndex(19));
 			Assert.Matches(@"\\b more(\\fs\d+)?\\b0", rtb.Rtf);
+			rtb.Select(rtb.TextLength, 0);
+			int left = rtb.GetPositionFromCharIndex(19).X;
+			_Client.TextEditController.HorizontalAlignment = StringAlignment.Center;
+			Assert.Equal(rtb.TextLength, rtb.SelectionStart);
+			Assert.True(rtb.GetPositionFromCharIndex(19).X > left);
+			_Client.TextEditController.HorizontalAlignment = StringAlignment.Near;
+			Assert.Equal(left, rtb.GetPositionFromCharIndex(19).X);
 		}
 
 		[Fact]
