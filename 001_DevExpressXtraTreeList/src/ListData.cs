@@ -48,13 +48,14 @@ namespace DevExpress.XtraTreeList {
 				currencyManager.PositionChanged -= new EventHandler(OnPositionChanged); 
 		}
 		/// <summary>
-		/// Unsubscribes before taking the helper's current manager, so the same manager never gets
-		/// the handler attached twice.
+		/// Takes the helper's manager first (reading it can create the binding context and call
+		/// back here), then moves the handler to it, so no manager keeps or gets it twice.
 		/// </summary>
 		public void ResetBindingManager() {
-            if(currencyManager == this.dataHelper.BindingManager && currencyManager != null) 
+			CurrencyManager manager = this.dataHelper.BindingManager as CurrencyManager;
+            if(currencyManager != null) 
 				currencyManager.PositionChanged -= new EventHandler(OnPositionChanged);
-			currencyManager = this.dataHelper.BindingManager as CurrencyManager;
+			currencyManager = manager;
 			if(currencyManager != null) currencyManager.PositionChanged += new EventHandler(OnPositionChanged);
 		}
 		
