@@ -184,9 +184,9 @@ namespace DevExpress.XtraTreeList.Menu {
 				itemAvr.Enabled = sumEnabled;
 			}
 			int index = -1;
-			if(isFooter) {
+			if(isFooter && tlColumn != null) {
 				index = menuItemDescription.IndexOf(tlColumn.SummaryFooter);
-			} else {
+			} else if(tlColumn != null) {
 				index = menuItemDescription.IndexOf(tlColumn.RowFooterSummary);
 			}
 			// Items 0-4 follow menuItemDescription's order, so its index is also the menu
@@ -194,7 +194,7 @@ namespace DevExpress.XtraTreeList.Menu {
 			// separator at 5.
 			if(index == -1) index = 6;
 			MenuItems[index].Checked = true;
-			if(isFooter)
+			if(isFooter && tlColumn != null)
 				itemAll.Checked = tlColumn.AllNodesSummary;
 		}
 		void SetSummaryType(TreeListColumn col, bool isfooter, SummaryItemType type, string s) {
