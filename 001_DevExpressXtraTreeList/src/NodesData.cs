@@ -161,9 +161,9 @@ namespace DevExpress.XtraTreeList {
 
 		public TreeListNode Append(TreeListNode parent) {
 			if(CanAdd(parent)) {
-				// The capacity only reserves room; the new row starts with zero values, so reads
+				// The new row holds one null value per column, so reads
 				// return null until values are set.
-				ArrayList values = new ArrayList(dataHelper.ColumnCount);
+				ArrayList values = new ArrayList(new object[dataHelper.ColumnCount]);
 				int index = DataStore.Add(values);
 				return dataHelper.CreateNode(index, parent);
 			}
@@ -246,10 +246,9 @@ namespace DevExpress.XtraTreeList {
 					}
 				}
 				if(indexesToMove.Count > 0) {
+					ArrayList prevRow = (ArrayList)rowStore.Clone();
 					foreach(int[] index in indexesToMove) {
-						object val = rowStore[index[0]];
-						rowStore.RemoveAt(index[0]);
-						rowStore.Insert(index[1], val);
+						rowStore[index[1]] = prevRow[index[0]];
 					}
 				}
 			}
