@@ -257,6 +257,7 @@ namespace DevExpress.XtraTreeList {
 				if(node == res) return node;
 				int rcount = RowCount;
 				node = ExpandToLast(res.Nodes);
+				if(node == null) node = res;
 				FocusedRowIndex += RowCount - rcount;
 			}
 			return node;
@@ -472,8 +473,8 @@ namespace DevExpress.XtraTreeList {
 				// footers between the top row and the target. It is reset afterwards so that later
 				// scrolls do not reuse it.
 				rowAsFooterCount = GetRowsAsFootersCount(TopVisibleNodeIndex, index);
-				if(TopVisibleNodeIndex + viewInfo.VisibleRowCount <= FocusedRowIndex) 
-					TopVisibleNodeIndex = FocusedRowIndex - viewInfo.VisibleRowCount + 1;
+				if(TopVisibleNodeIndex + viewInfo.VisibleRowCount <= index) 
+					TopVisibleNodeIndex = index - viewInfo.VisibleRowCount + 1;
 				rowAsFooterCount = 0;
 			}
 			// Extra rows reported by the rows layout pull the top index back up by that amount.
