@@ -392,8 +392,8 @@ namespace DevExpress.XtraTreeList {
 			foreach(ColumnWidthInfo info in ColumnWidthes) {
 				RepositoryItem item = InternalGetCustomNodeCellEdit(info.Column, node);
 				BaseEditViewInfo eVI = item.CreateViewInfo();
-				if(info.Column.Style != null) style = info.Column.Style;
-				eVI.Style = InternalGetCustomNodeCellStyle(info.Column, node, style);
+				ViewStyle cellStyle = info.Column.Style != null ? info.Column.Style : style;
+				eVI.Style = InternalGetCustomNodeCellStyle(info.Column, node, cellStyle);
 				eVI.EditValue = node[info.Column];
 				IHeightAdaptable adapt = eVI as IHeightAdaptable;
 				if(adapt != null) 
