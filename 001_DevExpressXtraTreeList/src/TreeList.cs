@@ -804,7 +804,7 @@ namespace DevExpress.XtraTreeList {
 
         /// <summary>
         /// Ids after the inserted index shift by one to follow list positions. If any node already
-        /// uses the new value as its parent key, the whole tree is reloaded so those nodes move
+        /// uses the new row's key as its parent key, the whole tree is reloaded so those nodes move
         /// under it.
         /// </summary>
         protected virtual void OnItemAdded(int index) {
@@ -817,8 +817,12 @@ namespace DevExpress.XtraTreeList {
                     parent = FindNodeByKeyID(parentValue);
                 InternalCreateNode(index, parent);
                 SynchronizeNodesID(index, 1);
+            } else {
+                ReloadNodes();
+                return;
             }
-            if(parentValue != null && FindNodeByParentID(parentValue) != null) {
+            object keyValue = Data.GetValue(index, KeyFieldName);
+            if(keyValue != null && FindNodeByParentID(keyValue) != null) {
                 ReloadNodes();
             }
         }
@@ -851,6 +855,11 @@ namespace DevExpress.XtraTreeList {
                 OnItemDeleted(oldIndex);
                 return;
             }
+            TreeListNode node = FindNodeByID(oldIndex);
+            if(oldIndex < newIndex) BoundSynchronizeNodesID(oldIndex, -1, newIndex);
+            else BoundSynchronizeNodesID(newIndex - 1, 1, oldIndex - 1);
+            if(node != null) node.SetId(newIndex);
+            OnItemChanged(newIndex);
         }
         internal void InternalItemChanged(int index) {
             OnItemChanged(index);
