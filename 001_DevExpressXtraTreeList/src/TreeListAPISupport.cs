@@ -92,7 +92,7 @@ namespace DevExpress.XtraTreeList {
 		}
 		protected virtual void OnPropertyDescriptorDeleted() {
 			PropertyDescriptorCollection props = ((ITreeListData)Data).DescriptorCollection;
-			for(int i = 0; i < Columns.Count; i++) {
+			for(int i = Columns.Count - 1; i >= 0; i--) {
 				TreeListColumn column = Columns[i];
 				// Handles still describe the collection as it was before the removal, so a column
 				// that sat at the last old position now holds a handle equal to props.Count. That
