@@ -132,11 +132,13 @@ namespace DevExpress.XtraTreeList {
 			return String.Empty;
 		}
 		/// <summary>
-		/// Null values show as an empty string; other values use the resolved column's format.
+		/// Null values show as an empty string; other values use the resolved column's format,
+		/// or their own text when no column matches.
 		/// </summary>
 		public string GetDisplayText(object val, object columnID, TreeListNode node) {
 			if(val == null) return String.Empty;
 			TreeListColumn tlCol = GetTreeListColumnByID(columnID);
+			if(tlCol == null) return val.ToString();
 			return tlCol.Format.GetDisplayText(val);
 		}
 		/// <summary>
