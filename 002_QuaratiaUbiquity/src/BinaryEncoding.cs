@@ -30,11 +30,14 @@ namespace Quaratia.Ubiquity
 			CryptoStream cs = new CryptoStream(data, new ToBase64Transform(), CryptoStreamMode.Read);
 			// A read may return fewer bytes than asked for before the end, so only a zero-length
 			// read ends the loop.
-			do
+			lock (_Buffer)
 			{
-				read = cs.Read(_Buffer, 0, BUFFER_SIZE);
-				buffer.Write(_Buffer, 0, read);
-			} while(read > 0);
+				do
+				{
+					read = cs.Read(_Buffer, 0, BUFFER_SIZE);
+					buffer.Write(_Buffer, 0, read);
+				} while(read > 0);
+			}
 
 			buffer.Flush();
 			buffer.Seek(0, SeekOrigin.Begin);
@@ -59,11 +62,14 @@ namespace Quaratia.Ubiquity
 			CryptoStream cs = new CryptoStream(m, new FromBase64Transform(), CryptoStreamMode.Read);
 
 			int read;
-			do
+			lock (_Buffer)
 			{
-				read = cs.Read(_Buffer, 0, BUFFER_SIZE);
-				buffer.Write(_Buffer, 0, read);
-			} while (read > 0);
+				do
+				{
+					read = cs.Read(_Buffer, 0, BUFFER_SIZE);
+					buffer.Write(_Buffer, 0, read);
+				} while (read > 0);
+			}
 			
 			buffer.Flush();
 			buffer.Seek(0, SeekOrigin.Begin);
