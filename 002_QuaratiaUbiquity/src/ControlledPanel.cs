@@ -30,7 +30,6 @@ namespace Quaratia.Ubiquity
 				if (childControl != null)
 				{
 					children++;
-					childControl.Controller = _Controller;
 					capabilities &= childControl.Capabilities;
 				}
 			}
@@ -38,6 +37,7 @@ namespace Quaratia.Ubiquity
 			// With no child editors this gives None rather than All; otherwise a capability is
 			// kept only if every child has it.
 			_Capabilities = (children == 0 ? TextEditCapabilities.None : capabilities);
+			OnCapabilitiesChanged(EventArgs.Empty);
 		}
 
 		private void Control_CapabilitiesChanged(object sender, EventArgs e)
@@ -52,6 +52,7 @@ namespace Quaratia.Ubiquity
 			if (childControl != null)
 			{
 				childControl.Controller = _Controller;
+				childControl.CapabilitiesChanged += new EventHandler(Control_CapabilitiesChanged);
 				ResetCapabilities();
 			}
 			base.OnControlAdded (e);
@@ -65,6 +66,7 @@ namespace Quaratia.Ubiquity
 				// A removed child is given a null controller, so it stops reacting to the
 				// controller.
 				childControl.Controller = null;
+				childControl.CapabilitiesChanged -= new EventHandler(Control_CapabilitiesChanged);
 				ResetCapabilities();
 			}
 			base.OnControlRemoved (e);
