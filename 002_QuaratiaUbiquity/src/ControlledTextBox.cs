@@ -22,7 +22,7 @@ namespace Quaratia.Ubiquity
 		private TextEditCapabilities _Capabilties = TextEditCapabilities.All;
 		public TextEditCapabilities Capabilities{
 			get{ return _Capabilties; }
-			set{ _Capabilties = value & ~TextEditCapabilities.Editable; OnCapabilitiesChanged( EventArgs.Empty ); }
+			set{ _Capabilties = value; OnCapabilitiesChanged( EventArgs.Empty ); }
 		}
 
 		#region General Controller Support
