@@ -2,6 +2,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 {
     using System;
     using System.Collections;
+    using System.Globalization;
     using System.Drawing;
     using System.Drawing.Drawing2D;
     using Quaratia.Ubiquity;
@@ -253,10 +254,12 @@ namespace Quaratia.Ubiquity.DocumentModel
             newObj.BorderWidth = BorderWidth;
             newObj.FillColor = FillColor;
             newObj._Links = new ArrayList();
+            newObj._FirstTargetChanged = null;
             foreach (Link link in _Links)
             {
                 Link newLink = (Link)link.Copy(newDoc, newObj);
                 newObj._Links.Add(newLink);
+                newLink.FirstTargetChanged += new EventHandler(newObj.Link_FirstTargetChanged);
             }
             // The annotation is looked up in this object's document and registered for the copy in
             // newDoc.
@@ -745,7 +748,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 				( FillColor != Color.Transparent ) ? GetBackgroundStyles() : "",
                 GetTextAlignment()
             };
-            return string.Format(s, parms);
+            return string.Format(CultureInfo.InvariantCulture, s, parms);
         }
 
 
@@ -773,7 +776,7 @@ namespace Quaratia.Ubiquity.DocumentModel
         {
             // A zero-width hairline is written as 1px. Other widths are written as their number of
             // points with a px unit.
-            return string.Format("border-style:solid; border-width:{0}; border-color:{1}", (BorderWidth == 0) ? "1px" : BorderWidth.ToString() + "px", GetHexRgbValue(BorderColor));
+            return string.Format("border-style:solid; border-width:{0}; border-color:{1}", (BorderWidth == 0) ? "1px" : BorderWidth.ToString(CultureInfo.InvariantCulture) + "px", GetHexRgbValue(BorderColor));
         }
 
         /// <summary>
@@ -969,7 +972,7 @@ namespace Quaratia.Ubiquity.DocumentModel
             FillColor = Color.FromArgb((int)((Scalar)ctx.GetEntry("fill-color")).Value);
             if (FillColor.ToArgb() == _TRANSPARENT_ARGB)
                 FillColor = Color.Transparent;
-            _BorderWidth = (float)((Scalar)ctx.GetEntry("border-width")).Value;
+            BorderWidth = (float)((Scalar)ctx.GetEntry("border-width")).Value;
             OrderedList resizeBoxList = (OrderedList)ctx.GetEntry("resize-boxes");
             // Boxes are appended to the current collection in their saved order.
             foreach (Saveable savedBox in resizeBoxList.Entries)
