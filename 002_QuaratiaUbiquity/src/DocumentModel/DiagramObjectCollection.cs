@@ -204,8 +204,8 @@ namespace Quaratia.Ubiquity.DocumentModel
 			//check each resizebox for each object in this collection.
 			//collect objects in a region around the mouse location to speed this up
 			RectangleF scanRect = new RectangleF(loc.X - 2 * threshold, loc.Y - 2 * threshold, threshold * 4, threshold * 4);
-			// Only objects wholly inside the scan square are tested. With a threshold of 1.5 world
-			// units, the square is 6 units wide, centred on the mouse.
+			// Only objects that overlap or touch the scan square are tested. With a threshold of 1.5
+			// world units, the square is 6 units wide, centred on the mouse.
 			DiagramObjectCollection objs = SelectContainedObjects(scanRect);
 			// Reverse order checks front-most objects first, so overlapping handles resolve to the
 			// object on top.
@@ -313,16 +313,18 @@ namespace Quaratia.Ubiquity.DocumentModel
 		{
 			int[] indicies = GetIndiciesOfObjects(c);
 			Array.Sort(indicies);
-			for( int i=indicies.Length-1; i>=0; i-- )
-				SendBackOneLevel(indicies[i], false);
+			for( int i=0; i<indicies.Length; i++ )
+				if( indicies[i] > i ) //not already packed at the back
+					SendBackOneLevel(indicies[i], false);
 			OnOrderChanged(new OrderChangedEventArgs(c));
 		}
 		public void BringForwardOneLevel(DiagramObjectCollection c)
 		{
 			int[] indicies = GetIndiciesOfObjects(c);
 			Array.Sort(indicies);
-			for( int i=0; i<indicies.Length; i++ )
-				BringForwardOneLevel(indicies[i], false);
+			for( int i=indicies.Length-1; i>=0; i-- )
+				if( indicies[i] < Count - indicies.Length + i ) //not already packed at the front
+					BringForwardOneLevel(indicies[i], false);
 			OnOrderChanged(new OrderChangedEventArgs(c));
 		}
 		public void BringToFront(DiagramObject obj)
