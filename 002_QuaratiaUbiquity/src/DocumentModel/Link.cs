@@ -40,11 +40,13 @@ namespace Quaratia.Ubiquity.DocumentModel
 		{
 			Link toReturn = this.CopyToDocument(newDoc) as Link;
 			toReturn._LinkingObject = linkingObject;
+			toReturn.FirstTargetChanged = null;
 			toReturn._TargetArray = new ArrayList();
 			foreach( Target target in _TargetArray )
 			{
 				Target t = target.Copy(newDoc);
 				toReturn._TargetArray.Add(t);
+				t.TextChanged += new EventHandler(toReturn.Target_TextChanged);
 			}
 			return toReturn;
 		}
