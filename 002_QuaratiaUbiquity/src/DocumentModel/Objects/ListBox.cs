@@ -75,14 +75,13 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 					(this.Multiple ? "multiple" : ""),
 					GetFontStyles(),
 				};
-			// The text has already been formatted once, so any brace in the option text or styles
-			// is read again as a format item by AppendFormat and can throw.
+			// The text has already been formatted once, so any brace in the styles is read again
+			// as a format item by AppendFormat and can throw.
 			rb.AppendFormat(string.Format(tmp, args));
 			foreach (SelectObject item in Options)
 			{
-				// Option text is HTML-encoded, but the result still goes through AppendFormat, so
-				// a literal brace in the text can break the second formatting pass.
-				hrc.Html.AppendFormat(string.Format("\r\n<OPTION {1}>{0}</OPTION>", WebUtility.HtmlEncode(item.TextValue), item.Selected ? "selected" : ""));
+				// Option text is HTML-encoded and the formatted result is appended as is.
+				hrc.Html.Append(string.Format("\r\n<OPTION {1}>{0}</OPTION>", WebUtility.HtmlEncode(item.TextValue), item.Selected ? "selected" : ""));
 			}
 			hrc.Html.Append("\r\n</SELECT>\r\n");
 
@@ -124,9 +123,8 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 			gfx.PageUnit = GraphicsUnit.Pixel;
 			gfx.ResetTransform();
 
-			// This fill runs after ResetTransform, so the page-space rect is read as pixels here,
-			// unlike the white fill above.
-			gfx.FillRectangle(this.FillBrush, rect);
+			// This fill runs after ResetTransform, so it uses the device-pixel rectangle.
+			gfx.FillRectangle(this.FillBrush, rectmuot);
 
 			ControlPaint.DrawBorder3D(gfx, editrect, Border3DStyle.Sunken);
 
