@@ -5,6 +5,7 @@ using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
 using System.Drawing.Text;
+using System.Globalization;
 using System.Text;
 using System.Windows.Forms;
 using System.ComponentModel;
@@ -401,7 +402,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
                 GetFontStyles())); // style
             // list all the options
             foreach(SelectObject obj in Options)
-                hrc.Html.AppendFormat(
+                hrc.Html.Append(
                     String.Format(OPTION_TEMPLATE, System.Net.WebUtility.HtmlEncode(obj.TextValue), (obj.Selected) ? "selected" : ""));
             // close the drop
             hrc.Html.Append(DROPDOWN_TEMPLATE_ENDING);
@@ -458,7 +459,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             GraphicsState oldState  = gfx.Save();
             gfx.PageUnit = GraphicsUnit.Display;
             gfx.ResetTransform();
-            gfx.FillRectangle(FillBrush,rect);
+            gfx.FillRectangle(FillBrush,logicalRect);
 
             // Border
             ControlPaint.DrawBorder3D(gfx, comboBoxBounds, Border3DStyle.Sunken);
@@ -710,6 +711,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         /// each time it is called.
         /// </summary>
         private static  OpenFileDialog _SaveDialog = new OpenFileDialog();
+        private static ImageBox _SaveDialogOwner = null;
         private IDiagramEditor	_DiagramEditor;
         private Image _DisplayedImage = null;
         private string _ImageFileExtension = "";
@@ -757,18 +759,18 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             // write it out... if we write a png, we want to use the filter method
             if (hrc.ImageFileExtension == ".png" || hrc.ImageFileExtension.Length == 0)
             {
-                hrc.Html.AppendFormat(
+                hrc.Html.Append(
                     String.Format(
                     FILTER_IMAGE_TEMPLATE, // format string
                     myId, // id
                     GetBaseStyles(hrc.Parent), // style
-                    Rectangle.Width.ToString() + "in", // width
-                    Rectangle.Height.ToString() + "in" // height
+                    Rectangle.Width.ToString(CultureInfo.InvariantCulture) + "in", // width
+                    Rectangle.Height.ToString(CultureInfo.InvariantCulture) + "in" // height
                     , GetImagePath(hrc.ResourcePath, myId, hrc.ImageFileExtension)));
             }
             else
             {
-                hrc.Html.AppendFormat(
+                hrc.Html.Append(
                     String.Format(
                     IMAGE_TEMPLATE, // format string
                     myId, // id
@@ -816,7 +818,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             
             string myPos = "position:absolute; left:{0}in; top:{1}in; width:{2}in; height:{3}in;";
             // A null parent means the box is placed at its own coordinates.
-            return string.Format(
+            return string.Format(CultureInfo.InvariantCulture,
                 myPos,
                 parent == null ? Rectangle.Left : Rectangle.Left - holder.Left + parent.Rectangle.Left,
                 parent == null ? Rectangle.Top : Rectangle.Top - holder.Top + parent.Rectangle.Top,
@@ -858,7 +860,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
                 gfx.PageUnit = GraphicsUnit.Pixel;
                 gfx.ResetTransform();
                 gfx.DrawRectangle(Pens.Gray, logicalRect);
-                gfx.FillRectangle(Brushes.Gray, rect);
+                gfx.FillRectangle(Brushes.Gray, logicalRect);
                 gfx.Restore(oldState);
             }
             else
@@ -904,6 +906,9 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 			mode = EditMode.ModalDialog;
 
 			_SaveDialog.Filter = "GIF and JPEG (*.gif,*.jpg)|*.gif;*.jpg|Bitmap (.bmp)|*.bmp|Windows Metafile (*.wmf)|*.wmf|XBM (*.xbm)|*.xbm|ART (*.art)|*.art|All files (*.*)|*.*";
+            if(_SaveDialogOwner != null)
+                _SaveDialog.FileOk -= new System.ComponentModel.CancelEventHandler(_SaveDialogOwner.Editor_FileOk);
+            _SaveDialogOwner = this;
             _SaveDialog.FileOk += new System.ComponentModel.CancelEventHandler(this.Editor_FileOk);
 			
 			return _SaveDialog;
