@@ -5,6 +5,7 @@ using System.Collections;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Drawing.Text;
+using System.Globalization;
 using System.Windows.Forms;
 
 using Quaratia.Ubiquity;
@@ -149,7 +150,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
         public string GetFontStyles()
         {
-            return string.Format(
+            return string.Format(CultureInfo.InvariantCulture,
                 @"font-family:'{0}'; font-size: {1}pt; color:{2}; font-style:{3}; font-weight:{4}; text-decoration:{5}",
                 Font.FontFamily.Name,
                 Font.SizeInPoints,
@@ -418,6 +419,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             // to the one that was added.
             p.VisibleChanged -= new EventHandler(Editor_VisibleChanged);
             b.TextChanged -= new EventHandler(Editor_TextChanged);
+            b.HorizontalAlignmentChanged -= new EventHandler(Editor_HorizontalAlignmentChanged);
             b.Visible = false;
             _HasBeenVisible = false;
         }
