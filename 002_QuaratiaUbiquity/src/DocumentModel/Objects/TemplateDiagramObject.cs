@@ -66,7 +66,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 		{
 			GraphicsState		gst				= gfx.Save();
 			gfx.SetClip( rect );
-			gfx.TranslateTransform( -rect.X, -rect.Y );
+			gfx.TranslateTransform( rect.X, rect.Y );
 			_ContainedReference.Diagram.Render( new DiagramRenderingContext( gfx, DiagramRenderType.Graphics ) );
 			gfx.Restore(gst);
 		}
