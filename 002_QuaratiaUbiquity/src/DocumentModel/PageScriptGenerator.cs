@@ -34,11 +34,11 @@ namespace Quaratia.Ubiquity.DocumentModel {
         private static string ReplaceFields(string s, Annotation ann, string keyName, string objType)
         {
             string value = ann.GetPropertyValue(keyName);
-            // Line breaks become <BR> and double quotes are backslash-escaped, so the value can
-            // sit inside a double-quoted script string. An empty or null value blanks both
+            // Line breaks become <BR>, and backslashes and double quotes are backslash-escaped, so
+            // the value can sit inside a double-quoted script string. An empty or null value blanks both
             // placeholders.
             if ((value != null) && (value.Length >0))
-                s = s.Replace("{Ubiquity:" + objType + ".Field}", keyName).Replace("{Ubiquity:" + objType + ".FieldValue}", value.Replace("\r\n", "<BR>").Replace("\"", "\\\""));
+                s = s.Replace("{Ubiquity:" + objType + ".Field}", keyName).Replace("{Ubiquity:" + objType + ".FieldValue}", value.Replace("\\", "\\\\").Replace("\r\n", "<BR>").Replace("\"", "\\\""));
             else
                 s = s.Replace("{Ubiquity:" + objType + ".Field}", "").Replace("{Ubiquity:" + objType + ".FieldValue}", "");
             return s;
