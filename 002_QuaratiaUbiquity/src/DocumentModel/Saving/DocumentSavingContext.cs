@@ -66,6 +66,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Saving
 		private void CompactContexts()
 		{
 			Hashtable refTable = new Hashtable();
+			refTable[this.Document] = new object();
 			FillObjectReferenceTable(refTable, _DocumentObjectSavingContext);
 			// The keys are copied first because removing from a Hashtable while enumerating its
 			// Keys throws.
