@@ -29,10 +29,10 @@ namespace Quaratia.Ubiquity
             re = new Regex("<object[^>]*>",RegexOptions.IgnoreCase | RegexOptions.Singleline);
             results = re.Replace(results, "");
 
-            re = new Regex("([^a-z])on[a-z_0-9]+=[\"'][^\"]+[\"']");
+            re = new Regex("([^a-z])on[a-z_0-9]+=[\"'][^\"]+[\"']",RegexOptions.IgnoreCase);
             results = re.Replace(results, @"$1");             
 
-            re = new Regex("([^a-z])on[a-z_0-9]+=[^ ]+");
+            re = new Regex("([^a-z])on[a-z_0-9]+=[^ ]+",RegexOptions.IgnoreCase);
             results = re.Replace(results, @"$1");   
 
             re = new Regex("<base[^>]*>",RegexOptions.IgnoreCase | RegexOptions.Singleline);
