@@ -234,6 +234,7 @@ namespace Quaratia.Ubiquity.Libraries
 			foreach (Saveable s in olist.Entries) {
 				ObjectReference oref = (ObjectReference)s;
 				this._LibraryElements.Add((ILibraryElement)oref.ReferredObject);
+				((ILibraryElement)oref.ReferredObject).Renamed += new EventHandler(this.LibraryElement_Renamed);
 			}
 			KeyedDictionary di = (KeyedDictionary)ctx.GetEntry("elements");
 			foreach (Keyable k in di.Keys) {
