@@ -256,6 +256,8 @@ namespace Quaratia.Ubiquity {
         fontStyle |= FontStyle.Bold;
       if(_Italic)
         fontStyle |= FontStyle.Italic;
+      if(_Underline)
+        fontStyle |= FontStyle.Underline;
       return new Font(_FontFamilyName, _FontSize, fontStyle);
     }
 
