@@ -42,6 +42,7 @@ namespace Quaratia.Ubiquity.Client.Common {
 				if (_Diagram != null)  // dettach event for current diagram first
 					DetachDiagramEvents();
 
+				_CurrentObject = null;
 				_Diagram = value;
 
 				if (_Diagram != null)
@@ -147,10 +148,12 @@ namespace Quaratia.Ubiquity.Client.Common {
 				int currentIndex = AnnLinkListView.SelectedIndices[0];
 				// The last row cannot move further down, so nothing happens there.
 				if (currentIndex < AnnLinkListView.Items.Count - 1) {
+					DiagramObject movedObject = _CurrentObject;
 					MoveObject(currentIndex, 1);
 					// The refresh rebuilds every item, so the moved object is found again by
 					// reference instead of by its old index.
 					RefreshAnnLinkListView();
+					_CurrentObject = movedObject;
 					AnnLinkListViewSelect();
 				}
 			}
@@ -166,9 +169,11 @@ namespace Quaratia.Ubiquity.Client.Common {
 
 				if (currentIndex > 0) {
 
+					DiagramObject movedObject = _CurrentObject;
 					MoveObject(currentIndex, -1);
 
 					RefreshAnnLinkListView();
+					_CurrentObject = movedObject;
 					AnnLinkListViewSelect();
 				}
 			}
