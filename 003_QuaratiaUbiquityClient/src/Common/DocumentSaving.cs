@@ -17,10 +17,10 @@ namespace Quaratia.Ubiquity.Client.Common
 
 		public static void Save(Quaratia.Ubiquity.DocumentModel.DesignDocument doc, string filename)
 		{
-			// File.Create truncates an existing file at once, before the document is serialized.
-			System.IO.Stream str = File.Create(filename);
+			// The document is serialized in memory first, so an existing file is kept if saving fails.
+			MemoryStream str = new MemoryStream();
 			Save(doc, str);
-			str.Close();
+			File.WriteAllBytes(filename, str.ToArray());
 		}
 
 		public static void Save(Quaratia.Ubiquity.DocumentModel.DesignDocument doc, System.IO.Stream str)
