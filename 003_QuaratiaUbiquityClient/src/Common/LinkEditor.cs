@@ -58,6 +58,7 @@ namespace Quaratia.Ubiquity.Client.Common
             set
             {
 				_CurrentLink = value;
+				_CurrentTarget = null;
 				RefreshTargetListView();
 
 				if (_CurrentLink != null && _CurrentLink.Targets.Length == 0)
