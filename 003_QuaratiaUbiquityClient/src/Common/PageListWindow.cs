@@ -730,7 +730,7 @@ namespace Quaratia.Ubiquity.Client.Common
 		{
 			// Create an edit for the move
 			TreeEdit edit = GetTreeEdit(TreeEditType.MoveNode, (Node)_CurrentNode.Tag);
-			edit.TargetNode = (Node)parent.Tag;
+			edit.TargetNode = parent != null ? (Node)parent.Tag : _Document.Sitemap.Tree;
 			edit.InsertIndex = index;
 				
 			// Commit it
@@ -840,6 +840,16 @@ namespace Quaratia.Ubiquity.Client.Common
 			_NodeTable[n] = null;
 		}
 
+		/// <summary>
+		/// The sitemap root is not shown; its children are the tree's top-level nodes.
+		/// </summary>
+		private TreeNodeCollection GetChildNodes(Node n)
+		{
+			if (n.Equals(_Document.Sitemap.Tree))
+				return pageListTreeView.Nodes;
+			return ((TreeNode)_NodeTable[n]).Nodes;
+		}
+
 		#endregion
 
 		#region Edit Object Mapping
@@ -858,8 +868,8 @@ namespace Quaratia.Ubiquity.Client.Common
 
 		/// <summary>
 		/// Updates the tree only after the edit is applied, so the view never runs ahead of the
-		/// document. Each case looks nodes up through _NodeTable, so every Node named by the edit
-		/// must already have a TreeNode there.
+		/// document. Each case looks nodes up through _NodeTable, so every Node named by the edit,
+		/// other than the sitemap root, must already have a TreeNode there.
 		/// </summary>
 		private void Edit_Committed(object sender, EventArgs e)
 		{
@@ -887,7 +897,7 @@ namespace Quaratia.Ubiquity.Client.Common
 					break;
 				case TreeEditType.MoveNode:
 					((TreeNode)_NodeTable[edit.EditNode]).Remove();
-					((TreeNode)_NodeTable[edit.TargetNode]).Nodes.Insert(edit.InsertIndex, (TreeNode)_NodeTable[edit.EditNode]);
+					GetChildNodes(edit.TargetNode).Insert(edit.InsertIndex, (TreeNode)_NodeTable[edit.EditNode]);
 					break;
 				case TreeEditType.RenameNode:
 					((TreeNode)_NodeTable[edit.EditNode]).Text = edit.NewName;
@@ -910,7 +920,7 @@ namespace Quaratia.Ubiquity.Client.Common
 					// old TreeNode was removed and its table entry cleared on commit.
 					TreeNode aNode = GetTreeNode(edit.EditNode);
 					AddChildren(aNode, edit.EditNode);
-					((TreeNode)_NodeTable[edit.OldParentNode]).Nodes.Insert(edit.OldIndexInParent, aNode);
+					GetChildNodes(edit.OldParentNode).Insert(edit.OldIndexInParent, aNode);
 					aNode.ExpandAll();
 					break;
 				case TreeEditType.AddNode:
@@ -919,7 +929,7 @@ namespace Quaratia.Ubiquity.Client.Common
 					break;
 				case TreeEditType.MoveNode:
 					((TreeNode)_NodeTable[edit.EditNode]).Remove();
-					((TreeNode)_NodeTable[edit.OldParentNode]).Nodes.Insert(edit.OldIndexInParent, (TreeNode)_NodeTable[edit.EditNode]);
+					GetChildNodes(edit.OldParentNode).Insert(edit.OldIndexInParent, (TreeNode)_NodeTable[edit.EditNode]);
 					break;
 				case TreeEditType.RenameNode:
 					((TreeNode)_NodeTable[edit.EditNode]).Text = edit.OldName;
