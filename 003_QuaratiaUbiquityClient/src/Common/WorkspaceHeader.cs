@@ -127,7 +127,7 @@ namespace Quaratia.Ubiquity.Client.Common
             // Recomputes panel, label, font and button layout from the new size; the values set in
             // the constructor are overwritten here.
             SetTextFontAndSize();
-            base.OnResize(ea);
+            base.OnSizeChanged(ea);
         }
 
         /// <summary>
