@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Drawing.Text;
+using System.Globalization;
 
 using Quaratia.Ubiquity.Client;
 using Quaratia.Ubiquity.Component;
@@ -422,7 +423,7 @@ namespace Quaratia.Ubiquity.Client.Menus
         {
             TextEditController te = Client.TextEditController;
             // Sent as a string so it matches the string values in _BorderWidthsValues.
-            _BorderWidthCommand.Info.SetValue(te.BorderWidth.ToString());
+            _BorderWidthCommand.Info.SetValue(te.BorderWidth.ToString(CultureInfo.InvariantCulture));
         }
         #endregion
 
@@ -536,7 +537,7 @@ namespace Quaratia.Ubiquity.Client.Menus
             TextEditController tec = Client.TextEditController;
             // Not guarded the way font size is: any text that does not parse throws here. "-1"
             // from "None" is passed on as a negative width.
-            tec.BorderWidth = float.Parse(_BorderWidthCommand.Info.Value.ToString());
+            tec.BorderWidth = float.Parse(_BorderWidthCommand.Info.Value.ToString(), CultureInfo.InvariantCulture);
         }
         #endregion
     }
