@@ -107,10 +107,9 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 
         private void Client_OuterObjectChanged(object sender, EventArgs e)
         {
-            // Direct cast: an outer object that is not a PageFragment throws InvalidCastException,
-            // and a null one throws on .Diagram.
-            PageFragment fragment = (PageFragment)Client.OuterObject;
-            _AnnLinklistEditor.ContainedDiagram = fragment.Diagram;
+            // An outer object that is null or not a PageFragment clears the list.
+            PageFragment fragment = Client.OuterObject as PageFragment;
+            _AnnLinklistEditor.ContainedDiagram = fragment != null ? fragment.Diagram : null;
         }
 
         private void _AnnLinklistEditor_ListViewItemRightMouseDown(object sender, MouseEventArgs e)

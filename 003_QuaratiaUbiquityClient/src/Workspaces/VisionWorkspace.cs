@@ -39,8 +39,8 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 		private void Client_OuterObjectChanged(object sender, EventArgs e)
 		{
 			// Only objects whose TypeName is in EditorTypeNames are shown. Any other outer object
-			// leaves the previous one in the property tree.
-			if (System.Array.IndexOf(EditorTypeNames, Client.OuterObject.TypeName) >= 0)
+			// (or none) leaves the previous one in the property tree.
+			if (Client.OuterObject != null && System.Array.IndexOf(EditorTypeNames, Client.OuterObject.TypeName) >= 0)
 				_PropertyTree.CurrentObject = this.Client.OuterObject;
 		}
 	}
