@@ -2,6 +2,7 @@ using System;
 using System.Text        ;
 using System.Drawing     ;
 using System.Drawing.Drawing2D;
+using System.Globalization;
 using System.Windows.Forms;
 
 using Quaratia.Ubiquity.DocumentModel.Saving;
@@ -73,11 +74,11 @@ src=""{4}"" border=""0"" alt=""""></span>
 </span>
 ";
 
-				b.AppendFormat( string.Format( htmlTemplate, 
+				b.Append( string.Format( htmlTemplate, 
 					hrc.CurrentScriptObjectId,
 					this.GetBaseStyles(hrc.Parent),
-					rect.Width.ToString() + "in",
-					rect.Height.ToString() + "in",
+					rect.Width.ToString(CultureInfo.InvariantCulture) + "in",
+					rect.Height.ToString(CultureInfo.InvariantCulture) + "in",
 					hrc.ResourcePath + @"\" + hrc.CurrentScriptObjectId + ".png"
 					) );
 			}
@@ -101,7 +102,7 @@ src=""{4}"" border=""0"" alt=""""></span>
 
 			const string	stylesTemplate		= 
 				"position:absolute; left:{0}in; top:{1}in; width:{2}in; height:{3}in; {4}; {5}; text-align:{6} " ;
-			return string.Format( stylesTemplate,
+			return string.Format( CultureInfo.InvariantCulture, stylesTemplate,
 				parent == null ? rect.Left : rect.Left - parBounds.Left + parent.Rectangle.Left,
 				parent == null ? rect.Top  : rect.Top  - parBounds.Top  + parent.Rectangle.Top,
 				rect.Width,
