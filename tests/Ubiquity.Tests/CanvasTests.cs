@@ -169,6 +169,7 @@ namespace Ubiquity.Tests
 			Mouse("OnMouseDown", 1.5f, 1.1f);
 			Call(_Canvas, "OnDoubleClick", EventArgs.Empty);
 			Assert.True(_Editor.IsDiagramObjectEditorVisible);
+			Assert.Equal(box.TextEditCapabilities, _Client.TextEditCapabilities);
 			_Editor.CurrentEditor.Controls[0].Text = "Hello";
 			_Editor.ClearCurrentEditor();
 			Assert.Equal("Hello", box.Text);

@@ -117,6 +117,14 @@ namespace Ubiquity.Tests
 			Assert.Same(b, d.DiagramObjects.GetTopObjectAtPoint(new PointF(0.7f, 0.7f)));
 			back.RollBack();
 			Assert.Same(c, d.DiagramObjects[2]);
+			// Two neighbours go back one level together and keep their order, even at the back.
+			DiagramObjectCollection pair = new DiagramObjectCollection(new DiagramObject[] { b, c });
+			new DiagramEdit(DiagramEditAction.SendBackward, d, pair).Commit();
+			Assert.Equal(new object[] { b, c, a }, new ArrayList(d.DiagramObjects).ToArray());
+			new DiagramEdit(DiagramEditAction.SendBackward, d, pair).Commit();
+			Assert.Equal(new object[] { b, c, a }, new ArrayList(d.DiagramObjects).ToArray());
+			new DiagramEdit(DiagramEditAction.BringForward, d, pair).Commit();
+			Assert.Equal(new object[] { a, b, c }, new ArrayList(d.DiagramObjects).ToArray());
 
 			DiagramEdit group = new DiagramEdit(DiagramEditAction.Group, d, new DiagramObjectCollection(new DiagramObject[] { a, b }));
 			group.Commit();

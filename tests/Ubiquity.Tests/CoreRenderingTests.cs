@@ -25,10 +25,25 @@ namespace Ubiquity.Tests
 
 			RichTextPanel notes = CoreSetup.Place(new RichTextPanel(doc), home, 3, 0.5f, 1, 0.5f);
 			notes.Rtf = @"{\rtf1\ansi{\fonttbl{\f0 Arial;}}\f0\fs20 Pay {\b now}\par}";
+			ListBox list = CoreSetup.Place(new ListBox(doc), home, 1.5f, 0.5f, 0.75f, 0.4f);
+			list.FillColor = Color.Red;
+			list.Options.Add(new SelectObject(doc, "a{x}", false));
 
+			// Styles keep a decimal point under a culture with a decimal comma.
+			System.Globalization.CultureInfo culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+			System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
 			HtmlRenderingContext hrc = new HtmlRenderingContext();
-			home.Diagram.Render(new DiagramRenderingContext(hrc, DiagramRenderType.Html));
+			try
+			{
+				home.Diagram.Render(new DiagramRenderingContext(hrc, DiagramRenderType.Html));
+			}
+			finally
+			{
+				System.Threading.Thread.CurrentThread.CurrentCulture = culture;
+			}
 			string html = hrc.Html.ToString();
+			Assert.Contains("left:1.5in", html);
+			Assert.Contains("<OPTION >a{x}</OPTION>", html);
 			Assert.Contains("type=submit value=\"Order\"", html);
 			Assert.Contains("id=" + hrc.GetScriptObjectId(null, ok), html);
 			Assert.Contains("<strong>now</strong>", html);
@@ -39,6 +54,7 @@ namespace Ubiquity.Tests
 			Assert.Equal(2 * 96 + 1, page.Height);
 			Assert.Equal(Color.Red.ToArgb(), page.GetPixel(24, 96 + 48).ToArgb());
 			Assert.Equal(Color.White.ToArgb(), page.GetPixel(10, 10).ToArgb());
+			Assert.Equal(Color.Red.ToArgb(), page.GetPixel(156, 78).ToArgb());
 			using (Graphics gfx = Graphics.FromImage(page))
 			{
 				gfx.PageUnit = GraphicsUnit.Inch;

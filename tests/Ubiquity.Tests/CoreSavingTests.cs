@@ -81,6 +81,8 @@ namespace Ubiquity.Tests
 			Assert.Same(lrle.ContainedReference, lrdo.ContainedReference);
 			Assert.IsType<Quaratia.Ubiquity.DocumentModel.Objects.Button>(Assert.Single(lrdo.ContainedReference.Diagram.DiagramObjects));
 			Assert.Equal("Page 1", loaded.ReferenceInUse(lrle));
+			lrle.Name = "Top";
+			Assert.Same(lrle, loaded.ReferenceLibrary.GetLibraryElement("Top"));
 			TemplateDiagramObject ltdo = Assert.IsType<TemplateDiagramObject>(Assert.Single(lp[3].Diagram.DiagramObjects));
 			Assert.Same(lrle.ContainedReference, ltdo.ContainedReference);
 

@@ -169,6 +169,12 @@ namespace Ubiquity.Tests
 			Assert.Single(link.Targets);
 			Assert.Equal(pages[3].Name + ".html", link.Targets[0].HyperlinkDisplay);
 			Assert.Equal("Next step", link.Targets[0].Text);
+
+			// Another link leaves no target of the old one to move.
+			Link other = widget.AddLink();
+			other.AddTarget();
+			editor.CurrentLink = other;
+			editor.MoveTargetUp();
 		}
 
 		[Fact]
