@@ -44,15 +44,15 @@ namespace DevExpress.XtraTreeList {
             int rest = byUnits;
             // The step is +1 or -1, taking the sign of byUnits. Callers must never pass zero here,
             // because zero would divide by zero.
-            int summ = byUnits / Math.Abs(byUnits);
+            int step = byUnits / Math.Abs(byUnits);
             foreach(ColumnWidthInfo info in widthInfo) {
                 if(rest == 0) break;
                 col = info.Column;
                 // A unit is applied only if the column stays at or above MinWidth and is not fixed
                 // width.
-                if(info.Width + summ >= col.MinWidth && !col.IsOption(DevExpress.XtraTreeList.Columns.ColumnOptions.FixedWidth)) {
-                    info.Width += summ;
-                    rest -= summ;
+                if(info.Width + step >= col.MinWidth && !col.IsOption(DevExpress.XtraTreeList.Columns.ColumnOptions.FixedWidth)) {
+                    info.Width += step;
+                    rest -= step;
                 }
             }
             // Recurse only while some progress was made. If no column could take a unit, rest

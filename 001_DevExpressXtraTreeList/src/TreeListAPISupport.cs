@@ -397,7 +397,7 @@ namespace DevExpress.XtraTreeList {
 		bool IToolTipControlClient.ShowToolTips { get { return IsSetOption(BehaviorOptionsFlags.ShowToolTips); } }
 		ToolTipControlInfo IToolTipControlClient.GetObjectInfo(Point point) { return handler.GetObjectTipInfo(point); }
 		#endregion for ToolTip
-		#region æffors and misc.
+		#region errors and misc.
 		/// <summary>
 		/// Gets or sets the column with which you are currently working.
 		/// </summary>

@@ -48,7 +48,7 @@ namespace DevExpress.XtraTreeList.Menu {
 		} 
 
 		protected override void OnDrawItem(DrawItemEventArgs e) {
-		int offsetX, syStemOffset, offsetY, offsetXDisabled, imageTop;
+		int offsetX, textOffset, offsetY, offsetXDisabled, imageTop;
 		Rectangle imageRectangle;
 		// The cursor stays hidden while painting and is shown again in the finally block, even if
 		// drawing throws.
@@ -56,9 +56,9 @@ namespace DevExpress.XtraTreeList.Menu {
 			try {
 				SolidBrush brush = new SolidBrush(e.ForeColor);
 
-				syStemOffset = indention + 4;
+				textOffset = indention + 4;
 
-				offsetX = e.Bounds.Left + syStemOffset;
+				offsetX = e.Bounds.Left + textOffset;
 				offsetXDisabled = offsetX + 1;
 				// This centers text and the 16-pixel image in the item height. With height 20 and
 				// a 13-pixel font, text starts 3 pixels down and the image 2.
