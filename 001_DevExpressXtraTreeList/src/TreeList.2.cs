@@ -322,7 +322,7 @@ namespace DevExpress.XtraTreeList {
             rowCount = allNodesCount = -1;
             // This is the parent key that the clone's parent field receives when modifySource is
             // set.
-            object oldParentValue = destinationNode == null ? RootValue : destinationNode[KeyFieldName];
+            object newParentValue = destinationNode == null ? RootValue : destinationNode[KeyFieldName];
             Nodes.TreeListNode clonedNode = (Nodes.TreeListNode)sourceNode.Clone(); 
             destNodes._add(clonedNode);	
             clonedNode.owner = destNodes;
@@ -331,7 +331,7 @@ namespace DevExpress.XtraTreeList {
             if(lockUpdate == 0)
                 CheckFocusedNode(sourceNode);
             if(modifySource)
-                clonedNode[ParentFieldName] = oldParentValue;
+                clonedNode[ParentFieldName] = newParentValue;
             // Children are copied after the clone is placed, and only when CanCloneChildren
             // permits it. HasChildren is then recalculated from the nodes that were actually
             // copied.
@@ -401,7 +401,7 @@ namespace DevExpress.XtraTreeList {
             rowCount = allNodesCount = -1;
             // The node's index is captured before removal so that focus can move to a neighbour
             // afterwards.
-            int focusedNodeIndex = node.owner.IndexOf(node);
+            int removedNodeIndex = node.owner.IndexOf(node);
             bool removed = false;
             BeginLockDataSource();
             BeginUpdate();
@@ -426,7 +426,7 @@ namespace DevExpress.XtraTreeList {
             } 
             // Focus and selection events are raised after EndUpdate, so handlers see the finished
             // tree.
-            CheckFocusedNodeRemoved(node, focusedNodeIndex);
+            CheckFocusedNodeRemoved(node, removedNodeIndex);
             if(removed)RaiseSelectionChanged();
         }
         public int GetNodeIndex(Nodes.TreeListNode node) {
@@ -606,16 +606,16 @@ namespace DevExpress.XtraTreeList {
                 // copied into a field-count array, which is truncated or padded with nulls.
                 if(nodeItems.GetLength(0) == this.Columns.Count)
                     return nodeItems;
-                else return CreateRightNodeID(nodeItems, objArray);
+                else return CopyToFieldArray(nodeItems, objArray);
             }
             return objArray;
         }
-        object[] CreateRightNodeID(object[] items, object[] defValue) {
+        object[] CopyToFieldArray(object[] items, object[] fieldValues) {
             for(int i = 0; i < items.GetLength(0); i++) {
-                if(i >= defValue.GetLength(0)) break;
-                defValue.SetValue(items.GetValue(i), i);					
+                if(i >= fieldValues.GetLength(0)) break;
+                fieldValues.SetValue(items.GetValue(i), i);					
             }
-            return defValue;
+            return fieldValues;
         }
         void NodeImageChanged(Nodes.TreeListNode node) {
             RefreshRowsInfo();
