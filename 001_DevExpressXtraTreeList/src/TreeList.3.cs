@@ -815,11 +815,11 @@ namespace DevExpress.XtraTreeList {
 			if(topIndex == TopVisibleNodeIndex) {
 				int delta = prevFocusedRowIndex - TopVisibleNodeIndex;
 				if(delta < viewInfo.RowsInfo.Rows.Count && delta > -1) {
-					RowInfo rInfo = (RowInfo)viewInfo.RowsInfo.Rows[delta];
-					RowInfo rowInfo2 = (RowInfo)viewInfo.RowsInfo.Rows[newFocusedRowIndex - TopVisibleNodeIndex];
-					viewInfo.ChangeFocusedRow(rowInfo2, rInfo);
-					base.Invalidate(rInfo.Bounds);
-					base.Invalidate(rowInfo2.Bounds);
+					RowInfo oldRowInfo = (RowInfo)viewInfo.RowsInfo.Rows[delta];
+					RowInfo newRowInfo = (RowInfo)viewInfo.RowsInfo.Rows[newFocusedRowIndex - TopVisibleNodeIndex];
+					viewInfo.ChangeFocusedRow(newRowInfo, oldRowInfo);
+					base.Invalidate(oldRowInfo.Bounds);
+					base.Invalidate(newRowInfo.Bounds);
 				}
 				else {
 					Rectangle r = viewInfo.SetFocusedRowActive(newFocusedRowIndex, HasFocus);

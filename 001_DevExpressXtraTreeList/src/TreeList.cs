@@ -230,26 +230,26 @@ namespace DevExpress.XtraTreeList {
         /// </summary>
         internal ViewStyle GetWidestRowStyle() {
             string[] rowStyleNames = new string[] { "Row", "EvenRow", "OddRow" };
-            ViewStyle dvs = null;
+            ViewStyle widestStyle = null;
             // The Graphics is created only for measuring and is disposed in the finally block,
             // even if MeasureString throws.
             Graphics g = CreateGraphics();
             try {
-                int w = 0;
+                int widestWidth = 0;
                 for(int i = 0; i < rowStyleNames.Length; i++) {
                     ViewStyle vs = GetStyleByName(rowStyleNames[i]);
                     if(vs == null) continue;
-                    int sw = Convert.ToInt32(g.MeasureString("Wg", vs.Font, 100).Width);
-                    if(sw > w || dvs == null) {
-                        dvs = vs;
-                        w = sw;
+                    int width = Convert.ToInt32(g.MeasureString("Wg", vs.Font, 100).Width);
+                    if(width > widestWidth || widestStyle == null) {
+                        widestStyle = vs;
+                        widestWidth = width;
                     }
                 }
             }
             finally {
                 g.Dispose();
             }
-            return dvs;
+            return widestStyle;
         }
         internal void FillViewStyles(Hashtable viewStyles, string[] defaultStyleNames) {
             if(IsLoading) return;
@@ -611,10 +611,10 @@ namespace DevExpress.XtraTreeList {
             BeginUpdate();
             try {
                 SwitchListChangedEvent(dataSourceValue);
-                object dataHelper = dataSourceValue;
+                object dataStorageSource = dataSourceValue;
                 // A DataSet is resolved to the table named by DataMember.
-                if(dataSourceValue is DataSet) dataHelper = ((DataSet)dataSourceValue).Tables[DataMember];
-                CreateInnerDataStorage(dataHelper);
+                if(dataSourceValue is DataSet) dataStorageSource = ((DataSet)dataSourceValue).Tables[DataMember];
+                CreateInnerDataStorage(dataStorageSource);
                 dataSource = dataSourceValue;
             }
             finally {
