@@ -510,7 +510,6 @@ namespace DevExpress.XtraTreeList {
 		}
 
 		protected virtual void OnLookAndFeel_StyleChanged(object sender, EventArgs e) {
-			bool controlSkinUsed = LookAndFeel.UseDefaultLookAndFeel;
 			ViewInfo.RC.NeedsRestore = true;
 			ViewInfo.SummaryFooterInfo.NeedsRecalcRects = true;
 			Painter.UpdateElementPainters();
