@@ -31,7 +31,7 @@ namespace DevExpress.XtraTreeList.Columns {
 			// The shared static XPaint.Graphics is swapped for a fresh instance while this header
 			// is drawn. The finally restores it, so painting elsewhere keeps its own state even if
 			// drawing throws.
-			XPaint saveCacheXPaint = XPaint.Graphics;
+			XPaint savedXPaint = XPaint.Graphics;
 			XPaint.Graphics = new XPaint();
 			XPaint.Graphics.BeginPaint(g);
 			GraphicsCache cache = new GraphicsCache(g);
@@ -40,7 +40,7 @@ namespace DevExpress.XtraTreeList.Columns {
 			}
 			finally {
 				XPaint.Graphics.EndPaint(g);
-				XPaint.Graphics = saveCacheXPaint;
+				XPaint.Graphics = savedXPaint;
 				cache.Dispose();
 			}
 		}

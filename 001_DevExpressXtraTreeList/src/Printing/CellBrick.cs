@@ -16,11 +16,11 @@ namespace DevExpress.XtraTreeList.Printing {
 	internal class CellBrick: TL_TextBrick, IBrick, IAccessible {
 		CellInfo cell;
 		TreeListPrinter printer;
-		internal BaseEditPainter pb;
+		internal BaseEditPainter editPainter;
 		internal CellBrick(CellInfo cell, PrintOptionsFlags flags, TreeListPrinter printer, Pen lp) : base(cell.Style, flags, string.Empty, lp) {
 			this.cell = cell;
 			this.printer = printer;
-			this.pb = null;
+			this.editPainter = null;
 		}
 		#region IBrick Members
 		void IBrick.Draw(Graphics g, RectangleF rf) {
@@ -37,10 +37,10 @@ namespace DevExpress.XtraTreeList.Printing {
 		/// </summary>
 		protected override void DrawText(Graphics g, Rectangle r) {
 			if(cell.ViewInfo == null) return;
-			XPaint oxp = XPaint.Graphics;
+			XPaint savedXPaint = XPaint.Graphics;
 			XPaint.Graphics = xp;
 			printer.isPrinting = true;
-			GraphicsCache cg = new GraphicsCache(g);
+			GraphicsCache cache = new GraphicsCache(g);
 			try {
 				TreeList.PrintingCell = cell;
 				// The editor view info is laid out inside the cell minus the text indent and one
@@ -49,7 +49,7 @@ namespace DevExpress.XtraTreeList.Printing {
 				cell.ViewInfo.Style = cell.Style;
 				if(cell.ParentStyle != null)
 					cell.ViewInfo.Style.RealParent = cell.ParentStyle;
-				pb.Draw(new ControlGraphicsInfoArgs(cell.ViewInfo, cg, r));
+				editPainter.Draw(new ControlGraphicsInfoArgs(cell.ViewInfo, cache, r));
 				xp.DrawRectangle(g, cell.ViewInfo.Style.BackPen, r);
 				// The parent style set above is cleared again so it does not stay attached after
 				// printing.
@@ -58,9 +58,9 @@ namespace DevExpress.XtraTreeList.Printing {
 			}
 			finally {
 				printer.isPrinting = false;
-				XPaint.Graphics = oxp;
+				XPaint.Graphics = savedXPaint;
 				TreeList.PrintingCell = null;
-				cg.Dispose();
+				cache.Dispose();
 			}
 		}
 		/// <summary>

@@ -115,7 +115,7 @@ namespace DevExpress.XtraTreeList.Printing {
 					int indent = i == 0 ? (node.Level + (treeList.IsSetOption(PrintOptionsFlags.PrintTree) ? 1 : 0)) * treeList.ViewInfo.ViewRects.LevelWidth : 0;
 					indent = Math.Min(indent, columnWidths[i] / 2);
 					CellBrick brick = new CellBrick(cell, treeList.PrintOptions, this, linePen);
-					brick.pb = treeList.ContainerHelper.GetPainter(cell.item);
+					brick.editPainter = treeList.ContainerHelper.GetPainter(cell.item);
 					graph.DrawBrick(brick, new RectangleF(ToDocument(columnLefts[i] + indent), y, ToDocument(columnWidths[i] - indent), h));
 				}
 				y += h;
