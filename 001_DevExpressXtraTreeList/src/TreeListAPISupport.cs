@@ -858,7 +858,7 @@ namespace DevExpress.XtraTreeList {
 		/// In auto-width mode the last visible column absorbs the change and cannot be dragged
 		/// itself, and nothing resizes while the horizontal scrollbar is shown.
 		/// </summary>
-		internal void ResizeThe(int index, int byUnits, int maxPossibleWidth) {
+		internal void ResizeColumn(int index, int byUnits, int maxPossibleWidth) {
 			if(byUnits == 0) return;
 			if(index < 0 || index > VisibleColumns.Count - (IsAutoWidth ? 2 : 1)) return;
 			TreeListColumn column = VisibleColumns[index];

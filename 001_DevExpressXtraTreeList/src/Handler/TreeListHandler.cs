@@ -213,7 +213,7 @@ namespace DevExpress.XtraTreeList.Handler {
 				if(delta == 0) return;
 				int left = 0;
 				for(int i = 0; i < sizingIndex; i++) left += treeList.VisibleColumns[i].VisibleWidth;
-				treeList.ResizeThe(sizingIndex, delta, treeList.ClientWidth - treeList.ViewInfo.ViewRects.IndicatorWidth - left);
+				treeList.ResizeColumn(sizingIndex, delta, treeList.ClientWidth - treeList.ViewInfo.ViewRects.IndicatorWidth - left);
 				data.sizingLineX = e.X;
 				return;
 			}
