@@ -16,8 +16,9 @@ namespace DevExpress.XtraTreeList.ViewInfo {
 		internal int minRowHeight = 0, rowHeight = 0, previewRowHeight = 0, columnPanelHeight = 0, 
 			footerPanelHeight = 0, groupFooterHeight = 0, PlusMinusButtonSize = 0, footerPanelCellHeight = 0, groupFooterCellHeight = 0;
 		/// <summary>
-		/// hlw and vlw stay zero until set by code that measures the horizontal and vertical lines.
+		/// Widths of the horizontal and vertical grid lines: 1 while ShowHorzLines or ShowVertLines
+		/// is set, otherwise 0. They stay zero until the resources are first restored.
 		/// </summary>
-		internal int hlw = 0, vlw = 0;
+		internal int horzLineWidth = 0, vertLineWidth = 0;
 	}
 }

@@ -53,7 +53,7 @@ namespace DevExpress.XtraTreeList.ViewInfo {
 		public int RowHeight { get { CheckResources(); return RC.rowHeight; } }
 		public int TotalRowHeight {
 			get {
-				int h = RowHeight + RC.hlw;
+				int h = RowHeight + RC.horzLineWidth;
 				if(treeList.IsSetOption(ViewOptionsFlags.ShowPreview)) h += RC.previewRowHeight;
 				return h;
 			}
@@ -133,8 +133,8 @@ namespace DevExpress.XtraTreeList.ViewInfo {
 			RC.EvenRowStyle = treeList.IsUseStyle("EvenRow") ? treeList.GetStyleByName("EvenRow") : row;
 			RC.OddRowStyle = treeList.IsUseStyle("OddRow") ? treeList.GetStyleByName("OddRow") : row;
 			RC.ControlBackBrush = RC.EmptyStyle.BackBrush;
-			RC.hlw = treeList.IsSetOption(ViewOptionsFlags.ShowHorzLines) ? 1 : 0;
-			RC.vlw = treeList.IsSetOption(ViewOptionsFlags.ShowVertLines) ? 1 : 0;
+			RC.horzLineWidth = treeList.IsSetOption(ViewOptionsFlags.ShowHorzLines) ? 1 : 0;
+			RC.vertLineWidth = treeList.IsSetOption(ViewOptionsFlags.ShowVertLines) ? 1 : 0;
 			int textHeight = Math.Max(TextHeight(row), Math.Max(TextHeight(RC.EvenRowStyle), TextHeight(RC.OddRowStyle)));
 			RC.minRowHeight = textHeight + 4 + CellInfo.CellTextIndent;
 			RC.rowHeight = treeList.RowHeight > 0 ? treeList.RowHeight : RC.minRowHeight;
@@ -290,7 +290,7 @@ namespace DevExpress.XtraTreeList.ViewInfo {
 			ri.NodeHeight = treeList.InternalCalcNodeHeight(node, RowHeight, ColumnsInfo.CellWidthes, true, out autoCells, ri.Even);
 			bool preview = treeList.IsSetOption(ViewOptionsFlags.ShowPreview);
 			int h = ri.NodeHeight;
-			ri.Bounds = new Rectangle(vr.Rows.Left, y, vr.Rows.Width, h + RC.hlw + (preview ? RC.previewRowHeight : 0));
+			ri.Bounds = new Rectangle(vr.Rows.Left, y, vr.Rows.Width, h + RC.horzLineWidth + (preview ? RC.previewRowHeight : 0));
 			ri.RowRect = ri.Bounds;
 			ri.IndicatorRect = new Rectangle(vr.Rows.Left, y, vr.IndicatorWidth, ri.Bounds.Height);
 			if(focused) ri.IndicatorImageIndex = 0;
@@ -331,16 +331,16 @@ namespace DevExpress.XtraTreeList.ViewInfo {
 				cell.ViewInfo.Style = cell.Style;
 				cell.ViewInfo.EditValue = treeList.InternalGetNodeValue(node, ci.Column);
 				int cellLeft = ci.Column.VisibleIndex == 0 ? imageLeft : ci.Bounds.Left;
-				Rectangle bounds = Rectangle.FromLTRB(cellLeft, y, ci.Bounds.Right - RC.vlw, y + h);
+				Rectangle bounds = Rectangle.FromLTRB(cellLeft, y, ci.Bounds.Right - RC.vertLineWidth, y + h);
 				cell.ViewInfo.CalcViewInfo(Graphics, MouseButtons.None, new Point(-1, -1),
 					Rectangle.Inflate(bounds, -CellInfo.CellTextIndent, -CellInfo.CellTextIndent));
 				ri.Cells.Add(cell);
-				if(RC.vlw > 0) ri.AddLineInfo(ci.Bounds.Right - RC.vlw, y, RC.vlw, h + RC.hlw, RC.VertLineStyle.ForeBrush);
+				if(RC.vertLineWidth > 0) ri.AddLineInfo(ci.Bounds.Right - RC.vertLineWidth, y, RC.vertLineWidth, h + RC.horzLineWidth, RC.VertLineStyle.ForeBrush);
 			}
-			if(RC.hlw > 0) ri.AddLineInfo(left + ri.Indent, y + h, ri.DataRect.Width - ri.Indent, RC.hlw, RC.HorzLineStyle.ForeBrush);
+			if(RC.horzLineWidth > 0) ri.AddLineInfo(left + ri.Indent, y + h, ri.DataRect.Width - ri.Indent, RC.horzLineWidth, RC.HorzLineStyle.ForeBrush);
 			AddTreeLines(ri, left, y, h);
 			if(preview) {
-				ri.PreviewRect = new Rectangle(left + ri.PreviewIndent, y + h + RC.hlw, ri.DataRect.Width - ri.PreviewIndent, RC.previewRowHeight);
+				ri.PreviewRect = new Rectangle(left + ri.PreviewIndent, y + h + RC.horzLineWidth, ri.DataRect.Width - ri.PreviewIndent, RC.previewRowHeight);
 				ri.PreviewText = treeList.InternalGetPreviewText(node);
 				ri.PreviewStyle = RC.PreviewStyle;
 			}
@@ -362,10 +362,10 @@ namespace DevExpress.XtraTreeList.ViewInfo {
 				if(level == levels - 1) {
 					bool hasPrev = node.ParentNode != null || node.owner.IndexOf(node) > 0;
 					int top = hasPrev ? y : cy;
-					ri.AddLineInfo(cx, top, 1, (hasNext ? y + h + RC.hlw : cy) - top, brush);
+					ri.AddLineInfo(cx, top, 1, (hasNext ? y + h + RC.horzLineWidth : cy) - top, brush);
 					ri.AddLineInfo(cx, cy, lw / 2, 1, brush);
 				}
-				else if(hasNext) ri.AddLineInfo(cx, y, 1, h + RC.hlw, brush);
+				else if(hasNext) ri.AddLineInfo(cx, y, 1, h + RC.horzLineWidth, brush);
 			}
 		}
 		/// <summary>
@@ -479,7 +479,7 @@ namespace DevExpress.XtraTreeList.ViewInfo {
 			int w = (int)Math.Ceiling(style.CalcTextSize(Graphics, item.GetDisplayText(val), 0).Width);
 			RepositoryItemButtonEdit be = item as RepositoryItemButtonEdit;
 			if(be != null) w += be.Buttons.Count * 17;
-			return w + 2 * CellInfo.CellTextIndent + 6 + RC.vlw;
+			return w + 2 * CellInfo.CellTextIndent + 6 + RC.vertLineWidth;
 		}
 		public ColumnInfo CloneDragInfo(ColumnInfo ci) {
 			ColumnInfo res = new ColumnInfo(ci.Column);
