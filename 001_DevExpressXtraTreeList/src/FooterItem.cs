@@ -11,11 +11,11 @@ namespace DevExpress.XtraTreeList {
 		/// An empty item has an empty rectangle and text, no column, and type None.
 		/// </summary>
 		public FooterItem() : this(Rectangle.Empty, string.Empty, null, SummaryItemType.None) {}
-		public FooterItem(Rectangle iR, string iT, TreeListColumn column, SummaryItemType itp) {
-			ItemRect = iR;
-			ItemText = iT;
+		public FooterItem(Rectangle itemRect, string itemText, TreeListColumn column, SummaryItemType itemType) {
+			ItemRect = itemRect;
+			ItemText = itemText;
 			Column = column;
-			ItemType = itp;
+			ItemType = itemType;
 		}
 	}
 }
