@@ -479,7 +479,7 @@ namespace DevExpress.XtraTreeList {
             // KeyFieldName.
             if(!IsUnboundMode) {
                 System.ComponentModel.PropertyDescriptorCollection descriptorCollection = 
-                    ((ITreeListData)Data).DescriptorCollection;
+                    Data.DescriptorCollection;
                 if(descriptorCollection == null) return null;
                 System.ComponentModel.PropertyDescriptor descriptor = descriptorCollection[KeyFieldName];
                 if(descriptor == null) return null;
@@ -493,7 +493,7 @@ namespace DevExpress.XtraTreeList {
             if(parentID == null || parentID == System.DBNull.Value) return null;
             if(!IsUnboundMode) {
                 System.ComponentModel.PropertyDescriptorCollection descriptorCollection = 
-                    ((ITreeListData)Data).DescriptorCollection;
+                    Data.DescriptorCollection;
                 if(descriptorCollection == null) return null;
                 System.ComponentModel.PropertyDescriptor descriptor = descriptorCollection[ParentFieldName];
                 if(descriptor == null) return null;
@@ -567,7 +567,7 @@ namespace DevExpress.XtraTreeList {
             return true;
         }
         bool LoadAll() {
-            ((ITreeListData)Data).CreateNodes(null);
+            Data.CreateNodes(null);
             viewInfo.CalcMaxIndents();
             return true;
         }
@@ -597,7 +597,7 @@ namespace DevExpress.XtraTreeList {
         object[] GetObjectArrayByNodeData(object nodeData) {
             // The array length matches the data source's field count. Null data gives an array of
             // all null values.
-            object[] objArray = new object[(uint)((ITreeListData)Data).FieldCount];
+            object[] objArray = new object[(uint)Data.FieldCount];
             if(nodeData == null) return objArray; 
             if(nodeData is object[] || nodeData is System.Data.DataRow) {
                 object[] nodeItems = nodeData as object[];

@@ -88,10 +88,10 @@ namespace DevExpress.XtraTreeList {
 				return obj1.Equals(obj2);
 		}
 		protected virtual void OnPropertyDescriptorAdded() {
-			RefreshColumnHandles(((ITreeListData)Data).DescriptorCollection);
+			RefreshColumnHandles(Data.DescriptorCollection);
 		}
 		protected virtual void OnPropertyDescriptorDeleted() {
-			PropertyDescriptorCollection props = ((ITreeListData)Data).DescriptorCollection;
+			PropertyDescriptorCollection props = Data.DescriptorCollection;
 			for(int i = Columns.Count - 1; i >= 0; i--) {
 				TreeListColumn column = Columns[i];
 				// Handles still describe the collection as it was before the removal, so a column
@@ -103,7 +103,7 @@ namespace DevExpress.XtraTreeList {
 						column.Dispose();
 				}
 			}
-			RefreshColumnHandles(((ITreeListData)Data).DescriptorCollection);
+			RefreshColumnHandles(Data.DescriptorCollection);
 			RefreshCustomizationForm();
 		}
 		/// <summary>
@@ -111,14 +111,14 @@ namespace DevExpress.XtraTreeList {
 		/// ReadOnly is only ever added here, never removed.
 		/// </summary>
 		protected virtual void OnPropertyDescriptorChanged() {
-			PropertyDescriptorCollection props = ((ITreeListData)Data).DescriptorCollection;
+			PropertyDescriptorCollection props = Data.DescriptorCollection;
 			for(int i = 0; i < props.Count; i++) {
 				TreeListColumn column = GetColumnByColumnHandle(i);
 				if(column != null) {
 					PropertyDescriptor prop = props[i];
 					column.FieldName = prop.Name;
 					if(prop.IsReadOnly) column.Options |= ColumnOptions.ReadOnly;
-					((TreeListColumn.ColumnFormatInfo)column.Format).ApplyColumnType(prop.PropertyType);
+					column.Format.ApplyColumnType(prop.PropertyType);
 				}
 			}
 			RefreshCustomizationForm();
@@ -177,7 +177,7 @@ namespace DevExpress.XtraTreeList {
 			TreeListColumn c = Columns.Add(cInfo);
 			if(c == null) return null;
 			if(cInfo != null && cInfo.ReadOnly) c.Options |= ColumnOptions.ReadOnly;
-			((TreeListColumn.ColumnFormatInfo)c.Format).ApplyColumnType(cInfo.Type);
+			c.Format.ApplyColumnType(cInfo.Type);
 			return c;
 		}
 		#endregion for Data Handler
@@ -187,7 +187,7 @@ namespace DevExpress.XtraTreeList {
 		/// </summary>
 		public object InternalGetService(Type service) {
 			if(service != null && service.Equals(typeof(DataView)) && Data is DataViewData)
-				return ((ITreeListData)Data).DataList as DataView;
+				return Data.DataList as DataView;
 			return GetService(service);
 		}
 		#endregion for IDesigner
@@ -438,8 +438,8 @@ namespace DevExpress.XtraTreeList {
 			// The focused node, or a null node, goes through the overload that also sees
 			// SetColumnError text. Other nodes get only the data source's errors.
 			if(node == FocusedNode || node == null) return GetColumnError(column);
-			if(column == null) return ((ITreeListData)Data).GetErrorText(node.Id);
-			return ((ITreeListData)Data).GetColumnErrorText(node.Id, column.ColumnHandle);
+			if(column == null) return Data.GetErrorText(node.Id);
+			return Data.GetColumnErrorText(node.Id, column.ColumnHandle);
 		}
 		/// <summary>
 		/// Gets the error text associated with the specific column for the focused node.
@@ -450,8 +450,8 @@ namespace DevExpress.XtraTreeList {
 			if(FocusedNode == null) return null;
 			string res = ErrorInfo[column];
 			if(res != null && res.Length > 0) return res;
-			if(column == null) return ((ITreeListData)Data).GetErrorText(FocusedNode.Id);
-			return ((ITreeListData)Data).GetColumnErrorText(FocusedNode.Id, column.ColumnHandle);
+			if(column == null) return Data.GetErrorText(FocusedNode.Id);
+			return Data.GetColumnErrorText(FocusedNode.Id, column.ColumnHandle);
 		}
 		/// <summary>
 		/// Sets the error text for the specific column for the focused node.
@@ -635,7 +635,7 @@ namespace DevExpress.XtraTreeList {
 		internal void SetColumnHandle(TreeListColumn column) {
 			int ch = -1;
 			if(!IsUnboundMode) {
-				PropertyDescriptorCollection props = ((ITreeListData)Data).DescriptorCollection;
+				PropertyDescriptorCollection props = Data.DescriptorCollection;
 				if(props != null) {
 					PropertyDescriptor prop = props[column.FieldName];
 					ch = props.IndexOf(prop);
@@ -693,7 +693,7 @@ namespace DevExpress.XtraTreeList {
 		internal bool IsValidColumnHandle(int columnHandle) {
 			if(IsUnboundMode) return true;
 			if(columnHandle > -1) {
-				PropertyDescriptorCollection props = ((ITreeListData)Data).DescriptorCollection;
+				PropertyDescriptorCollection props = Data.DescriptorCollection;
 				if(props != null) return columnHandle < props.Count;
 			}
 			return false;

@@ -190,7 +190,7 @@ namespace DevExpress.XtraTreeList.Nodes {
 		/// <returns>The cell’s value.</returns>
 		public virtual object GetValue(object columnID) {
 			// Values are looked up by Id. After SetId, reads and writes go to the new id.
-			return (TreeList.Data as ITreeListData).GetValue(Id, columnID);
+			return TreeList.Data.GetValue(Id, columnID);
 		}
 		/// <summary>
 		/// Sets a cell value for this node.
@@ -206,7 +206,7 @@ namespace DevExpress.XtraTreeList.Nodes {
 		/// <param name="columnID">The column ID whose cell text must be retrieved.</param>
 		/// <returns>The text associated with the cell.</returns>
 		public virtual string GetDisplayText(object columnID) {
-			return (TreeList.Data as ITreeListData).GetDisplayText(Id, columnID, this);
+			return TreeList.Data.GetDisplayText(Id, columnID, this);
 		}
 		/// <summary>
 		/// Retrieves a copy of the node.
@@ -235,7 +235,7 @@ namespace DevExpress.XtraTreeList.Nodes {
 		}
 		internal object NodeItems {
 			get { 
-				return (TreeList.Data as ITreeListData).GetValues(Id); 
+				return TreeList.Data.GetValues(Id); 
 			}
 			set { 
 				TreeList.Data.SetValues(Id, value); 

@@ -36,9 +36,9 @@ namespace DevExpress.XtraTreeList.Painter {
 		/// object args never keep it.
 		/// </summary>
 		public virtual void DrawColumn(CustomDrawColumnHeaderEventArgs e) {
-			((GraphicsInfoArgs)e.ObjectArgs).Cache = e.Cache;
+			e.ObjectArgs.Cache = e.Cache;
 			e.Painter.DrawObject(e.ObjectArgs);
-			((GraphicsInfoArgs)e.ObjectArgs).Cache = null;
+			e.ObjectArgs.Cache = null;
 		}
 
 		public virtual void DrawNodePreview(CustomDrawNodePreviewEventArgs e) {
