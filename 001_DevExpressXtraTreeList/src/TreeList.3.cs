@@ -516,8 +516,7 @@ namespace DevExpress.XtraTreeList {
 		/// <param name="index">The node's absolute visible index.</param>
 		public TreeListNode GetNodeByVisibleIndex(int index) {
 			int count = 0;
-			TreeListNode res = LocateNode(Nodes, ref count, index);
-			return res;
+			return LocateNode(Nodes, ref count, index);
 		}
 
 		/// <summary>

@@ -105,8 +105,7 @@ namespace DevExpress.XtraTreeList {
 			DoSort(Nodes);   
 		}
 		public TreeListHitInfo GetHitInfo(Point pt) {
-			TreeListHitTest ht = handler.GetHitTest(pt);
-			return new TreeListHitInfo(ht);
+			return new TreeListHitInfo(handler.GetHitTest(pt));
 		}
 		internal void InvalidateDragArrow() {
 			// Covers the strip right of the indicator, as wide as a drag image, over the full rows

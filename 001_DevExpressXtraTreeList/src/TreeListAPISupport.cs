@@ -132,8 +132,7 @@ namespace DevExpress.XtraTreeList {
 			if(id != Data.Position) {
 				if(FocusedNode != null && FocusedNode.Id == deletingNodeID)
 					return;
-				TreeListNode node = FindNodeByID(Data.Position);
-				FocusedNode = node;
+				FocusedNode = FindNodeByID(Data.Position);
 			}
 			handler.OnPositionChanged();
 		}
@@ -612,8 +611,7 @@ namespace DevExpress.XtraTreeList {
 		/// Supports the treelist control infrustructure and is not intented to be used directly from your code.
 		/// </summary>
 		protected virtual object XtraCreateColumnsItem(XtraItemEventArgs e) {
-			TreeListColumn column = Columns.Add();
-			return column;
+			return Columns.Add();
 		}
 		/// <summary>
 		/// Supports the treelist control infrustructure and is not intented to be used directly from your code.
@@ -666,8 +664,7 @@ namespace DevExpress.XtraTreeList {
 		/// </summary>
 		internal int GetColumnMinWidth(TreeListColumn column) {
 			int minWidth = 20;
-			int res = minWidth + GetColumnIndent(column);
-			return res;
+			return minWidth + GetColumnIndent(column);
 		}		
 		/// <summary>
 		/// Obtains the TreeListColumn's index within the collection of columns.

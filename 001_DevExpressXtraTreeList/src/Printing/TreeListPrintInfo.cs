@@ -57,8 +57,7 @@ namespace DevExpress.XtraTreeList.Printing {
 			if(s == null) return 0;
 			// Measures a sample with an ascender and a descender so the full line height is
 			// counted; a missing style gives 0.
-			int h = Convert.ToInt32(s.CalcTextSize(g, "Wg", 0).Height);
-			return h;
+			return Convert.ToInt32(s.CalcTextSize(g, "Wg", 0).Height);
 		}
 	}
 }
