@@ -66,7 +66,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 		void Render(HtmlRenderingContext hrc)
 		{
 			StringBuilder rb = hrc.Html;
-			string tmp = "\r\n<SELECT id={0} size=2 {2} style=\"{1}; {3}\">";
+			string selectTemplate = "\r\n<SELECT id={0} size=2 {2} style=\"{1}; {3}\">";
 
 			object[] args = new object[]
 				{
@@ -77,7 +77,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 				};
 			// The text has already been formatted once, so any brace in the styles is read again
 			// as a format item by AppendFormat and can throw.
-			rb.AppendFormat(string.Format(tmp, args));
+			rb.AppendFormat(string.Format(selectTemplate, args));
 			foreach (SelectObject item in Options)
 			{
 				// Option text is HTML-encoded and the formatted result is appended as is.
@@ -111,44 +111,44 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
 			// Converts the page-space rectangle into device pixels, so the sunken border and
 			// scrollbar can be drawn with the transform reset.
-			DualRectangle rectmuot = DrawingFunctions.TransformRectangle(CoordinateSpace.Device, CoordinateSpace.World, rect, gfx);
+			DualRectangle deviceRect = DrawingFunctions.TransformRectangle(CoordinateSpace.Device, CoordinateSpace.World, rect, gfx);
 
-			Rectangle editrect = rectmuot;
+			Rectangle borderRect = deviceRect;
 			// Widening by one pixel makes the 3D border cover the right and bottom edge that
 			// FillRectangle also reaches.
-			editrect.Width++;
-			editrect.Height++;
+			borderRect.Width++;
+			borderRect.Height++;
 
 			GraphicsState oldState = gfx.Save();
 			gfx.PageUnit = GraphicsUnit.Pixel;
 			gfx.ResetTransform();
 
 			// This fill runs after ResetTransform, so it uses the device-pixel rectangle.
-			gfx.FillRectangle(this.FillBrush, rectmuot);
+			gfx.FillRectangle(this.FillBrush, deviceRect);
 
-			ControlPaint.DrawBorder3D(gfx, editrect, Border3DStyle.Sunken);
+			ControlPaint.DrawBorder3D(gfx, borderRect, Border3DStyle.Sunken);
 
 			// draw scrollbar
-			DualSize dob3ds = SystemInformation.Border3DSize;
+			DualSize deviceBorder3DSize = SystemInformation.Border3DSize;
 			int scrollbarWidth = SystemInformation.VerticalScrollBarWidth;
 			// Scrollbar sits inside the right border. Example: a 100x60 box with a 2x2 border and
 			// a 17-pixel bar gives X=81, Y=2, height 56.
-			DualRectangle drs = new DualRectangle(
-				editrect.X+editrect.Width-dob3ds.Width-scrollbarWidth,
-				editrect.Y+dob3ds.Height,
+			DualRectangle scrollbarRect = new DualRectangle(
+				borderRect.X+borderRect.Width-deviceBorder3DSize.Width-scrollbarWidth,
+				borderRect.Y+deviceBorder3DSize.Height,
 				scrollbarWidth, 
-				editrect.Height-2*dob3ds.Height
+				borderRect.Height-2*deviceBorder3DSize.Height
 				);
 
-			gfx.FillRectangle(ListBox._ScrollbarBrush, drs);
+			gfx.FillRectangle(ListBox._ScrollbarBrush, scrollbarRect);
 
 			// Scroll buttons are square, each as tall as the bar is wide, at the top and bottom of
 			// the track.
-			DualRectangle ub = new DualRectangle(drs.X, drs.Y, drs.Width, drs.Width);
-			ControlPaint.DrawScrollButton(gfx, ub, ScrollButton.Up, ButtonState.Normal);
+			DualRectangle upButtonRect = new DualRectangle(scrollbarRect.X, scrollbarRect.Y, scrollbarRect.Width, scrollbarRect.Width);
+			ControlPaint.DrawScrollButton(gfx, upButtonRect, ScrollButton.Up, ButtonState.Normal);
 
-			DualRectangle db = new DualRectangle(drs.X, drs.Bottom-drs.Width, drs.Width, drs.Width);
-			ControlPaint.DrawScrollButton(gfx, db, ScrollButton.Down, ButtonState.Normal);
+			DualRectangle downButtonRect = new DualRectangle(scrollbarRect.X, scrollbarRect.Bottom-scrollbarRect.Width, scrollbarRect.Width, scrollbarRect.Width);
+			ControlPaint.DrawScrollButton(gfx, downButtonRect, ScrollButton.Down, ButtonState.Normal);
 
 
 			// Restore before drawing text so the text is placed in page units, like rect.
@@ -160,19 +160,19 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
 			DualSize charHeight = DrawingFunctions.MeasureString(gfx, "a", Font, 1);
 
-			DualSize editdob3ds = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, 
+			DualSize pageBorder3DSize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, 
 				SystemInformation.Border3DSize, gfx
 				);
 			
-			DualRectangle textPosition = DrawingFunctions.TransformRectangle(CoordinateSpace.World, CoordinateSpace.Device,
-				drs, gfx);
+			DualRectangle pageScrollbarRect = DrawingFunctions.TransformRectangle(CoordinateSpace.World, CoordinateSpace.Device,
+				scrollbarRect, gfx);
 
 			// Each row is one line high and as wide as the box less both borders and the
 			// scrollbar, with all three converted back to page units.
-			RectangleF recttext = new RectangleF(
-				rect.X + editdob3ds.Width,
-				rect.Y + editdob3ds.Height,
-				rect.Width - 2f*editdob3ds.Width - textPosition.Width,
+			RectangleF rowRect = new RectangleF(
+				rect.X + pageBorder3DSize.Width,
+				rect.Y + pageBorder3DSize.Height,
+				rect.Width - 2f*pageBorder3DSize.Width - pageScrollbarRect.Width,
 				charHeight.Height
 				);
 
@@ -180,7 +180,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 			IEnumerator iter = Options.GetEnumerator();
 			// Stops at the first row that would pass the bottom edge, so options that do not fit
 			// are simply not drawn.
-			while(recttext.Bottom <= rect.Bottom && iter.MoveNext())
+			while(rowRect.Bottom <= rect.Bottom && iter.MoveNext())
 			{
 				SelectObject so = (SelectObject) iter.Current;
 
@@ -189,14 +189,14 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 					Brush selectColor = SystemBrushes.Highlight;
 					Brush textColor = SystemBrushes.HighlightText;
 
-					gfx.FillRectangle(selectColor, recttext);
-					DrawingFunctions.DrawString(gfx, so.TextValue, this.Font, textColor, recttext, null);
+					gfx.FillRectangle(selectColor, rowRect);
+					DrawingFunctions.DrawString(gfx, so.TextValue, this.Font, textColor, rowRect, null);
 
 				}
 				else
-					DrawingFunctions.DrawString(gfx, so.TextValue, this.Font, textBrush, recttext, null);
+					DrawingFunctions.DrawString(gfx, so.TextValue, this.Font, textBrush, rowRect, null);
 
-				recttext.Y += charHeight.Height;
+				rowRect.Y += charHeight.Height;
 			}
 
 			textBrush.Dispose();
