@@ -112,12 +112,12 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         {
             // The selection box rectangle is converted to device pixels, because the checkbox
             // glyph is drawn with the page transform reset.
-            DualRectangle logicalRect = DrawingFunctions.TransformRectangle(
+            DualRectangle deviceRect = DrawingFunctions.TransformRectangle(
                 CoordinateSpace.Device,
                 CoordinateSpace.World,
                 GetSelectionBoxRectangle(gfx),
                 gfx);
-            Rectangle bounds = logicalRect;
+            Rectangle bounds = deviceRect;
             // The fill is drawn in world coordinates before the transform is reset.
             gfx.FillRectangle(FillBrush, rect);
             GraphicsState oldState = gfx.Save();
@@ -443,14 +443,14 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
             gfx.FillRectangle(Brushes.White, rect);
 
-            DualRectangle logicalRect = DrawingFunctions.TransformRectangle(
+            DualRectangle deviceRect = DrawingFunctions.TransformRectangle(
                 CoordinateSpace.Device,
                 CoordinateSpace.World,
                 rect,
                 gfx);
             // The size is grown by one pixel so the sunken border's right and bottom edges fall
             // inside the box.
-            Rectangle comboBoxBounds = logicalRect;
+            Rectangle comboBoxBounds = deviceRect;
             // Grow the physical bounds by one unit to make room for the controls
             comboBoxBounds.Width += 1;
             comboBoxBounds.Height += 1;
@@ -459,7 +459,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             GraphicsState oldState  = gfx.Save();
             gfx.PageUnit = GraphicsUnit.Display;
             gfx.ResetTransform();
-            gfx.FillRectangle(FillBrush,logicalRect);
+            gfx.FillRectangle(FillBrush,deviceRect);
 
             // Border
             ControlPaint.DrawBorder3D(gfx, comboBoxBounds, Border3DStyle.Sunken);
@@ -480,23 +480,23 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             // Draw a labeled selected item if there is one
             if(selection != null)
             {
-                DualRectangle logicalThumbRect = new DualRectangle(
+                DualRectangle deviceLabelRect = new DualRectangle(
                     comboBoxBounds.X, comboBoxBounds.Y, 
                     comboBoxBounds.Width - thumbWidth, comboBoxBounds.Height);
-                DualRectangle physicalThumbRect = 
+                DualRectangle labelRect = 
                     DrawingFunctions.TransformRectangle(
                     CoordinateSpace.World, CoordinateSpace.Device,
-                    logicalThumbRect,
+                    deviceLabelRect,
                     gfx);
                 // Set its height to that of the containing box's font's height
-                physicalThumbRect.Height = ((DualSize)DrawingFunctions.MeasureString(gfx, "a", this.Font, 1)).Height;
+                labelRect.Height = ((DualSize)DrawingFunctions.MeasureString(gfx, "a", this.Font, 1)).Height;
                 StringFormat labelStringFormat = new StringFormat();
                 // Text that is too long is cut at a character boundary.
                 labelStringFormat.Trimming = StringTrimming.Character;
                 DrawingFunctions.DrawString(gfx, selection.TextValue,
                     this.Font,
                     ForeBrush,
-                    physicalThumbRect,
+                    labelRect,
                     labelStringFormat);
             }
 
@@ -710,8 +710,8 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         /// This single dialog is shared by every ImageBox. GetEditor reattaches the FileOk handler
         /// each time it is called.
         /// </summary>
-        private static  OpenFileDialog _SaveDialog = new OpenFileDialog();
-        private static ImageBox _SaveDialogOwner = null;
+        private static  OpenFileDialog _OpenDialog = new OpenFileDialog();
+        private static ImageBox _OpenDialogOwner = null;
         private IDiagramEditor	_DiagramEditor;
         private Image _DisplayedImage = null;
         private string _ImageFileExtension = "";
@@ -852,15 +852,15 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             // under a reset transform, then the state is restored so later drawing is unaffected.
             if(_DisplayedImage == null)
             {
-                DualRectangle logicalRect = DrawingFunctions.TransformRectangle(
+                DualRectangle deviceRect = DrawingFunctions.TransformRectangle(
                     CoordinateSpace.Device,
                     CoordinateSpace.World,
                     rect, gfx);
                 GraphicsState oldState = gfx.Save();
                 gfx.PageUnit = GraphicsUnit.Pixel;
                 gfx.ResetTransform();
-                gfx.DrawRectangle(Pens.Gray, logicalRect);
-                gfx.FillRectangle(Brushes.Gray, logicalRect);
+                gfx.DrawRectangle(Pens.Gray, deviceRect);
+                gfx.FillRectangle(Brushes.Gray, deviceRect);
                 gfx.Restore(oldState);
             }
             else
@@ -905,13 +905,13 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 			// always modal, handle this inside the dialog
 			mode = EditMode.ModalDialog;
 
-			_SaveDialog.Filter = "GIF and JPEG (*.gif,*.jpg)|*.gif;*.jpg|Bitmap (.bmp)|*.bmp|Windows Metafile (*.wmf)|*.wmf|XBM (*.xbm)|*.xbm|ART (*.art)|*.art|All files (*.*)|*.*";
-            if(_SaveDialogOwner != null)
-                _SaveDialog.FileOk -= new System.ComponentModel.CancelEventHandler(_SaveDialogOwner.Editor_FileOk);
-            _SaveDialogOwner = this;
-            _SaveDialog.FileOk += new System.ComponentModel.CancelEventHandler(this.Editor_FileOk);
+			_OpenDialog.Filter = "GIF and JPEG (*.gif,*.jpg)|*.gif;*.jpg|Bitmap (.bmp)|*.bmp|Windows Metafile (*.wmf)|*.wmf|XBM (*.xbm)|*.xbm|ART (*.art)|*.art|All files (*.*)|*.*";
+            if(_OpenDialogOwner != null)
+                _OpenDialog.FileOk -= new System.ComponentModel.CancelEventHandler(_OpenDialogOwner.Editor_FileOk);
+            _OpenDialogOwner = this;
+            _OpenDialog.FileOk += new System.ComponentModel.CancelEventHandler(this.Editor_FileOk);
 			
-			return _SaveDialog;
+			return _OpenDialog;
 		}
 
         /// <summary>
@@ -920,7 +920,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         /// </summary>
         private void Editor_FileOk(object sender, CancelEventArgs e)
         {
-            OpenFileDialog open = _SaveDialog;
+            OpenFileDialog open = _OpenDialog;
             Image newImage = null;
             bool autoResize = false;
             string extension = "";
