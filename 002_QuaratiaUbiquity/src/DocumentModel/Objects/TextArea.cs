@@ -31,10 +31,10 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 		{
 			// The text area is made narrower by the system scrollbar width so that text does not
 			// run under the drawn scrollbar.
-			DualSize 			scrollSize		= new DualSize( SystemInformation.VerticalScrollBarWidth, 0 ) ;
-			DualSize 			sclDev			= DrawingFunctions.TransformSize( CoordinateSpace.World, CoordinateSpace.Device, scrollSize, gfx );
+			DualSize 			deviceScrollbarSize	= new DualSize( SystemInformation.VerticalScrollBarWidth, 0 ) ;
+			DualSize 			worldScrollbarSize	= DrawingFunctions.TransformSize( CoordinateSpace.World, CoordinateSpace.Device, deviceScrollbarSize, gfx );
 			DualRectangle		rect			= Rectangle;
-			rect.Width							-= sclDev.Width;
+			rect.Width							-= worldScrollbarSize.Width;
 			return rect;
 		}
 

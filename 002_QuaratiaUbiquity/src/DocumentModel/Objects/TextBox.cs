@@ -28,15 +28,15 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
 		public override DualRectangle GetTextEditorRectangle( Graphics gfx )
 		{
-			// Insets the editor by two world units on each side so it sits inside the sunken 3D
+			// Insets the editor by two device pixels on each side so it sits inside the sunken 3D
 			// border.
-			DualSize 			borderSize		= new DualSize( 2, 2 ) ;
-			DualSize 			brdDev			= DrawingFunctions.TransformSize( CoordinateSpace.World, CoordinateSpace.Device, borderSize, gfx );
+			DualSize 			deviceBorderSize	= new DualSize( 2, 2 ) ;
+			DualSize 			worldBorderSize	= DrawingFunctions.TransformSize( CoordinateSpace.World, CoordinateSpace.Device, deviceBorderSize, gfx );
 			DualRectangle		rect			= base.GetTextEditorRectangle( gfx );
-			rect.X								+= brdDev.Width ;
-			rect.Y								+= brdDev.Height;
-			rect.Width							-= 2 * brdDev.Width;
-			rect.Height							-= 2 * brdDev.Height;
+			rect.X								+= worldBorderSize.Width ;
+			rect.Y								+= worldBorderSize.Height;
+			rect.Width							-= 2 * worldBorderSize.Width;
+			rect.Height							-= 2 * worldBorderSize.Height;
 			return rect;
 		}
 		public override void Render( DiagramRenderingContext ctx )
