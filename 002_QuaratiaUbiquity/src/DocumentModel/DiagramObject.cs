@@ -839,12 +839,12 @@ namespace Quaratia.Ubiquity.DocumentModel
 
             foreach (ResizeBox rb in rBoxes)
             {
-                DualRectangle wRect = (DualRectangle)rbRectTable[rb];
+                DualRectangle deviceBoxRect = (DualRectangle)rbRectTable[rb];
                 // Boxes the user may drag and boxes fixed in place are filled with different
                 // brushes.
                 Brush drawBrush = (rb.AllowUserMove) ? _AllowMoveDragRectangleBrush : _NoMoveDragRectangleBrush;
-                gfx.FillRectangle(drawBrush, (RectangleF)wRect);
-                gfx.DrawRectangle(_HairlinePen, wRect.X, wRect.Y, wRect.Width, wRect.Height);
+                gfx.FillRectangle(drawBrush, (RectangleF)deviceBoxRect);
+                gfx.DrawRectangle(_HairlinePen, deviceBoxRect.X, deviceBoxRect.Y, deviceBoxRect.Width, deviceBoxRect.Height);
             }
 
             gfx.Restore(state);
