@@ -95,8 +95,8 @@ namespace Quaratia.Ubiquity
 			gfx.ResetTransform();
 			gfx.PageUnit = GraphicsUnit.Inch;
 			gfx.PageScale = 1.0f ;
-			RectangleF rectTwips = (RectangleF)DrawingFunctions.TransformRectangle( CoordinateSpace.World,CoordinateSpace.Device, rectPixels, gfx );
-			RECT realRect = GetTwipRect( rectTwips );
+			RectangleF rectInches = (RectangleF)DrawingFunctions.TransformRectangle( CoordinateSpace.World,CoordinateSpace.Device, rectPixels, gfx );
+			RECT twipRect = GetTwipRect( rectInches );
 			
 			
 			RECT outerRect = GetTwipRect( gfx.ClipBounds);
@@ -105,7 +105,7 @@ namespace Quaratia.Ubiquity
 			fRange.chrg =  chrg;
 			fRange.hdc = System.IntPtr.Zero;
 			fRange.hdcTarget = System.IntPtr.Zero;
-			fRange.rc = realRect;
+			fRange.rc = twipRect;
 			fRange.rcPage = outerRect;
 			gfx.Restore( gfxState);
 			return fRange;
