@@ -408,10 +408,10 @@ namespace Quaratia.Ubiquity.DocumentModel.Edit
 		private Hashtable CopyObjectsToGroupId()
 		{
 			Hashtable copy = new Hashtable();
-			foreach(object groupIdObject in Diagram.ObjectsToGroupId.Keys)
+			foreach(object groupedObject in Diagram.ObjectsToGroupId.Keys)
 			{
-				ArrayList list = Diagram.ObjectsToGroupId[groupIdObject] as ArrayList;
-				copy.Add(groupIdObject, list.Clone());
+				ArrayList list = Diagram.ObjectsToGroupId[groupedObject] as ArrayList;
+				copy.Add(groupedObject, list.Clone());
 			}
 			return copy;
 		}
@@ -419,10 +419,10 @@ namespace Quaratia.Ubiquity.DocumentModel.Edit
 		private Hashtable CopyGroupIdToObjects()
 		{
 			Hashtable copy = new Hashtable();
-			foreach(object groupIdStr in Diagram.GroupIdToObjects.Keys)
+			foreach(object groupId in Diagram.GroupIdToObjects.Keys)
 			{
-				DiagramObjectCollection collection = Diagram.GroupIdToObjects[groupIdStr] as DiagramObjectCollection;
-				copy.Add(groupIdStr, collection.Clone());
+				DiagramObjectCollection collection = Diagram.GroupIdToObjects[groupId] as DiagramObjectCollection;
+				copy.Add(groupId, collection.Clone());
 			}
 			return copy;
 		}
