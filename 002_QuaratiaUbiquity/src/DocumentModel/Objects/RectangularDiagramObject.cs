@@ -119,9 +119,9 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         /// commits with Resize. Example: size 100x50 set to 120x40 moves the box by (20, -10).
         /// </summary>
         public virtual void SetSize(DualSize s) {
-            DualSize dif = (DualSize)Size;
+            DualSize currentSize = (DualSize)Size;
             ResizeBox endBox = ResizeBoxes[ResizeBoxPosition.BottomRight];
-            endBox.MoveBox((SizeF)(new DualSize(s.Width - dif.Width,s.Height - dif.Height)),ResizeBoxMovementFreedom.UpDown | ResizeBoxMovementFreedom.LeftRight);
+            endBox.MoveBox((SizeF)(new DualSize(s.Width - currentSize.Width,s.Height - currentSize.Height)),ResizeBoxMovementFreedom.UpDown | ResizeBoxMovementFreedom.LeftRight);
             Resize();
        }
 
