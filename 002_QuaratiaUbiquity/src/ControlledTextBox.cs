@@ -33,7 +33,7 @@ namespace Quaratia.Ubiquity
 		{
 		}
 
-		private static System.Windows.Forms.HorizontalAlignment GetStringAlignment( StringAlignment s ){
+		private static System.Windows.Forms.HorizontalAlignment GetHorizontalAlignment( StringAlignment s ){
 			switch( s ){
 			
 				case StringAlignment.Near:
