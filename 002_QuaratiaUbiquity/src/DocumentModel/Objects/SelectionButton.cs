@@ -185,12 +185,12 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             Graphics gfx = p.CreateGraphics();
             gfx.PageUnit = GraphicsUnit.Inch; 
            
-            DualSize selRect = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, _SELECTION_BUTTON_SIZE, gfx);
+            DualSize selectionBoxSize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, _SELECTION_BUTTON_SIZE, gfx);
 
             DualSize requiredSize = base.GetAutoSize(width);
             // The height is at least the selection box's height, so a single short line still fits
             // the box.
-            requiredSize.Height = Math.Max(selRect.Height, requiredSize.Height);
+            requiredSize.Height = Math.Max(selectionBoxSize.Height, requiredSize.Height);
             gfx.Dispose();
             return requiredSize;
         }
