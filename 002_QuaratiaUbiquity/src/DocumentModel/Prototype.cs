@@ -373,10 +373,10 @@ namespace Quaratia.Ubiquity.DocumentModel
 					}
 					else if(typeof(RichTextPanel).IsInstanceOfType(dObj) && hrc.RichTextAsImage)
 					{
-						RichTextPanel rtb = (RichTextPanel) dObj;
+						RichTextPanel richTextPanel = (RichTextPanel) dObj;
 						
 						// Create a temporary diagram
-						Diagram chunkDiagram = new Diagram(false, ContainingDocument, new DiagramObjectCollection((DiagramObject) rtb));
+						Diagram chunkDiagram = new Diagram(false, ContainingDocument, new DiagramObjectCollection((DiagramObject) richTextPanel));
 						Image img = chunkDiagram.RenderBitmap(true, false);
 						try
 						{
