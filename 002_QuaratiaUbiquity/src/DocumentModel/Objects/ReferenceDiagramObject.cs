@@ -111,16 +111,16 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 		public static void UpdateSizes(Reference rf)
 		{
 			// Throws if rf has no Diagram.
-			DualRectangle navelDr = (DualRectangle)rf.Diagram.DiagramObjects.BoundingRectangle;
+			DualRectangle referenceBounds = (DualRectangle)rf.Diagram.DiagramObjects.BoundingRectangle;
 			System.Collections.ArrayList al = GetReferenceDiagramObjectList(rf);
 
 			foreach(ReferenceDiagramObject rdo in al)
 			{
-				ResizeBox brr = rdo.ResizeBoxes[ResizeBoxPosition.BottomRight];
+				ResizeBox bottomRightBox = rdo.ResizeBoxes[ResizeBoxPosition.BottomRight];
 				// The bottom-right box is moved so the object's size equals the referenced
 				// diagram's bounding size, taking the box's own offset into account.
-				DualSize newSize = navelDr.Size - brr.Offset;
-				brr.MoveBox(newSize, ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
+				DualSize newSize = referenceBounds.Size - bottomRightBox.Offset;
+				bottomRightBox.MoveBox(newSize, ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
 				rdo.Resize();
 			}
 		}
@@ -181,27 +181,27 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
 		public override DiagramObject Copy(PersistableDocument newDoc)
 		{
-			ReferenceDiagramObject rdocl = (ReferenceDiagramObject)base.Copy(newDoc);
+			ReferenceDiagramObject copy = (ReferenceDiagramObject)base.Copy(newDoc);
 
-			DesignDocument ddocl = (DesignDocument)newDoc;
+			DesignDocument designDoc = (DesignDocument)newDoc;
 
 			// If the target document lacks this reference, a copy is added to its library.
 			// Example: when the name "Header" is already taken, the copy gets a unique name from
 			// the pattern "Header {0}".
-			if(!ddocl.ContainsReference(this._ContainedReference))
+			if(!designDoc.ContainsReference(this._ContainedReference))
 			{
-				ReferenceLibraryElement rlebrl = new ReferenceLibraryElement(newDoc);
-				ddocl.ReferenceLibrary.AddElement(rlebrl);
-				rlebrl.ContainedReference = (Reference)this.ContainedReference.Copy(newDoc);
-				if(ddocl.ReferenceLibrary.HasLibraryElement(rlebrl.ContainedReference.Name))
-					rlebrl.ContainedReference.Name = ddocl.ReferenceLibrary.GetUniqueUnusedName(rlebrl.ContainedReference.Name+" {0}");
-				rlebrl.Name = rlebrl.ContainedReference.Name;
+				ReferenceLibraryElement libraryElement = new ReferenceLibraryElement(newDoc);
+				designDoc.ReferenceLibrary.AddElement(libraryElement);
+				libraryElement.ContainedReference = (Reference)this.ContainedReference.Copy(newDoc);
+				if(designDoc.ReferenceLibrary.HasLibraryElement(libraryElement.ContainedReference.Name))
+					libraryElement.ContainedReference.Name = designDoc.ReferenceLibrary.GetUniqueUnusedName(libraryElement.ContainedReference.Name+" {0}");
+				libraryElement.Name = libraryElement.ContainedReference.Name;
 			}
 			// Finds the reference by identifier in the target document, so the copy points at that
 			// document's reference, not at the source one.
-			rdocl.SetContainedReference(ddocl.GetReference(this.ContainedReference.ReferenceIdentifier));
+			copy.SetContainedReference(designDoc.GetReference(this.ContainedReference.ReferenceIdentifier));
 			
-			return rdocl;
+			return copy;
 		}
 
 		/// <summary>
@@ -263,9 +263,9 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 		void Render(DiagramRenderingContext ctx, DualRectangle rect)
 		{
 			System.Drawing.Graphics gfx = (Graphics)ctx.Context;
-			DualRectangle reference_bb = (DualRectangle)this.ContainedReference.Diagram.DiagramObjects.BoundingRectangle;
+			DualRectangle referenceBounds = (DualRectangle)this.ContainedReference.Diagram.DiagramObjects.BoundingRectangle;
 			
-			GraphicsState navel1 = gfx.Save();
+			GraphicsState savedState = gfx.Save();
 
 			DualSize onePixelInPageCoords = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device,
 				new DualSize(1,1), gfx
@@ -273,15 +273,13 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
 			// Clip is one device pixel larger in each direction, so the right and bottom edge
 			// lines of nested objects are not cut off.
-			DualRectangle drForClip = new DualRectangle(rect.Location, rect.Size + onePixelInPageCoords);
-
 			gfx.SetClip(new DualRectangle(rect.Location, rect.Size + onePixelInPageCoords));
 
 			// Shifts the nested diagram so its bounding box's top-left corner lands on this
 			// object's location.
 			gfx.TranslateTransform(
-				rect.X-reference_bb.X, 
-				rect.Y-reference_bb.Y
+				rect.X-referenceBounds.X, 
+				rect.Y-referenceBounds.Y
 				);
 
 			bool showFootnotes = _ContainedReference.Diagram.ShowFootnotes;
@@ -291,21 +289,21 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 			_ContainedReference.Diagram.Render(ctx);
 			_ContainedReference.Diagram.ShowFootnotes = showFootnotes;
 
-			gfx.Restore(navel1);
+			gfx.Restore(savedState);
 
 			if(ctx.MaskReferenceObjects)
 			{
 				DualRectangle maskRect = DrawingFunctions.TransformRectangle(CoordinateSpace.Device, CoordinateSpace.World, rect, gfx);
-				navel1 = gfx.Save();
+				savedState = gfx.Save();
 				gfx.ResetTransform();
 				// The mask border is drawn in device units with a zero-width pen, so it stays one
 				// pixel wide at any zoom.
 				gfx.PageUnit = GraphicsUnit.Display;
 				gfx.PageScale = 1;
-				System.Drawing.Pen frogsnake = new Pen(_BORDER_PEN_COLOR, 0);
-				frogsnake.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot;
-				gfx.DrawRectangle(frogsnake, maskRect);	
-				gfx.Restore(navel1);
+				System.Drawing.Pen maskPen = new Pen(_BORDER_PEN_COLOR, 0);
+				maskPen.DashStyle = System.Drawing.Drawing2D.DashStyle.Dot;
+				gfx.DrawRectangle(maskPen, maskRect);	
+				gfx.Restore(savedState);
 			}
 		}
 		#endregion rendering
