@@ -120,32 +120,32 @@ namespace Quaratia.Ubiquity.DocumentModel
 		private DualSize ConstrainMotion(DualSize offset)
 		{
 			// The opposite handle; a drag must not carry this handle past it.
-			ResizeBox boxWithWhichThisWillBeInvert = null;
+			ResizeBox oppositeBox = null;
 			switch (this.Position)
 			{
 				case ResizeBoxPosition.Bottom :
-					boxWithWhichThisWillBeInvert = this._Collection[ResizeBoxPosition.Top];
+					oppositeBox = this._Collection[ResizeBoxPosition.Top];
 					break;
 				case ResizeBoxPosition.BottomLeft :
-					boxWithWhichThisWillBeInvert = this._Collection[ResizeBoxPosition.TopRight];
+					oppositeBox = this._Collection[ResizeBoxPosition.TopRight];
 					break;
 				case ResizeBoxPosition.BottomRight : 
-					boxWithWhichThisWillBeInvert = this._Collection[ResizeBoxPosition.TopLeft];
+					oppositeBox = this._Collection[ResizeBoxPosition.TopLeft];
 					break;
 				case ResizeBoxPosition.Left :
-					boxWithWhichThisWillBeInvert = this._Collection[ResizeBoxPosition.Right];
+					oppositeBox = this._Collection[ResizeBoxPosition.Right];
 					break;
 				case ResizeBoxPosition.Right :
-					boxWithWhichThisWillBeInvert = this._Collection[ResizeBoxPosition.Left];
+					oppositeBox = this._Collection[ResizeBoxPosition.Left];
 					break;
 				case ResizeBoxPosition.Top :
-					boxWithWhichThisWillBeInvert = this._Collection[ResizeBoxPosition.Bottom];
+					oppositeBox = this._Collection[ResizeBoxPosition.Bottom];
 					break;
 				case ResizeBoxPosition.TopLeft :
-					boxWithWhichThisWillBeInvert = this._Collection[ResizeBoxPosition.BottomRight];
+					oppositeBox = this._Collection[ResizeBoxPosition.BottomRight];
 					break;
 				case ResizeBoxPosition.TopRight :
-					boxWithWhichThisWillBeInvert = this._Collection[ResizeBoxPosition.BottomLeft];
+					oppositeBox = this._Collection[ResizeBoxPosition.BottomLeft];
 					break;
 				case ResizeBoxPosition.Free :
 					return offset;
@@ -153,8 +153,8 @@ namespace Quaratia.Ubiquity.DocumentModel
 
 			// A product below zero means the drag would cross the opposite handle on that axis.
 			DualSize inversionPoint = this.Offset + offset;
-			DualSize offsetFromInversion = inversionPoint - boxWithWhichThisWillBeInvert.Offset;
-			DualSize currentOffsetFromInversion = this.Offset - boxWithWhichThisWillBeInvert.Offset;
+			DualSize offsetFromInversion = inversionPoint - oppositeBox.Offset;
+			DualSize currentOffsetFromInversion = this.Offset - oppositeBox.Offset;
 			
 			if(offsetFromInversion.Width * currentOffsetFromInversion.Width < 0)
 			{
