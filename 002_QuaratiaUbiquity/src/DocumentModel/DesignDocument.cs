@@ -71,12 +71,12 @@ namespace Quaratia.Ubiquity.DocumentModel
 
 			// Every new document starts with a blank template in its library, built in this
 			// constructor.
-			TemplateLibraryElement retle = new TemplateLibraryElement(this);
-			retle.Name = "Blank Template";
-			retle.IsBlank = true;
-			retle.ContainedTemplate = new Template(this);
+			TemplateLibraryElement blankTemplateElement = new TemplateLibraryElement(this);
+			blankTemplateElement.Name = "Blank Template";
+			blankTemplateElement.IsBlank = true;
+			blankTemplateElement.ContainedTemplate = new Template(this);
 
-			TemplateLibrary.AddElement(retle);
+			TemplateLibrary.AddElement(blankTemplateElement);
 		}
 
 		public String GetUniqueUnusedName(String format, Hashtable ht)

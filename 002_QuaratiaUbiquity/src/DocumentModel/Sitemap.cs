@@ -15,7 +15,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 		private Tree _Tree;
 		private Hashtable _NodeTable = new Hashtable(); // node => Page
 
-		#region Truffles
+		#region Constructors
 
 		public Sitemap(PersistableDocument doc) : base(doc)
 		{

@@ -81,11 +81,11 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         private void Render(Graphics gfx, RectangleF rect)
         {
             DualRectangle deviceRectangle = DrawingFunctions.TransformRectangle(CoordinateSpace.Device, CoordinateSpace.World, rect, gfx);
-            Rectangle deviceRectangle2 = (Rectangle)deviceRectangle;
+            Rectangle buttonRect = (Rectangle)deviceRectangle;
             // Width and height are grown by one pixel so the drawn button border covers the full
             // converted rectangle.
-            deviceRectangle2.Width++;
-            deviceRectangle2.Height++;
+            buttonRect.Width++;
+            buttonRect.Height++;
 
             // The transform, page unit and page scale are reset so that DrawButton works in raw
             // device pixels, and the graphics state is saved first so they can be put back
@@ -94,7 +94,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             gfx.ResetTransform();
             gfx.PageUnit = GraphicsUnit.Display;
             gfx.PageScale = 1;
-            ControlPaint.DrawButton(gfx, deviceRectangle2, ButtonState.Normal);
+            ControlPaint.DrawButton(gfx, buttonRect, ButtonState.Normal);
             gfx.Restore(gs);
         }
 

@@ -60,7 +60,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
             StringBuilder rb = hrc.Html;
             // {4} puts the label before the input when aligned Far and {5} puts it after when
             // aligned Near; with Center neither is emitted.
-            string tmp = "\r\n<DIV id={0} style=\"{1}; {2}\">\r\n{4}<INPUT type=radio value=radio name=\"{0}\" {3} style=\"vertical-align:middle\">{5}\r\n</DIV>\r\n";
+            string radioTemplate = "\r\n<DIV id={0} style=\"{1}; {2}\">\r\n{4}<INPUT type=radio value=radio name=\"{0}\" {3} style=\"vertical-align:middle\">{5}\r\n</DIV>\r\n";
 
             object[] args = new object[]
                 {
@@ -71,7 +71,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
                     this.HorizontalAlignment == StringAlignment.Far ? TextAsHtml : "",
                     this.HorizontalAlignment == StringAlignment.Near ? TextAsHtml : ""
                 };
-            rb.AppendFormat(string.Format(tmp, args));
+            rb.AppendFormat(string.Format(radioTemplate, args));
 
         }
 
@@ -94,7 +94,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 		void Render(Graphics gfx, RectangleF rect)
 		{
 			DualRectangle controlRect = DrawingFunctions.TransformRectangle(CoordinateSpace.Device, CoordinateSpace.World, GetSelectionBoxRectangle(gfx), gfx);
-			Rectangle controlRectR = controlRect;
+			Rectangle glyphRect = controlRect;
 
 			gfx.FillRectangle(FillBrush, rect);
 
@@ -104,7 +104,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
 			// Drawn in pixels with the transform reset, so the glyph keeps its system size at any
 			// zoom.
-			ControlPaint.DrawRadioButton(gfx, controlRectR, Selected ? ButtonState.Checked : ButtonState.Normal);
+			ControlPaint.DrawRadioButton(gfx, glyphRect, Selected ? ButtonState.Checked : ButtonState.Normal);
 
 			gfx.Restore(oldState);
 
