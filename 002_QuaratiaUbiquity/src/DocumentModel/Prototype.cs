@@ -25,7 +25,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 		private PrototypeLinkStyle _LinkStyle = PrototypeLinkStyle.DisplayMultipleTargetsOnly;
 		private bool _RichTextAsImage = false;
 
-		public Prototype(DesignDocument doc) : base((PersistableDocument) doc)
+		public Prototype(DesignDocument doc) : base(doc)
 		{
 			_Document = doc;
 		}
@@ -376,7 +376,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 						RichTextPanel richTextPanel = (RichTextPanel) dObj;
 						
 						// Create a temporary diagram
-						Diagram chunkDiagram = new Diagram(false, ContainingDocument, new DiagramObjectCollection((DiagramObject) richTextPanel));
+						Diagram chunkDiagram = new Diagram(false, ContainingDocument, new DiagramObjectCollection(richTextPanel));
 						Image img = chunkDiagram.RenderBitmap(true, false);
 						try
 						{

@@ -60,7 +60,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 
 		#endregion
 
-		public Page RootPage { get { return GetPage((Node)Tree.Children[0]); } }
+		public Page RootPage { get { return GetPage(Tree.Children[0]); } }
 		public Page GetPage(Node n) { return (Page)_NodeTable[n]; }
 		public Page GetPageByID(string id) {
 			foreach(Page p in _NodeTable.Values)

@@ -195,7 +195,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
             foreach (ResizeBox b in ResizeBoxes) {
                 // The dragged box is left alone so its own offset stays as the mouse set it.
-                if((PersistableObject)b!=(PersistableObject)box) 
+                if(b != box) 
                     SetMovementOffset(b,(RectangleF)rect);
             }
         }

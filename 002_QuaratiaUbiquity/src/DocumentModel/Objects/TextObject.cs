@@ -115,7 +115,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
                 }
 
                 foreach (ResizeBox b in ResizeBoxes) {
-                    if((PersistableObject)b!=(PersistableObject)box) 
+                    if(b != box) 
                         SetMovementOffset(b,(RectangleF)rect);
                 }
                 
