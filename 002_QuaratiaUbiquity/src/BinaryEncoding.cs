@@ -44,9 +44,7 @@ namespace Quaratia.Ubiquity
 
 			StreamReader sr = new StreamReader(buffer);
 
-			string dst = sr.ReadToEnd();
-
-			return dst;
+			return sr.ReadToEnd();
 		}
 
 		public static Stream DecodeBase64ToBinary(string data)

@@ -65,10 +65,9 @@ namespace Quaratia.Ubiquity
 
 		protected override bool ProcessCmdKey(ref System.Windows.Forms.Message msg, System.Windows.Forms.Keys keyData)
 		{
-			Keys key = keyData;
 			// Only Ctrl+V is handled here; returning true stops the default paste, and other paste
 			// keys reach the base class.
-			if (key == (Keys.Control | Keys.V))
+			if (keyData == (Keys.Control | Keys.V))
 			{
 				// intercept this to paste raw text
 				Paste(DataFormats.GetFormat(DataFormats.Text));

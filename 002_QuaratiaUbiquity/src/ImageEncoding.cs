@@ -30,9 +30,7 @@ namespace Quaratia.Ubiquity
 			
 			output.Seek(0, SeekOrigin.Begin);
 			StreamReader reader = new StreamReader(output);
-			string result = reader.ReadToEnd();
-
-            return result;
+			return reader.ReadToEnd();
 
         }
         
@@ -87,8 +85,7 @@ namespace Quaratia.Ubiquity
             XmlCDataSection data = (XmlCDataSection)node.FirstChild;
             Stream imageData = DecodeBase64ToBinary(data.Value);
             
-            Image bmp = Image.FromStream(imageData, false);
-            return bmp;
+            return Image.FromStream(imageData, false);
         }
 
 	}

@@ -622,9 +622,8 @@ namespace Quaratia.Ubiquity.DocumentModel
 
             else if (BorderWidth == 0)
             {
-                DualSize minsize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device,
+                return DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device,
                     (SizeF)new DualSize(1, 1), gfx);
-                return minsize;
             }
 
             else

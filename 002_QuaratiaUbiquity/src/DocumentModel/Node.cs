@@ -243,8 +243,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 		/// </summary>
 		private Node AddChildCopy(Node nodeToCopy)
 		{
-			Node newNode = new Node(ContainingDocument, this);
-			return newNode;
+			return new Node(ContainingDocument, this);
 		}
 		
 		public void AddChild(Node node) 
@@ -254,8 +253,7 @@ namespace Quaratia.Ubiquity.DocumentModel
 	
 		public Node InsertChild(int index)
 		{
-			Node newNode = new Node(ContainingDocument, this, index);
-			return newNode;
+			return new Node(ContainingDocument, this, index);
 		}
 
 		/// <summary>

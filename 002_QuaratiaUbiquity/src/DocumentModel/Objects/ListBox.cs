@@ -65,7 +65,6 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
 		void Render(HtmlRenderingContext hrc)
 		{
-			StringBuilder rb = hrc.Html;
 			string selectTemplate = "\r\n<SELECT id={0} size=2 {2} style=\"{1}; {3}\">";
 
 			object[] args = new object[]
@@ -77,7 +76,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 				};
 			// The text has already been formatted once, so any brace in the styles is read again
 			// as a format item by AppendFormat and can throw.
-			rb.AppendFormat(string.Format(selectTemplate, args));
+			hrc.Html.AppendFormat(string.Format(selectTemplate, args));
 			foreach (SelectObject item in Options)
 			{
 				// Option text is HTML-encoded and the formatted result is appended as is.

@@ -254,15 +254,12 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
         public override DualRectangle GetTextRectangle(Graphics gfx)
         {
-            DualRectangle result = Rectangle;
-            
-            return result;
+            return Rectangle;
         }
 
         public override DualRectangle GetTextEditorRectangle(Graphics gfx)
         {
-            DualRectangle result = GetTextRectangle(gfx);
-            return result;
+            return GetTextRectangle(gfx);
         }
 
         /// <summary>

@@ -57,7 +57,6 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
 
         private void Render(HtmlRenderingContext hrc)
         {
-            StringBuilder rb = hrc.Html;
             // {4} puts the label before the input when aligned Far and {5} puts it after when
             // aligned Near; with Center neither is emitted.
             string radioTemplate = "\r\n<DIV id={0} style=\"{1}; {2}\">\r\n{4}<INPUT type=radio value=radio name=\"{0}\" {3} style=\"vertical-align:middle\">{5}\r\n</DIV>\r\n";
@@ -71,7 +70,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
                     this.HorizontalAlignment == StringAlignment.Far ? TextAsHtml : "",
                     this.HorizontalAlignment == StringAlignment.Near ? TextAsHtml : ""
                 };
-            rb.AppendFormat(string.Format(radioTemplate, args));
+            hrc.Html.AppendFormat(string.Format(radioTemplate, args));
 
         }
 

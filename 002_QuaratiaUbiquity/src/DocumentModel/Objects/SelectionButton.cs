@@ -104,8 +104,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         {
             DualRectangle borderBounds = Rectangle;
 
-            DualSize sbSize = _SELECTION_BUTTON_SIZE;
-            DualSize ssbSize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, sbSize, gfx);            
+            DualSize ssbSize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, _SELECTION_BUTTON_SIZE, gfx);            
 
             DualSize padding = new DualSize(_PADDING, _PADDING);
             DualSize spadding = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, padding, gfx);
@@ -124,8 +123,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         {
             DualRectangle borderBounds = Rectangle;
 
-            DualSize sbSize = _SELECTION_BUTTON_SIZE;
-            DualSize ssbSize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, sbSize, gfx);            
+            DualSize ssbSize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, _SELECTION_BUTTON_SIZE, gfx);            
 
             DualSize padding = new DualSize(_PADDING, _PADDING);
             DualSize spadding = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, padding, gfx);
@@ -142,8 +140,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         {
             DualRectangle borderBounds = Rectangle;
 
-            DualSize sbSize = _SELECTION_BUTTON_SIZE;
-            DualSize ssbSize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, sbSize, gfx);
+            DualSize ssbSize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, _SELECTION_BUTTON_SIZE, gfx);
 
             DualSize padding = new DualSize(_PADDING, _PADDING);
             DualSize spadding = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, padding, gfx);
@@ -158,8 +155,7 @@ namespace Quaratia.Ubiquity.DocumentModel.Objects
         {
             DualRectangle borderBounds = Rectangle;
 
-            DualSize sbSize = _SELECTION_BUTTON_SIZE;
-            DualSize ssbSize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, sbSize, gfx);
+            DualSize ssbSize = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, _SELECTION_BUTTON_SIZE, gfx);
 
             DualSize padding = new DualSize(_PADDING, _PADDING);
             DualSize spadding = DrawingFunctions.TransformSize(CoordinateSpace.World, CoordinateSpace.Device, padding, gfx);
