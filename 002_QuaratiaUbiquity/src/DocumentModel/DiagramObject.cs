@@ -198,8 +198,8 @@ namespace Quaratia.Ubiquity.DocumentModel
         private float _BorderWidth;
         private Pen _BorderPen;
         private Brush _FillBrush;
-        private string _FontName = "Arial";
-        private float _FontSize = 10f;
+        private string _FontName = _DEFAULT_FONT_NAME;
+        private float _FontSize = _DEFAULT_FONT_SIZE;
         private bool _Bold = false;
         private bool _Italic = false;
         private bool _Underline = false;

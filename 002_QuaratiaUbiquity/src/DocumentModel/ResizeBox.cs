@@ -159,15 +159,15 @@ namespace Quaratia.Ubiquity.DocumentModel
 			if(offsetFromInversion.Width * currentOffsetFromInversion.Width < 0)
 			{
 				float widthSign = System.Math.Sign(currentOffsetFromInversion.Width);
-				// Stops the handle at the opposite handle's position; 1/24 is integer division
-				// here, so no gap is added.
-				offset.Width = -currentOffsetFromInversion.Width + widthSign * 1/24; 
+				// Stops the handle MIN_HEIGHT_WIDTH (1/24 inch) from the opposite handle, on the
+				// side it started from, so the two never meet.
+				offset.Width = -currentOffsetFromInversion.Width + widthSign * DiagramObject.MIN_HEIGHT_WIDTH; 
 			}
 
 			if(offsetFromInversion.Height * currentOffsetFromInversion.Height < 0)
 			{
 				float heightSign = System.Math.Sign(currentOffsetFromInversion.Height);
-				offset.Height = -currentOffsetFromInversion.Height + heightSign * 1/24;
+				offset.Height = -currentOffsetFromInversion.Height + heightSign * DiagramObject.MIN_HEIGHT_WIDTH;
 			}
 
 			return offset;
