@@ -41,9 +41,9 @@ namespace Quaratia.Ubiquity.Client.Menus
                                                         "-1", "0", "0.5", "1", "1.5", "2", "3", "4", "5" };
 		
         /// <summary>
-        /// The four toolbar arrays are parallel: entry i of each describes the same slot, so an
+        /// The three toolbar arrays are parallel: entry i of each describes the same slot, so an
         /// item added or moved here must be added or moved at the same position in
-        /// _TEXT_MENU_ITEM_COMMAND_NAMES and _TEXT_MENU_ITEM_IController_INDICIES. "-" marks a
+        /// _TEXT_MENU_ITEM_COMMAND_NAMES and _TEXT_MENU_ITEM_ICON_INDICES. "-" marks a
         /// separator.
         /// </summary>
         private static string[] _TEXT_MENU_ITEM_NAMES = 
@@ -98,7 +98,7 @@ namespace Quaratia.Ubiquity.Client.Menus
         /// (separators, drop-downs). The numbers skip 7 and 10 to 12, so they follow the image
         /// list, not this array's order.
         /// </summary>
-        private static int[] _TEXT_MENU_ITEM_IController_INDICIES = 
+        private static int[] _TEXT_MENU_ITEM_ICON_INDICES = 
 		{ 
 				-1,			/* "Font Name", */
 				-1,			/* "Font Size", */
@@ -199,7 +199,7 @@ namespace Quaratia.Ubiquity.Client.Menus
             ToolBar tb = ToolBar.CreateToolBar("Formatting",
                 TextEditingMenus._TEXT_MENU_ITEM_NAMES, Resources.Commands,
                 TextEditingMenus._TEXT_MENU_ITEM_COMMAND_NAMES,
-                        TextEditingMenus._TEXT_MENU_ITEM_IController_INDICIES,
+                        TextEditingMenus._TEXT_MENU_ITEM_ICON_INDICES,
                             ImageListContainer.TextEditImageList);
             // Places the toolbar on dock row 2, column 0.
             tb.DockRow = 2;
