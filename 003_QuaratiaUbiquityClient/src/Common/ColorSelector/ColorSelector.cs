@@ -213,7 +213,7 @@ namespace Quaratia.Ubiquity.Client.Common.ColorSelector
 	public class ColorSelectorPanel : UserControl 
 	{
 		private const int COLORS_PER_ROW = 5 ;
-		private const int TextBoxHeight = 20 ;
+		private const int TextButtonHeight = 20 ;
 
         private static Size ColorButtonSize = new Size(20, 20);
         /// <summary>
@@ -299,7 +299,7 @@ namespace Quaratia.Ubiquity.Client.Common.ColorSelector
 
 			Size padding = new Size( 1, 1 );
 			// Text buttons span the full grid width; 5 * 20 = 100 pixels wide by 20 high.
-			Size textboxSize = new Size( COLORS_PER_ROW * ColorButtonSize.Width, TextBoxHeight );
+			Size textButtonSize = new Size( COLORS_PER_ROW * ColorButtonSize.Width, TextButtonHeight );
 
 			int 
 				row = 0,
@@ -308,8 +308,8 @@ namespace Quaratia.Ubiquity.Client.Common.ColorSelector
 			TextButton AutoButton = new TextButton();
 			AutoButton.Text = "Auto" ;
 			AutoButton.Location = new Point( 0, 0) + padding ;
-			AutoButton.Size = textboxSize ;
-			AutoButton.Click += new EventHandler(Button_OnCheckedChanged);
+			AutoButton.Size = textButtonSize ;
+			AutoButton.Click += new EventHandler(Button_Click);
 
 			Controls.Add( AutoButton );
 			// row starts at 1 after the Auto button, which is why swatch rows are placed at row -
@@ -323,8 +323,8 @@ namespace Quaratia.Ubiquity.Client.Common.ColorSelector
 				btn.Color = c ;
 
 				btn.Left = col * ColorButtonSize.Width + padding.Width ;
-				btn.Top = (row - 1) * ColorButtonSize.Height + textboxSize.Height + padding.Height ;
-				btn.Click += new EventHandler(Button_OnCheckedChanged);
+				btn.Top = (row - 1) * ColorButtonSize.Height + textButtonSize.Height + padding.Height ;
+				btn.Click += new EventHandler(Button_Click);
 				Controls.Add( btn );
 
 				// col wraps to 0 after every COLORS_PER_ROW swatches, and only then does row
@@ -335,14 +335,14 @@ namespace Quaratia.Ubiquity.Client.Common.ColorSelector
 
 			TextButton OtherButton = new TextButton();
 			OtherButton.Text = "Other" ;
-			// Other sits below the last full row: with 80 colours, 20 + 80 / 5 * 20 = 340 pixels
+			// Other sits below the last full row: with 90 colours, 20 + 90 / 5 * 20 = 380 pixels
 			// down, plus one pixel of padding.
 			OtherButton.Location = 
 				new Point(
 				0, 
-				textboxSize.Height + Colors.Length / COLORS_PER_ROW * ColorButtonSize.Height) + padding;
-			OtherButton.Size = textboxSize ;
-			OtherButton.Click += new EventHandler(Button_OnCheckedChanged);
+				textButtonSize.Height + Colors.Length / COLORS_PER_ROW * ColorButtonSize.Height) + padding;
+			OtherButton.Size = textButtonSize ;
+			OtherButton.Click += new EventHandler(Button_Click);
 
 			Controls.Add( OtherButton );
 		}
@@ -376,7 +376,7 @@ namespace Quaratia.Ubiquity.Client.Common.ColorSelector
 		#endregion
 
 		/// <summary>
-		/// Height is two text buttons plus the swatch rows; 80 colours give 2 * 20 + 16 * 20 = 360
+		/// Height is two text buttons plus the swatch rows; 90 colours give 2 * 20 + 18 * 20 = 400
 		/// by 100 pixels. The one-pixel padding is not included.
 		/// </summary>
 		protected override Size DefaultSize
@@ -385,7 +385,7 @@ namespace Quaratia.Ubiquity.Client.Common.ColorSelector
 			{
 				return new Size( 
 					COLORS_PER_ROW * ColorButtonSize.Width, 
-					2 * TextBoxHeight + Colors.Length / COLORS_PER_ROW * ColorButtonSize.Height );
+					2 * TextButtonHeight + Colors.Length / COLORS_PER_ROW * ColorButtonSize.Height );
 			}
 		}
 
@@ -393,7 +393,7 @@ namespace Quaratia.Ubiquity.Client.Common.ColorSelector
 		/// Wired to Click and not CheckedChanged, so every click raises an event, including a
 		/// repeat click on the button that is already checked.
 		/// </summary>
-		private void Button_OnCheckedChanged(object sender, EventArgs ea )
+		private void Button_Click(object sender, EventArgs ea )
 		{
 			SelectorButton btn = (SelectorButton) sender ;
 
