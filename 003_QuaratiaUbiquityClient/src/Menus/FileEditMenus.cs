@@ -604,15 +604,15 @@ namespace Quaratia.Ubiquity.Client.Menus
 
 				// Show the report dialog
 				bool bWasClearTypeEnabled = false;
-				_ReportGenerator = new ReportGeneratingDialog();
+				_ReportGeneratingDialog = new ReportGeneratingDialog();
 				// Centres the dialog over the main form. A form at Left 100 that is 800 wide, with
 				// a 300-wide dialog, gives 100 + (800 - 300) / 2 = 350.
-				_ReportGenerator.Left = Client.Form.Left + (Client.Form.Width - _ReportGenerator.Width) / 2;
-				_ReportGenerator.Top = Client.Form.Top + (Client.Form.Height - _ReportGenerator.Height) / 2;
+				_ReportGeneratingDialog.Left = Client.Form.Left + (Client.Form.Width - _ReportGeneratingDialog.Width) / 2;
+				_ReportGeneratingDialog.Top = Client.Form.Top + (Client.Form.Height - _ReportGeneratingDialog.Height) / 2;
 				// Show is modeless. Update paints the dialog now, because no further messages are
 				// processed until Render returns.
-				_ReportGenerator.Show();
-				_ReportGenerator.Update();
+				_ReportGeneratingDialog.Show();
+				_ReportGeneratingDialog.Update();
 
 				// Setup a listener
 				rgGenerator.StepProgressBar += new FunctionalSpecifications.ReportGenerator.StepProgressBarEventHandler(ReportGenerator_StepProgressBar);
@@ -638,7 +638,7 @@ namespace Quaratia.Ubiquity.Client.Menus
 				if (bWasClearTypeEnabled)
 					ClearType.EnableAllSmoothing();
 
-				_ReportGenerator.Close();
+				_ReportGeneratingDialog.Close();
 				Client.Form.Cursor = Cursors.Default;
 				Client.SetStatusBarCaption(0, "Specification generated.");
 			}
@@ -648,15 +648,15 @@ namespace Quaratia.Ubiquity.Client.Menus
 		/// Shared with ReportGenerator_StepProgressBar. It refers to the dialog of the latest run
 		/// and stays set after that dialog is closed.
 		/// </summary>
-		private ReportGeneratingDialog _ReportGenerator;
+		private ReportGeneratingDialog _ReportGeneratingDialog;
 		private int _ProgressDelta;
 		/// <summary>
-		/// Raised by the generator during Render. It relies on _ReportGenerator and _ProgressDelta
+		/// Raised by the generator during Render. It relies on _ReportGeneratingDialog and _ProgressDelta
 		/// being set before Render starts, as Generate_Specification does.
 		/// </summary>
 		private void ReportGenerator_StepProgressBar()
 		{
-			_ReportGenerator.StepProgressBar(_ProgressDelta);
+			_ReportGeneratingDialog.StepProgressBar(_ProgressDelta);
 		}
 
 		#endregion
