@@ -263,36 +263,36 @@ namespace Quaratia.Ubiquity.Client.Common
 
 			if(lib != null)
 			{
-				DevExpress.XtraNavBar.NavBarGroup job;
+				DevExpress.XtraNavBar.NavBarGroup group;
 
 				// Library already exists in control, might not be populated with our library elements.
 				// Remove everything if there is something groupName here.
 				if(Groups.ContainsKey(lib.Name))
 				{
-					job = this.navBarControl1.Groups[lib.Name];
+					group = this.navBarControl1.Groups[lib.Name];
 					int i;
 					DevExpress.XtraNavBar.NavBarItem item;
-					for(i=0;i<job.ItemLinks.Count;i++)
+					for(i=0;i<group.ItemLinks.Count;i++)
 					{
-						item = job.ItemLinks[i].Item;
+						item = group.ItemLinks[i].Item;
 						Links.Remove(item.Name);
 					}
 
 					// Removing an item from Items also drops its link from the group, so
 					// ItemLinks[0] moves on each pass until the group is empty. The names were
 					// removed from Links first, while the links could still be reached.
-					for(;job.ItemLinks.Count>0;this.navBarControl1.Items.Remove(item))
-						item = job.ItemLinks[0].Item;
+					for(;group.ItemLinks.Count>0;this.navBarControl1.Items.Remove(item))
+						item = group.ItemLinks[0].Item;
 				}
 				else
 				{
-					job = this.navBarControl1.Groups.Add();
-					job.Caption = lib.Name;
-					job.Name = lib.Name;
-					job.LinksUseSmallImage = true;
+					group = this.navBarControl1.Groups.Add();
+					group.Caption = lib.Name;
+					group.Name = lib.Name;
+					group.LinksUseSmallImage = true;
 					// Groups maps a group name to its Library, and Links maps an item name to its
 					// element. Mouse handling looks up both tables by those names.
-					Groups.Add(job.Name,lib);
+					Groups.Add(group.Name,lib);
 				}
 
 				foreach(ILibraryElement libItem in lib.Elements)
@@ -310,7 +310,7 @@ namespace Quaratia.Ubiquity.Client.Common
 					// Item names have the form "group:caption", e.g. "Shapes:Arrow", and they key
 					// the Links table. If two elements in one library share a name, Links.Add
 					// throws ArgumentException.
-					item.Name = job.Name + ":" + item.Caption;
+					item.Name = group.Name + ":" + item.Caption;
 					
 					if(libItem.LibraryIcon != null)
 					{
@@ -320,7 +320,7 @@ namespace Quaratia.Ubiquity.Client.Common
 						item.SmallImage = img;
 					}
 					
-					job.ItemLinks.Add(item);
+					group.ItemLinks.Add(item);
 					Links.Add(item.Name,libItem);
 				}
 			}
@@ -335,19 +335,19 @@ namespace Quaratia.Ubiquity.Client.Common
 			// Does nothing for a library that is not shown.
 			if(Groups.ContainsKey(lib.Name))
 			{
-				DevExpress.XtraNavBar.NavBarGroup job = this.navBarControl1.Groups[lib.Name];
+				DevExpress.XtraNavBar.NavBarGroup group = this.navBarControl1.Groups[lib.Name];
 				int i;
 				DevExpress.XtraNavBar.NavBarItem item;
-				for(i=0;i<job.ItemLinks.Count;i++)
+				for(i=0;i<group.ItemLinks.Count;i++)
 				{
-					item = job.ItemLinks[i].Item;
+					item = group.ItemLinks[i].Item;
 					Links.Remove(item.Name);
 				}
 
 				// Same order as in LoadLibrary: drop the Links entries while the item links exist,
 				// then remove the items themselves.
-				for(;job.ItemLinks.Count>0;this.navBarControl1.Items.Remove(item))
-					item = job.ItemLinks[0].Item;
+				for(;group.ItemLinks.Count>0;this.navBarControl1.Items.Remove(item))
+					item = group.ItemLinks[0].Item;
 
 				this.navBarControl1.Groups.Remove(this.navBarControl1.Groups[lib.Name]);
 				Groups.Remove(lib.Name);
@@ -432,16 +432,16 @@ namespace Quaratia.Ubiquity.Client.Common
 						ILibraryElement libElement;
 						libElement = (ILibraryElement)Links[hitInfo.Link.Item.Name];
 
-						System.Windows.Forms.IDataObject f;
-						f = libElement.DropData;
+						System.Windows.Forms.IDataObject dropData;
+						dropData = libElement.DropData;
 						// The nav link is added next to the element's own drop data, so a drop
 						// target can read either format.
-						f.SetData(hitInfo.Link);
-						System.Windows.Forms.DragDropEffects ok;
+						dropData.SetData(hitInfo.Link);
+						System.Windows.Forms.DragDropEffects dropEffect;
 						// DoDragDrop blocks until the drag ends. None means the drop was refused
 						// or cancelled, so the finished event is raised only for an accepted drop.
-						ok = this.DoDragDrop(f,System.Windows.Forms.DragDropEffects.All);
-						if(ok != DragDropEffects.None)
+						dropEffect = this.DoDragDrop(dropData,System.Windows.Forms.DragDropEffects.All);
+						if(dropEffect != DragDropEffects.None)
 							if(LibraryItemOnDropFinishedEvent != null)
 								LibraryItemOnDropFinishedEvent(sender, new EventArgs());
 
