@@ -258,14 +258,14 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 
 			// A null result means the reference is not in use; otherwise it holds the name of the
 			// page or template that uses it, and deletion is refused.
-			string i = Client.Document.ReferenceInUse(_CurrentRLE)	;
-			if (i == null)
+			string usedBy = Client.Document.ReferenceInUse(_CurrentRLE)	;
+			if (usedBy == null)
 			{
 				Client.Document.ReferenceLibrary.RemoveElement(_CurrentRLE);
 				_LibraryExplorer.LoadLibrary(Client.Document.ReferenceLibrary);
 			}
 			else
-				MessageBox.Show("This reference is being used on the page or template " + i + ". \r\nPlease remove all instances of the reference before deleting it.");
+				MessageBox.Show("This reference is being used on the page or template " + usedBy + ". \r\nPlease remove all instances of the reference before deleting it.");
 		}
 
 		/// <summary>
