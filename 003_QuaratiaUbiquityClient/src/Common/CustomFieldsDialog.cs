@@ -62,12 +62,12 @@ namespace Quaratia.Ubiquity.Client.Common
 				// This string is both the table key and the tab Tag.
 				// CustomFieldsTab_SelectedIndexChanged passes the Tag to the document as the
 				// object type.
-				string DiagramObject = "Quaratia::DiagramObject";
-				TabPage tp = new TabPage(DiagramObject);
-				_TabPages.Add(DiagramObject, tp);
+				string objectType = "Quaratia::DiagramObject";
+				TabPage tp = new TabPage(objectType);
+				_TabPages.Add(objectType, tp);
 
 				tp.Size = new Size(400, 0);
-				tp.Tag = DiagramObject;
+				tp.Tag = objectType;
 				CustomFieldsTab.Controls.Add(tp);
 		}
 
