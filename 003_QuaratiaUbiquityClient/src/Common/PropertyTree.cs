@@ -416,17 +416,17 @@ namespace Quaratia.Ubiquity.Client.Common
 		{
 			ArrayList retVal = new ArrayList();
 			retVal.Add(new KeyValue("Label", ann.Label, DocumentDataType.Text, 0));
-			int annsize = 1;
+			int firstFieldId = 1;
 			for (int i = 0; i < ann.EffectivePropertyKey.KeyNames.Length; i++)
 			{
-				string s = ann.EffectivePropertyKey.KeyNames[i];
-				object o;
-				string val = ann.GetPropertyValue(s);
-				if (ann.EffectivePropertyKey.GetPropertyDataType(s) == DocumentDataType.Date)
-					o = GetDateTime(val);
+				string keyName = ann.EffectivePropertyKey.KeyNames[i];
+				object cellValue;
+				string val = ann.GetPropertyValue(keyName);
+				if (ann.EffectivePropertyKey.GetPropertyDataType(keyName) == DocumentDataType.Date)
+					cellValue = GetDateTime(val);
 				else
-					o = val;
-				retVal.Add(new KeyValue(s, o, ann.EffectivePropertyKey.GetPropertyDataType(s), i + annsize));
+					cellValue = val;
+				retVal.Add(new KeyValue(keyName, cellValue, ann.EffectivePropertyKey.GetPropertyDataType(keyName), i + firstFieldId));
 			}
 			return retVal;
 		}
