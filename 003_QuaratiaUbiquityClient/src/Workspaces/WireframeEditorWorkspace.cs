@@ -26,11 +26,11 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 {
 	public class WireframeEditorWorkspace : Quaratia.Ubiquity.Component.WorkspaceBase
 	{
-		private static string[] _WORKFLOW_MENU_ITEM_NAMES = 
+		private static string[] _WIREFRAME_MENU_ITEM_NAMES = 
 			new string[] { "&Grid", "&Print", "Show &Footnotes", "Mask &References", "Mask &Templates" };
-		private static string[] _WORKFLOW_MENU_ITEM_COMMAND_NAMES =
+		private static string[] _WIREFRAME_MENU_ITEM_COMMAND_NAMES =
 			new string[] { "GridDialog", "PrintDialog", "ToggleFootnotes", "MaskReferences", "MaskTemplates" };
-		private static int[] _WORKFLOW_MENU_ITEM_ICON_INDICES =
+		private static int[] _WIREFRAME_MENU_ITEM_ICON_INDICES =
 			new int[] { (int)MenuImageListContainer.MenuIconIndex.NoIcon,
 						(int)MenuImageListContainer.MenuIconIndex.Printer,
 						(int)MenuImageListContainer.MenuIconIndex.NoIcon,
@@ -426,10 +426,10 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 			// The numeric argument passed here and for the Object menu is handed to
 			// Menu.CreateMenu; the grouping, order, align and distribute menus use the overload
 			// without it.
-			Menu workflowMenu = Menu.CreateMenu(@"&Wireframe", 3, _WORKFLOW_MENU_ITEM_NAMES, 
-													Resources.Commands, _WORKFLOW_MENU_ITEM_COMMAND_NAMES,
-													ImageListContainer.BaseMenuImageList, _WORKFLOW_MENU_ITEM_ICON_INDICES);
-			Resources.AddMenu(workflowMenu);
+			Menu wireframeMenu = Menu.CreateMenu(@"&Wireframe", 3, _WIREFRAME_MENU_ITEM_NAMES, 
+													Resources.Commands, _WIREFRAME_MENU_ITEM_COMMAND_NAMES,
+													ImageListContainer.BaseMenuImageList, _WIREFRAME_MENU_ITEM_ICON_INDICES);
+			Resources.AddMenu(wireframeMenu);
 			Menu objectMenu = Menu.CreateMenu(@"&Object", 4, _MAIN_DIAGRAM_OBJECT_ITEM_NAMES,
 													Resources.Commands, _MAIN_DIAGRAM_OBJECT_ITEM_COMMAND_NAMES,
 													ImageListContainer.WireframeMenuImageList, _MAIN_DIAGRAM_OBJECT_MENU_ITEM_ICON_INDICES);
