@@ -63,28 +63,28 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 		private void InitializeCommands()
 		{
 			// Create the commands
-			string[] masterPageCommandNames = new string[] {"ItemUp", "ItemDown", "ItemIndent", "ItemOutdent"};
+			string[] moveCommandNames = new string[] {"ItemUp", "ItemDown", "ItemIndent", "ItemOutdent"};
 
 			// Handlers are paired with the command infos and names by index, so all three arrays
 			// must stay the same length and order.
-			EventHandler[] masterPageCommandHandlers = new EventHandler[]{
+			EventHandler[] moveCommandHandlers = new EventHandler[]{
 																			 new EventHandler(Item_Up),
 																			 new EventHandler(Item_Down),
 																			 new EventHandler(Item_Indent),
 																			 new EventHandler(Item_Outdent) };
-			CommandInfo[] masterPageCommandInfo = new CommandInfo[]{
+			CommandInfo[] moveCommandInfos = new CommandInfo[]{
 																	   new ButtonCommandInfo(),
 																	   new ButtonCommandInfo(),
 																	   new ButtonCommandInfo(),
 																	   new ButtonCommandInfo()
 																   };
 
-			for (int i = 0; i < masterPageCommandHandlers.Length; i ++)
-				masterPageCommandInfo[i].ValueChanged+=masterPageCommandHandlers[i];
+			for (int i = 0; i < moveCommandHandlers.Length; i ++)
+				moveCommandInfos[i].ValueChanged+=moveCommandHandlers[i];
 			
 			// Both command sets go into the same Resources collection, so their names must not
 			// collide.
-			Resources.AddCommands(Command.CreateCommands(masterPageCommandNames, masterPageCommandInfo));
+			Resources.AddCommands(Command.CreateCommands(moveCommandNames, moveCommandInfos));
 
 			string[] commandNames = new string[] {"AddChild", "AddSiblingBefore", "AddSiblingAfter", "DeleteItem"};
 
