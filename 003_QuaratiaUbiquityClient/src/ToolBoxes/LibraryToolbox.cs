@@ -229,15 +229,15 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
                     library.AddElement(libraryElement);
                 }
                 {
-                    TextArea textBox = new TextArea(library.ContainingDocument);
+                    TextArea textArea = new TextArea(library.ContainingDocument);
                     {
-                        textBox.Location = new PointF(0.0F, 0.0F);
-                        ResizeBox resizeBox = textBox.ResizeBoxes[ResizeBoxPosition.BottomRight];
+                        textArea.Location = new PointF(0.0F, 0.0F);
+                        ResizeBox resizeBox = textArea.ResizeBoxes[ResizeBoxPosition.BottomRight];
                         resizeBox.MoveBox(new SizeF(1.75f, 0.75f), ResizeBoxMovementFreedom.LeftRight | ResizeBoxMovementFreedom.UpDown);
-                        textBox.Resize();
+                        textArea.Resize();
                     }
                     DiagramLibraryElement libraryElement = new DiagramLibraryElement(library.ContainingDocument);
-                    libraryElement.LibraryDiagram.DiagramObjects.Add(textBox);
+                    libraryElement.LibraryDiagram.DiagramObjects.Add(textArea);
                     libraryElement.Name = "Text Area";
                     libraryElement.LibraryIcon = ImageListContainer.LibraryIconsImageList.Images[(int) LibraryItemIconImages.TextArea];
                     library.AddElement(libraryElement);
