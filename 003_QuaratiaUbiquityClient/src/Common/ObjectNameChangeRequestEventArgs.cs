@@ -3,5 +3,5 @@ namespace Quaratia.Ubiquity.Client.Common
 	/// <summary>
 	/// Raised to ask for a name change before it is applied.
 	/// </summary>
-	public delegate void ObjectNameChangeRequestHandler(object sender, ObjectNameChangeRequestArgs dicra);
+	public delegate void ObjectNameChangeRequestHandler(object sender, ObjectNameChangeRequestArgs e);
 }
