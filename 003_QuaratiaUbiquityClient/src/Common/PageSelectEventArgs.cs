@@ -10,9 +10,9 @@ namespace Quaratia.Ubiquity.Client.Common
 	public class PageSelectEventArgs
 	{
 		private Quaratia.Ubiquity.DocumentModel.Page _SelectedPage;
-		public PageSelectEventArgs(Quaratia.Ubiquity.DocumentModel.Page w)
+		public PageSelectEventArgs(Quaratia.Ubiquity.DocumentModel.Page selectedPage)
 		{
-			_SelectedPage = w;
+			_SelectedPage = selectedPage;
 		}
 
 		public Quaratia.Ubiquity.DocumentModel.Page SelectedPage
