@@ -344,12 +344,12 @@ Public Class ReportGenerator
       Dim strFile As String
       Dim im As System.Drawing.Image
 
-      Dim saveFooter As Boolean = p.Diagram.ShowFootnotes
+      Dim savedShowFootnotes As Boolean = p.Diagram.ShowFootnotes
       ' Footnotes are forced on only while the bitmap is rendered, then the diagram's own setting
       ' is put back.
       p.Diagram.ShowFootnotes = True
       im = p.Diagram.RenderBitmap(False, True)
-      p.Diagram.ShowFootnotes = saveFooter
+      p.Diagram.ShowFootnotes = savedShowFootnotes
 
       ' The file is named after the page, so pages that share a name write the same file.
       strFile = ApplicationFiles.TemporaryPath & "/" & p.Name & ".png"
@@ -406,7 +406,7 @@ Public Class ReportGenerator
 
   Private Sub CreateDocumentStyles()
 
-    Dim tc, tch, th1, th2, th3, th4, th5, tp2 As Object
+    Dim tc, tch, th1, th2, th3, th4, th5, tocHeadingStyle As Object
 
     _WordDocument.Styles(Word.WdBuiltinStyle.wdStyleTOC1).Font.Name = "Arial"
     _WordDocument.Styles(Word.WdBuiltinStyle.wdStyleTOC1).Font.Bold = 1
@@ -427,11 +427,11 @@ Public Class ReportGenerator
     _WordDocument.Styles(Word.WdBuiltinStyle.wdStyleNormal).Font.Name = "Arial"
     _WordDocument.Styles(Word.WdBuiltinStyle.wdStyleNormal).Font.Size = 9
 
-    tp2 = _WordDocument.Styles.Add("UbiquityTOCHeading", Word.WdStyleType.wdStyleTypeParagraph)
-    tp2.Font.Name = "Arial"
-    tp2.Font.Size = 12
-    tp2.Font.Bold = 1
-    tp2.ParagraphFormat.Alignment = Word.WdParagraphAlignment.wdAlignParagraphCenter
+    tocHeadingStyle = _WordDocument.Styles.Add("UbiquityTOCHeading", Word.WdStyleType.wdStyleTypeParagraph)
+    tocHeadingStyle.Font.Name = "Arial"
+    tocHeadingStyle.Font.Size = 12
+    tocHeadingStyle.Font.Bold = 1
+    tocHeadingStyle.ParagraphFormat.Alignment = Word.WdParagraphAlignment.wdAlignParagraphCenter
 
     th1 = _WordDocument.Styles.Add("UbiquityHeading1", Word.WdStyleType.wdStyleTypeParagraph)
     th1.Font.Name = "Arial"
