@@ -49,7 +49,7 @@ namespace Quaratia.Ubiquity.Client.Common
 		{
 			// Every StyleName element at any depth adds its name attribute; duplicate names are
 			// kept.
-			if(node.Name=="StyleName") styles.Add(((XmlNode)node.Attributes["name"]).Value);
+			if(node.Name=="StyleName") styles.Add(node.Attributes["name"].Value);
 			node=node.FirstChild;
 			while (node is XmlNode) { CreateStyleNames (node, styles); node=node.NextSibling;}
 		}
@@ -69,16 +69,16 @@ namespace Quaratia.Ubiquity.Client.Common
 				DevExpress.Utils.ViewStyle vs=treeList.Styles[n.Value];
 				if (vs==null) return;
 				FontStyle fs=0;
-				if (Convert.ToBoolean(((XmlNode)node.Attributes["b"]).Value)) fs |= FontStyle.Bold;
-				if (Convert.ToBoolean(((XmlNode)node.Attributes["i"]).Value)) fs |= FontStyle.Italic;
-				if (Convert.ToBoolean(((XmlNode)node.Attributes["u"]).Value)) fs |= FontStyle.Underline;
-				if (Convert.ToBoolean(((XmlNode)node.Attributes["s"]).Value)) fs |= FontStyle.Strikeout;
-				string fontname = ((XmlNode)node.Attributes["fontname"]).Value;
-				int fontsize = Convert.ToInt32(((XmlNode)node.Attributes["fontsize"]).Value);
+				if (Convert.ToBoolean(node.Attributes["b"].Value)) fs |= FontStyle.Bold;
+				if (Convert.ToBoolean(node.Attributes["i"].Value)) fs |= FontStyle.Italic;
+				if (Convert.ToBoolean(node.Attributes["u"].Value)) fs |= FontStyle.Underline;
+				if (Convert.ToBoolean(node.Attributes["s"].Value)) fs |= FontStyle.Strikeout;
+				string fontname = node.Attributes["fontname"].Value;
+				int fontsize = Convert.ToInt32(node.Attributes["fontsize"].Value);
 				// Colours are hex text with "0x" prefixed, parsed as 64-bit and cast to int, so
 				// "FF0000FF" keeps its alpha byte.
-				vs.BackColor=Color.FromArgb((int)Convert.ToInt64("0x"+((XmlNode)node.Attributes["backcolor"]).Value,16));
-				vs.ForeColor=Color.FromArgb((int)Convert.ToInt64("0x"+((XmlNode)node.Attributes["forecolor"]).Value,16));
+				vs.BackColor=Color.FromArgb((int)Convert.ToInt64("0x"+node.Attributes["backcolor"].Value,16));
+				vs.ForeColor=Color.FromArgb((int)Convert.ToInt64("0x"+node.Attributes["forecolor"].Value,16));
                 try
                 {
                     // An unknown or invalid font name falls back to Arial with the same size and
@@ -101,7 +101,7 @@ namespace Quaratia.Ubiquity.Client.Common
 		{			
 			// Only the first matching StyleName subtree is applied; its children are not searched
 			// for nested StyleName elements.
-			if (node.Name=="StyleName" && ((XmlNode)node.Attributes["name"]).Value==stylename)
+			if (node.Name=="StyleName" && node.Attributes["name"].Value==stylename)
 			{
 				node=node.FirstChild;
 				while (node is XmlNode) {LoadSchemeRow (node, treeList); node=node.NextSibling;}

@@ -196,7 +196,7 @@ namespace Quaratia.Ubiquity.Client.Common
 			{
 				// The text box is the only source of the value, so the radio choice never reaches
 				// this parse directly: "150" gives 1.5.
-				mag = (float)float.Parse(magString) / 100.0f;
+				mag = float.Parse(magString) / 100.0f;
 			}
 			catch
 			{
@@ -212,7 +212,7 @@ namespace Quaratia.Ubiquity.Client.Common
 		{
 			// The text is written before a radio is checked, so a checked preset's handler
 			// rewrites it with the same digits.
-			PercentageTextBox.Text = ((float)(val * 100)).ToString();
+			PercentageTextBox.Text = (val * 100).ToString();
 			switch( PercentageTextBox.Text )
 			{
 				case "400" : Radio400.Checked = true; break;

@@ -215,7 +215,7 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 			{
 				// clear the active control of the main form
 				// so that menu shortcuts work properly
-				((ContainerControl)Client.Form).ActiveControl = null;
+				Client.Form.ActiveControl = null;
 				_FirstEnter = false;
 			}
 		}
