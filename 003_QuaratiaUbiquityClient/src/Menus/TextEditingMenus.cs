@@ -505,32 +505,27 @@ namespace Quaratia.Ubiquity.Client.Menus
         private void BulletedListCommand_ValueChanged(object sender, EventArgs e)
         {
             TextEditController tec = Client.TextEditController;
-            bool b = (bool)_BulletedListCommand.Info.Value;
-            tec.BulletedList = b;
+            tec.BulletedList = (bool)_BulletedListCommand.Info.Value;
         }
         private void NumberedListCommand_ValueChanged(object sender, EventArgs e)
         {
             TextEditController tec = Client.TextEditController;
-            bool b = (bool)_NumberedListCommand.Info.Value;
-            tec.NumberedList = b;
+            tec.NumberedList = (bool)_NumberedListCommand.Info.Value;
         }
         private void FontColorCommand_ValueChanged(object sender, EventArgs e)
         {
             TextEditController tec = Client.TextEditController;
-            Color c = (Color)_FontColorCommand.Info.Value;
-            tec.FontColor = c;
+            tec.FontColor = (Color)_FontColorCommand.Info.Value;
         }
         private void FillColorCommand_ValueChanged(object sender, EventArgs e)
         {
             TextEditController tec = Client.TextEditController;
-            Color c = (Color)_FillColorCommand.Info.Value;
-            tec.FillColor = c;
+            tec.FillColor = (Color)_FillColorCommand.Info.Value;
         }
         private void BorderColorCommand_ValueChanged(object sender, EventArgs e)
         {
             TextEditController tec = Client.TextEditController;
-            Color c = (Color)_BorderColorCommand.Info.Value;
-            tec.BorderColor = c;
+            tec.BorderColor = (Color)_BorderColorCommand.Info.Value;
         }
         private void BorderWidthCommand_ValueChanged(object sender, EventArgs e)
         {
