@@ -21,8 +21,7 @@ namespace Quaratia.Ubiquity.Client
 			{
 				RegistryKey rkSoftware = Registry.LocalMachine.CreateSubKey("SOFTWARE");
 				RegistryKey rkQuaratia = rkSoftware.CreateSubKey("Quaratia");
-				RegistryKey rkUbiquity = rkQuaratia.CreateSubKey("Ubiquity");
-				return rkUbiquity;			
+				return rkQuaratia.CreateSubKey("Ubiquity");
 			}
 		}
 
@@ -36,8 +35,7 @@ namespace Quaratia.Ubiquity.Client
 			{
 				RegistryKey rkSoftware = Registry.CurrentUser.CreateSubKey("SOFTWARE");
 				RegistryKey rkQuaratia = rkSoftware.CreateSubKey("Quaratia");
-				RegistryKey rkUbiquity = rkQuaratia.CreateSubKey("Ubiquity");
-				return rkUbiquity;			
+				return rkQuaratia.CreateSubKey("Ubiquity");
 			}
 		}				
 		

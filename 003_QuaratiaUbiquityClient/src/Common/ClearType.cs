@@ -29,7 +29,7 @@ namespace Quaratia.Ubiquity.Client.Common {
 			int d = 0;
 
 			// uiParam 0 turns smoothing off; flags 3 save and broadcast the change.
-			bool result = User32.SystemParametersInfo(
+			User32.SystemParametersInfo(
 				/*spi=*/0x4Bu /* SPI_SETFONTSMOOTHING */,
 				/*uiParam=*/0u,
 				/*pvParam=*/ref d,
@@ -44,7 +44,7 @@ namespace Quaratia.Ubiquity.Client.Common {
 			// uiParam 1 turns smoothing on; d exists only because the wrapper takes it by ref.
 			int d = 2;  // catch the parameters due to 'ref' keyword requirement
 
-			bool result = User32.SystemParametersInfo(
+			User32.SystemParametersInfo(
 				/*spi=*/0x4Bu /* SPI_SETFONTSMOOTHING */,
 				/*uiParam=*/1u,
 				/*pvParam=*/ref d,

@@ -55,8 +55,7 @@ namespace Quaratia.Ubiquity.Client.Common
 			xmldoc.Load(zipstream);
 			zipstream.Close();
 			XmlDocumentLoadingContext ctx = new XmlDocumentLoadingContext(xmldoc);
-			Quaratia.Ubiquity.DocumentModel.DesignDocument doc = ctx.Load();
-			return doc;
+			return ctx.Load();
 		}
 	}
 }

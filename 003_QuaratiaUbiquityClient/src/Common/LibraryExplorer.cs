@@ -493,17 +493,13 @@ namespace Quaratia.Ubiquity.Client.Common
 			// window colours and normal text while enabled.
 			if(this.Enabled)
 			{
-				DevExpress.Utils.ViewStyle x = this.navBarControl1.Styles["GroupBackground"];
-				x.BackColor = System.Drawing.SystemColors.Window;
-				DevExpress.Utils.ViewStyle a = this.navBarControl1.Styles["Item"];
-				a.ForeColor = System.Drawing.SystemColors.ControlText;
+				this.navBarControl1.Styles["GroupBackground"].BackColor = System.Drawing.SystemColors.Window;
+				this.navBarControl1.Styles["Item"].ForeColor = System.Drawing.SystemColors.ControlText;
 			}
 			else
 			{
-				DevExpress.Utils.ViewStyle x = this.navBarControl1.Styles["GroupBackground"];
-				x.BackColor = System.Drawing.SystemColors.Control;
-				DevExpress.Utils.ViewStyle a = this.navBarControl1.Styles["Item"];
-				a.ForeColor = System.Drawing.SystemColors.ControlDark;
+				this.navBarControl1.Styles["GroupBackground"].BackColor = System.Drawing.SystemColors.Control;
+				this.navBarControl1.Styles["Item"].ForeColor = System.Drawing.SystemColors.ControlDark;
 			}
 		}
 	}

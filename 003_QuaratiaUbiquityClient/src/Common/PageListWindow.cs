@@ -455,7 +455,6 @@ namespace Quaratia.Ubiquity.Client.Common
 
 		private void AddChildren(TreeNode toNode, Node from)
 		{
-			Sitemap sitemap = _Document.Sitemap;
 			if (!from.IsLeafNode)
 			{
 				Node[] children = from.Children;

@@ -186,8 +186,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 					newRef.Name = n.NameValue;
 
 					newRle.ContainedReference = newRef;
-					Library l = Client.Document.ReferenceLibrary;
-					l.AddElement(newRle);
+					Client.Document.ReferenceLibrary.AddElement(newRle);
 
 					// The element name is set after AddElement, while the contained reference is
 					// named before it.

@@ -195,10 +195,9 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 					newTemplate.Name = ncDialog.NameValue;
 					newLE.ContainedTemplate = newTemplate;
 
-					Library library = Client.Document.TemplateLibrary;
 					// The element is added to the library before it is named. The lookup above
 					// used the dialog text, not this element.
-					library.AddElement(newLE);
+					Client.Document.TemplateLibrary.AddElement(newLE);
 					newLE.Name = ncDialog.NameValue;
 					newLE.LibraryIcon = ImageListContainer.LibraryIconsImageList.Images[1];
 
