@@ -74,10 +74,10 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
             // The last argument picks the image in LinkEditorMenuImageList. "EditObject" is
             // registered but has no menu item.
             MenuItem up = new MenuItem("Move &Up", Resources.GetCommandFromName("ObjectUp"), 
-                ImageListContainer.LinkEditorMenuImageList, 1);
+                ImageListContainer.LinkEditorMenuImageList, (int) LinkEditorMenuImages.MoveUp);
 
             MenuItem down = new MenuItem("Move &Down", Resources.GetCommandFromName("ObjectDown"),
-                ImageListContainer.LinkEditorMenuImageList, 2);
+                ImageListContainer.LinkEditorMenuImageList, (int) LinkEditorMenuImages.MoveDown);
 
             MenuItem[] menuItems = { up, down };
 

@@ -77,8 +77,8 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 
 		private void InitializeContextMenus()
 		{
-			MenuItem editMenuItem = new MenuItem("Edit", Resources.GetCommandFromName("EditRefLibElement"), ImageListContainer.LinkEditorMenuImageList, 4);
-			MenuItem deleteMenuItem = new MenuItem("Delete", Resources.GetCommandFromName("DeleteRefLibElement"), ImageListContainer.LinkEditorMenuImageList, 3);
+			MenuItem editMenuItem = new MenuItem("Edit", Resources.GetCommandFromName("EditRefLibElement"), ImageListContainer.LinkEditorMenuImageList, (int) LinkEditorMenuImages.Edit);
+			MenuItem deleteMenuItem = new MenuItem("Delete", Resources.GetCommandFromName("DeleteRefLibElement"), ImageListContainer.LinkEditorMenuImageList, (int) LinkEditorMenuImages.Delete);
 			// An image index of -1 gives the Rename item no icon.
 			MenuItem renameImageMenuItem = new MenuItem("Rename", Resources.GetCommandFromName("RenameRefLibElement"), ImageListContainer.LinkEditorMenuImageList, -1);
 			MenuItem[] inMenuItems = new MenuItem[] {editMenuItem, deleteMenuItem, renameImageMenuItem};
@@ -87,7 +87,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 			ContextMenu referenceCtxMenu = new ContextMenu("Reference Library Element", inMenuItems);
 			Resources.AddContextMenu(referenceCtxMenu);
 
-			MenuItem addMenuItem = new MenuItem("&Add", Resources.GetCommandFromName("AddRefLibElement"), ImageListContainer.LinkEditorMenuImageList, 0);
+			MenuItem addMenuItem = new MenuItem("&Add", Resources.GetCommandFromName("AddRefLibElement"), ImageListContainer.LinkEditorMenuImageList, (int) LinkEditorMenuImages.Add);
 			MenuItem[] outMenuItems = new MenuItem[] {addMenuItem};
 			ContextMenu referenceCtxMenu2 = new ContextMenu("Reference Library", outMenuItems);
 			Resources.AddContextMenu(referenceCtxMenu2);

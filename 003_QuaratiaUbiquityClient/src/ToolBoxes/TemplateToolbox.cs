@@ -76,10 +76,10 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 			// is why the constructor calls it before this method.
 			MenuItem EditTempLibElementMenu = new MenuItem("Edit", Resources.GetCommandFromName("EditTempLibElement"),
 													  ImageListContainer.LinkEditorMenuImageList,
-													  4);
+													  (int) LinkEditorMenuImages.Edit);
 			MenuItem DeleteTempLibElementMenu = new MenuItem("Delete", Resources.GetCommandFromName("DeleteTempLibElement"),
 														ImageListContainer.LinkEditorMenuImageList,
-														3);
+														(int) LinkEditorMenuImages.Delete);
 			MenuItem RenameTempLibElementMenu = new MenuItem("Rename", Resources.GetCommandFromName("RenameTempLibElement"),
 														  ImageListContainer.LinkEditorMenuImageList,
 														  -1);
@@ -103,7 +103,7 @@ namespace Quaratia.Ubiquity.Client.ToolBoxes
 			MenuItem AddTempLibMenu = new MenuItem("&Add",
 														 Resources.GetCommandFromName("AddTempLibElement"),
 														 ImageListContainer.LinkEditorMenuImageList,
-														 0);
+														 (int) LinkEditorMenuImages.Add);
 
 			menuItems = new MenuItem[] {AddTempLibMenu};
 			// Keyed by "Template Library", which is shown when the explorer background is clicked.
