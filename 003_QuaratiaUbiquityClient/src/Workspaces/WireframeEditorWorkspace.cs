@@ -67,7 +67,7 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 			new int[] { (int)MenuImageListContainer.MenuIconIndex.AlignLeft,
 						(int)MenuImageListContainer.MenuIconIndex.AlignHorzMiddle,
 						(int)MenuImageListContainer.MenuIconIndex.AlignRight,
-						-1,
+						(int)MenuImageListContainer.MenuIconIndex.NoIcon,
 						(int)MenuImageListContainer.MenuIconIndex.AlignUp,
 						(int)MenuImageListContainer.MenuIconIndex.AlignVertMiddle,
 						(int)MenuImageListContainer.MenuIconIndex.AlignDown};
@@ -90,12 +90,12 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 			new int[] { (int)MenuImageListContainer.MenuIconIndex.Cut,
 						(int)MenuImageListContainer.MenuIconIndex.Copy,
 						(int)MenuImageListContainer.MenuIconIndex.Paste,
-						-1,
+						(int)MenuImageListContainer.MenuIconIndex.NoIcon,
 						(int)MenuImageListContainer.MenuIconIndex.AddAnn,
-						-1,
+						(int)MenuImageListContainer.MenuIconIndex.NoIcon,
 						(int)MenuImageListContainer.MenuIconIndex.AddLink,
-						-1,
-						-1 };
+						(int)MenuImageListContainer.MenuIconIndex.NoIcon,
+						(int)MenuImageListContainer.MenuIconIndex.NoIcon };
 		
 		private static string[] _MAIN_DIAGRAM_OBJECT_ITEM_NAMES =
 			new string[] { "Add &Annotation", "&Remove Annotation", "Add &Link", "Remove Lin&k", "-" };
@@ -103,10 +103,10 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 			new string[] { "AddAnnotation", "RemoveAnnotation", "AddLink", "RemoveLink", "" };
 		private static int[] _MAIN_DIAGRAM_OBJECT_MENU_ITEM_ICON_INDICES =
 			new int[] { (int)MenuImageListContainer.MenuIconIndex.AddAnn,
-						-1,
+						(int)MenuImageListContainer.MenuIconIndex.NoIcon,
 						(int)MenuImageListContainer.MenuIconIndex.AddLink,
-						-1,
-						-1 };
+						(int)MenuImageListContainer.MenuIconIndex.NoIcon,
+						(int)MenuImageListContainer.MenuIconIndex.NoIcon };
 
 		private static string[] _RICH_TEXT_EDIT_ITEM_NAMES =
 			new string[] { "Cu&t", "&Copy", "&Paste" };
@@ -447,7 +447,6 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 			Resources.AddMenu(orderingMenu);
 			orderingMenu.ShowInMainMenu = false;
 
-			MenuItem line = new MenuItem(@"-", Resources.GetCommandFromName(@""), ImageListContainer.WireframeMenuImageList, -1);
 			Menu alignMenu = Menu.CreateMenu(@"Al&ign", _ALIGN_MENU_ITEM_NAMES, 
 											Resources.Commands, _ALIGN_MENU_ITEM_COMMAND_NAMES,
 											ImageListContainer.WireframeMenuImageList, _ALIGN_MENU_ITEM_ICON_INDICES);
@@ -1229,7 +1228,7 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 			// don't touch OldSelection, need a copy not a reference
 			DiagramObjectCollection selecteds = _Editor.SelectedObjects;
 			// start with every capability and narrow it down per selected object
-			TextEditCapabilities textEditCapabilities = (TextEditCapabilities)0xFFFFF;
+			TextEditCapabilities textEditCapabilities = TextEditCapabilities.All;
 
 			Hashtable properties = new Hashtable();
 			foreach (DiagramObject o in selecteds)
@@ -1240,7 +1239,7 @@ namespace Quaratia.Ubiquity.Client.Workspaces
 			// An empty loop would leave every bit set, so with no selection the capabilities are
 			// forced to zero.
 			if (selecteds.Count == 0)
-				textEditCapabilities = (TextEditCapabilities)0;
+				textEditCapabilities = TextEditCapabilities.None;
 			SetTextProperties(properties, textEditCapabilities);
 			Client.TextEditCapabilities = textEditCapabilities;
 			// A drop, a paste or Select All changes the selection without a mouse action, so the
