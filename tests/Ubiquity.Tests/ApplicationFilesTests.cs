@@ -6,9 +6,10 @@ using Xunit;
 namespace Ubiquity.Tests
 {
 	/// <summary>
-	/// Slips that compiled but gave wrong results, seen through the program's main window.
+	/// ApplicationFiles as Main uses it around the main window: Cleanup removes the temporary
+	/// folder that Initialize made, so a start and quit leave no folder in the system temp path.
 	/// </summary>
-	public class SlipsTests : ClientFixture
+	public class ApplicationFilesTests : ClientFixture
 	{
 		[Fact]
 		public void StartAndQuitLeaveNoTemporaryFolderBehind()
