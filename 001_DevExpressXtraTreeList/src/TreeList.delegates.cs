@@ -115,4 +115,29 @@ namespace DevExpress.XtraTreeList {
 	/// Represents the method that handles the GetCustomSummaryValue event.
 	/// </summary>
 	public delegate void GetCustomSummaryValueEventHandler(object sender, GetCustomSummaryValueEventArgs e);
+
+	/// <summary>
+	/// Represents the method that handles the BeforeExpand event.
+	/// </summary>
+	public delegate void BeforeExpandEventHandler(object sender, BeforeExpandEventArgs e);
+
+	/// <summary>
+	/// Represents the method that handles the BeforeCollapse event.
+	/// </summary>
+	public delegate void BeforeCollapseEventHandler(object sender, BeforeCollapseEventArgs e);
+
+	/// <summary>
+	/// Represents the method that handles the ValidateNode event.
+	/// </summary>
+	public delegate void ValidateNodeEventHandler(object sender, ValidateNodeEventArgs e);
+
+	/// <summary>
+	/// Represents the method that handles the InvalidNodeException event.
+	/// </summary>
+	public delegate void InvalidNodeExceptionEventHandler(object sender, InvalidNodeExceptionEventArgs e);
+
+	/// <summary>
+	/// Represents the method that handles the BeforeFocusNode event.
+	/// </summary>
+	public delegate void BeforeFocusNodeEventHandler(object sender, BeforeFocusNodeEventArgs e);
 }
