@@ -54,6 +54,7 @@ Public Class ReportGenerator
         _WordDocument.SaveAs(strFileName)
       Catch e As Exception
         MessageBox.Show("The Destination filename is not valid." & vbCrLf & "Please try again.", "Error")
+        _WordDocument.Close(False)
         Exit Sub
       End Try
 
@@ -123,6 +124,7 @@ Public Class ReportGenerator
       _TOC.HeadingStyles.Add("UbiquityHeading2", 2)
       _TOC.HeadingStyles.Add("UbiquityHeading3", 3)
       _TOC.HeadingStyles.Add("UbiquityHeading4", 4)
+      _TOC.Update()
 
       '# Set margins
 
@@ -354,6 +356,7 @@ Public Class ReportGenerator
       ' The file is named after the page, so pages that share a name write the same file.
       strFile = ApplicationFiles.TemporaryPath & "/" & p.Name & ".png"
       im.Save(strFile, System.Drawing.Imaging.ImageFormat.Png)
+      im.Dispose()
       Me.InsertImage(strFile, True)
     End If
 

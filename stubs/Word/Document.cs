@@ -51,7 +51,8 @@ namespace Word
 			HtmlWriter.Write(this, _FileName);
 		}
 
-		public void Close()
+		// Nothing is saved on closing, whatever SaveChanges asks.
+		public void Close(object SaveChanges = null)
 		{
 		}
 	}
@@ -201,14 +202,15 @@ namespace Word
 
 		public int Count { get { return All.Count; } }
 
-		// The table of contents takes its own paragraph at the range. Its entries are made when the
-		// document is written, from the paragraphs in its heading styles.
+		// The table of contents takes its own paragraph at the range. Its entries are the paragraphs in
+		// its heading styles when it is added or updated; they are written with their text at saving.
 		public TableOfContents Add(Range Range, bool UseHeadingStyles, int UpperHeadingLevel, int LowerHeadingLevel, bool UseFields,
 			string TableID, bool RightAlignPageNumbers, bool IncludePageNumbers, string AddedStyles, bool UseHyperlinks, bool HidePageNumbersInWeb)
 		{
-			TableOfContents toc = new TableOfContents(UpperHeadingLevel, LowerHeadingLevel);
+			TableOfContents toc = new TableOfContents(Range.Story, UpperHeadingLevel, LowerHeadingLevel);
 			Range.Story.InsertObject(Range.Start, toc);
 			Range.Story.Insert(Range.Start + 1, "\r");
+			toc.Update();
 			All.Add(toc);
 			return toc;
 		}
@@ -216,8 +218,11 @@ namespace Word
 
 	public class TableOfContents
 	{
-		internal TableOfContents(int upper, int lower)
+		private Story _Story;
+
+		internal TableOfContents(Story story, int upper, int lower)
 		{
+			_Story = story;
 			UpperHeadingLevel = upper;
 			LowerHeadingLevel = lower;
 			HeadingStyles = new HeadingStyles();
@@ -227,6 +232,14 @@ namespace Word
 		internal int LowerHeadingLevel { get; private set; }
 
 		public HeadingStyles HeadingStyles { get; private set; }
+		internal List<Paragraph> Entries { get; private set; }
+
+		public void Update()
+		{
+			int level;
+			Entries = _Story.Paragraphs.FindAll(p => HeadingStyles.Levels.TryGetValue(p.StyleName, out level)
+				&& level >= UpperHeadingLevel && level <= LowerHeadingLevel);
+		}
 	}
 
 	public class HeadingStyles

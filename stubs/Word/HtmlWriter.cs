@@ -211,15 +211,15 @@ namespace Word
 			_Html.Append("</table>\n");
 		}
 
-		// The entries are the headings, not empty, in the styles of the table's levels.
+		// The entries found at the last update that are still in the document, are not empty and keep
+		// their style.
 		private void WriteTableOfContents(TableOfContents toc)
 		{
 			_Html.Append("<div class=\"toc\">\n");
-			foreach (Paragraph paragraph in _Document.Main.Paragraphs)
+			foreach (Paragraph paragraph in toc.Entries)
 			{
 				int level;
-				if (!toc.HeadingStyles.Levels.TryGetValue(paragraph.StyleName, out level) || level < toc.UpperHeadingLevel || level > toc.LowerHeadingLevel
-					|| _Texts[paragraph].Length == 0)
+				if (!_Texts.ContainsKey(paragraph) || !toc.HeadingStyles.Levels.TryGetValue(paragraph.StyleName, out level) || _Texts[paragraph].Length == 0)
 					continue;
 				string number = _Numbers.ContainsKey(paragraph) ? _Numbers[paragraph] + " " : "";
 				_Html.Append("<p class=\"").Append(ClassName("TOC " + level)).Append("\"><a href=\"#h").Append(_Numbers.ContainsKey(paragraph) ? _Numbers[paragraph] : "")
