@@ -35,6 +35,7 @@ Public Class ReportGeneratorTests
     Dim text As String = Render(NewDocument())
 
     Assert.Contains(">Table of Contents</p>", text)
+    Assert.Contains(">1.1 Page Tree</a></p>", text)
     Assert.Contains(">1 Pages</h1>", text)
     Assert.Contains(">1.1 Page Tree</h2>", text)
     Assert.Contains("<ol>" & vbLf & "<li class=""s-Normal"">Home</li>" & vbLf & "<ol>" & vbLf & "<li class=""s-Normal"">Page 1</li>", text)
