@@ -190,9 +190,9 @@ namespace Quaratia.Ubiquity.DocumentModel
 			if((freedom & ResizeBoxMovementFreedom.UpRight) > 0)
 				ret = GetDiagonalOffset(offset, _Collection[ResizeBoxPosition.TopRight], _Collection[ResizeBoxPosition.BottomLeft], true);
 			if((freedom & ResizeBoxMovementFreedom.DownLeft) > 0)
-				ret = GetDiagonalOffset(offset, _Collection[ResizeBoxPosition.TopLeft], _Collection[ResizeBoxPosition.BottomRight], false);
-			if((freedom & ResizeBoxMovementFreedom.DownRight) > 0)
 				ret = GetDiagonalOffset(offset, _Collection[ResizeBoxPosition.TopRight], _Collection[ResizeBoxPosition.BottomLeft], false);
+			if((freedom & ResizeBoxMovementFreedom.DownRight) > 0)
+				ret = GetDiagonalOffset(offset, _Collection[ResizeBoxPosition.TopLeft], _Collection[ResizeBoxPosition.BottomRight], false);
 
 			// Stored as pending only; CommitMovement makes it permanent.
 			_MovementOffset = ret;
