@@ -78,6 +78,10 @@ namespace Ubiquity.Tests
 			move.InsertIndex = 1;
 			move.Commit();
 			Assert.Same(page3, page1.Children[1]);
+			TreeEdit intoChild = new TreeEdit(TreeEditType.MoveNode, page1);
+			intoChild.TargetNode = page3;
+			Assert.Throws<InvalidOperationException>(() => intoChild.Commit());
+			Assert.Same(home, page1.ParentNode);
 
 			TreeEdit rename = new TreeEdit(TreeEditType.RenameNode, page1);
 			rename.NewName = "Products";

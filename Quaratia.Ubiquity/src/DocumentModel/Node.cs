@@ -554,6 +554,8 @@ namespace Quaratia.Ubiquity.DocumentModel
 		/// </summary>
 		public void MoveNode(Node parent,int index)
 		{
+			if (parent.IsAncestorNode(this))
+				throw new InvalidOperationException("You cannot insert a copy or move a node to a child of itself");
 			PruneNode();
 			parent.InsertChild(this,index);
 		}
