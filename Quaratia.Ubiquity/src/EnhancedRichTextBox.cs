@@ -70,10 +70,12 @@ namespace Quaratia.Ubiquity
 			if (keyData == (Keys.Control | Keys.V))
 			{
 				// intercept this to paste raw text
+				int start = SelectionStart;
 				Paste(DataFormats.GetFormat(DataFormats.Text));
 
-				// Replace the tabs manually
-				Text = Text.Replace("\t", "     ");
+				// Replace the tabs manually, in the pasted text alone
+				Select(start, SelectionStart - start);
+				SelectedText = SelectedText.Replace("\t", "     ");
 
 				return true;
 			}
