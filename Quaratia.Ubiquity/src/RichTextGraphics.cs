@@ -61,7 +61,8 @@ namespace Quaratia.Ubiquity
 		}
 		
 		public void Dispose(){
-			if(_RichTextBox != null){
+			if(_RichTextBox != null && !_Disposed){
+				_RichTextBox.Disposed-=new EventHandler(RichTextBox_Disposed);
 				if(_NeedsMessageCleanup){
 					uint sms = User32.SendMessage ( _RichTextBox.Handle, User32.User32Messages.EM_FORMATRANGE, 0, 0);
 				}
