@@ -160,6 +160,11 @@ namespace Ubiquity.Tests
 			Assert.Equal(new RectangleF(1.25f, 1.25f, 2.25f, 0.75f), (RectangleF)rect.Rectangle);
 			UndoRedo(delegate { Assert.Equal(new RectangleF(1.25f, 1.25f, 1.75f, 0.75f), (RectangleF)rect.Rectangle); });
 			Assert.Equal(2.25f, rect.Rectangle.Width);
+
+			// Shift keeps a corner on its diagonal, as the canvas hands the corner its own freedom.
+			ResizeBox corner = rect.ResizeBoxes[ResizeBoxPosition.BottomRight];
+			corner.MoveBox(new SizeF(0.5f, 0.5f), corner.AllowedMovementFreedom);
+			Assert.Equal(3, (2.25f + corner.MovementOffset.Width) / (0.75f + corner.MovementOffset.Height), 3);
 		}
 
 		[Fact]
@@ -186,6 +191,18 @@ namespace Ubiquity.Tests
 			_Editor.ClearCurrentEditor();
 			Assert.Matches(@"\\b Hello(\\fs\d+)?\\b0", panel.Rtf);
 			UndoRedo(delegate { Assert.DoesNotContain("Hello", panel.Rtf); });
+
+			// Ctrl+V pastes plain text at the caret, its tabs made spaces, and keeps the rest as it was.
+			Mouse("OnMouseDown", 1.5f, 2.05f);
+			Call(_Canvas, "OnDoubleClick", EventArgs.Empty);
+			Clipboard.SetText("a\tb");
+			rtb.Select(11, 0);
+			Message key = new Message();
+			rtb.GetType().GetMethod("ProcessCmdKey", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(rtb, new object[] { key, Keys.Control | Keys.V });
+			Assert.StartsWith("Hello worlda     b", rtb.Text);
+			Assert.Equal(18, rtb.SelectionStart);
+			_Editor.ClearCurrentEditor();
+			Assert.Matches(@"\\b Hello(\\fs\d+)?\\b0", panel.Rtf);
 		}
 
 		[Fact]
